@@ -1,0 +1,80 @@
+Imports Logistic.General
+
+Public Class clsPregledNalogaSSData
+
+    Public Function DajGrupeNalogaSS() As DSGrupePregled.GrupeDataTable
+
+        Dim conn As New SqlClient.SqlConnection(ConnString)
+        Dim cmd As New SqlClient.SqlCommand
+
+        Dim da As New SqlClient.SqlDataAdapter
+        Dim ds As New DSGrupePregled
+
+        cmd.Connection = conn
+
+        Try
+
+            cmd.CommandText = "SELECT GrupaID,Naziv,NadGrupaID,Brisanje,0 as Dodavanje,VrstaNalogaID as VrstaID,TipGrupe FROM GrupeNalogaSS"
+
+            da.SelectCommand = cmd
+            da.Fill(ds.Grupe)
+
+            Return ds.Grupe
+
+        Catch ex As Exception
+            Throw New Exception(ex.Message, ex.InnerException)
+        Finally
+            conn.Close()
+            conn.Dispose()
+        End Try
+
+    End Function
+
+    Public Function UcitajNalogeSS(ByVal VrstaNalogaID As ArrayList, ByVal TipGrupe As Integer, ByVal DatumOD As Date, ByVal DatumDO As Date, ByVal Filter As String) As DSNaloziSS.vNalogSSDataTable
+
+        Dim conn As New SqlClient.SqlConnection(ConnString)
+        Dim cmd As New SqlClient.SqlCommand
+
+        Dim da As New SqlClient.SqlDataAdapter
+        Dim ds As New DSNaloziSS
+
+        Dim OznakeVrste As String = ""
+        Dim Status_DatumPostavljanja As String = ""
+
+        cmd.Connection = conn
+        For Each oznaka As Integer In VrstaNalogaID
+            OznakeVrste &= oznaka.ToString & ","
+        Next
+        If OznakeVrste.EndsWith(",") Then OznakeVrste = OznakeVrste.Substring(0, OznakeVrste.Length - 1)
+
+        Status_DatumPostavljanja = "DatumKreiranja BETWEEN @DatumOD AND @DatumDO"
+
+        Try
+            cmd.CommandText = "SELECT * FROM vNalogSS "
+            Select Case TipGrupe
+                Case 1 'VrstaNaloga
+                    cmd.CommandText &= "WHERE VrstaNalogaID IN (" & OznakeVrste & ") And " & Status_DatumPostavljanja
+                Case 2 'Zaduzen
+                    cmd.CommandText &= "WHERE ERPStatus IN (" & OznakeVrste & ") And " & Status_DatumPostavljanja
+            End Select
+            If Filter.Trim <> "" Then cmd.CommandText &= " AND " & Filter
+            cmd.CommandText &= " ORDER BY Broj"
+
+            cmd.Parameters.Clear()
+            cmd.Parameters.Add("@DatumOD", SqlDbType.DateTime).Value = DatumOD
+            cmd.Parameters.Add("@DatumDO", SqlDbType.DateTime).Value = DatumDO.Date.AddDays(1).AddSeconds(-1)
+            da.SelectCommand = cmd
+            da.Fill(ds.vNalogSS)
+
+            Return ds.vNalogSS
+
+        Catch ex As Exception
+            Throw New Exception(ex.Message, ex.InnerException)
+        Finally
+            conn.Close()
+            conn.Dispose()
+        End Try
+
+    End Function
+
+End Class
