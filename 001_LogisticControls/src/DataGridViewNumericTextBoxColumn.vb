@@ -18,8 +18,8 @@ Public Class DataGridViewNumericTextBoxColumn : Inherits DataGridViewColumn
       Return MyBase.CellTemplate
     End Get
     Set(ByVal value As DataGridViewCell)
-      ' This accepts NumericTextBoxCell or a type it derives from. Nothing skips the check.
-      If (value IsNot Nothing) AndAlso Not value.[GetType]().IsAssignableFrom(GetType(NumericTextBoxCell)) Then
+      ' This accepts NumericTextBoxCell or a type derived from it. Nothing skips the check.
+      If (value IsNot Nothing) AndAlso Not GetType(NumericTextBoxCell).IsAssignableFrom(value.[GetType]()) Then
         ' Ensure that the cell used for the template is based upon
         '  the NumericTextBoxCell type.
         Dim message As String = "Cell type is not based upon the NumericTextBoxCell."

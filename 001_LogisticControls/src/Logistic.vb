@@ -921,7 +921,7 @@ Public Class ToolbarButtonEx
         _MouseOver = True
         Invalidate()
 
-        MyBase.OnMouseHover(e)
+        MyBase.OnMouseEnter(e)
     End Sub
 
     Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)

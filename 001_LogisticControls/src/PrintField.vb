@@ -363,6 +363,7 @@ Public Class PrintField
         End Sub
         Public Sub MovingField(ByVal e As MouseEventArgs)
             _currentRect = MyBase.RectangleToScreen(ClientRectangle)
+            _currentRect.Offset(6, 6)
             _currentRect.Width -= 12
             _currentRect.Height -= 12
 
