@@ -222,9 +222,10 @@ Friend Class TdsOdgovor
         End Select
     End Sub
 
-    ''' <summary>The bytes of a string or binary value as its type sends them.</summary>
+    ''' <summary>The bytes of a string or binary value as its type sends them (a timestamp given as a number: big-endian).</summary>
     Private Shared Function Bajtovi(tip As String, v As Object) As Byte()
         If TypeOf v Is Byte() Then Return DirectCast(v, Byte())
+        If tip = "timestamp" Then Return BitConverter.GetBytes(Convert.ToInt64(v, CultureInfo.InvariantCulture)).Reverse().ToArray()
         Dim s As String = Convert.ToString(v, CultureInfo.InvariantCulture)
         If tip = "varchar" OrElse tip = "char" OrElse tip = "text" Then Return TdsParametar.Ansi.GetBytes(s)
         Return Encoding.Unicode.GetBytes(s)
