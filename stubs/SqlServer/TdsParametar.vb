@@ -12,11 +12,13 @@ Friend Module TdsParametar
         Return Encoding.GetEncoding(1252)
     End Function
 
+    ''' <summary>Nothing for an input parameter sent as DEFAULT (a client value of Nothing): as if not supplied.</summary>
     Friend Function Citaj(p As Byte(), ByRef i As Integer) As Parametar
         Dim par As New Parametar()
         par.Ime = Encoding.Unicode.GetString(p, i + 1, p(i) * 2)
         i += 1 + p(i) * 2
         par.Izlazni = (p(i) And 1) = 1
+        Dim podrazumevan As Boolean = p(i) = 2
         Dim tds As Byte = p(i + 1)
         i += 2
         Dim duzina As Integer
@@ -106,7 +108,7 @@ Friend Module TdsParametar
                 If b IsNot Nothing Then v = b
         End Select
         par.Vrednost = v
-        Return par
+        Return If(podrazumevan, Nothing, par)
     End Function
 
     Private Function Deo(p As Byte(), i As Integer, n As Integer) As Byte()

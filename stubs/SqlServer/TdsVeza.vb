@@ -135,7 +135,8 @@ Friend Class TdsVeza
         i += 2
         Dim parametri As New List(Of Parametar)
         Do While i < p.Length
-            parametri.Add(TdsParametar.Citaj(p, i))
+            Dim par As Parametar = TdsParametar.Citaj(p, i)
+            If par IsNot Nothing Then parametri.Add(par)
         Loop
         odgovor.Izlazi(Pozovi(Function() _motor.IzvrsiRpc(_sesija, procedura, parametri)), parametri)
     End Sub
