@@ -668,7 +668,10 @@ Partial Public Class Motor
             If DateTime.TryParse(s, CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then Return d
             Throw New GreskaSrv(241, "Conversion failed when converting date and/or time from character string.")
         End If
-        Return New DateTime(1900, 1, 1).AddDays(Convert.ToDouble(v, CultureInfo.InvariantCulture))
+        Dim n = Convert.ToDouble(v, CultureInfo.InvariantCulture)
+        ' A yyyymmdd literal that SQLite's numeric affinity turned into a number.
+        If n >= 17530101 AndAlso n <= 99991231 AndAlso n = Math.Floor(n) Then Return DateTime.ParseExact(CLng(n).ToString(CultureInfo.InvariantCulture), "yyyyMMdd", CultureInfo.InvariantCulture)
+        Return New DateTime(1900, 1, 1).AddDays(n)
     End Function
 
     ''' <summary>A value (from SQLite or from a client) as the .NET value of a SQL Server type.</summary>
@@ -682,7 +685,7 @@ Partial Public Class Motor
                 Case "smallint" : Return CShort(Broj(v))
                 Case "tinyint" : Return CByte(Broj(v))
                 Case "bit" : Return Broj(v) <> 0
-                Case "decimal", "money" : Return Math.Round(Broj(v), t.Skala, MidpointRounding.AwayFromZero)
+                Case "decimal", "money" : Return Decimal.Parse(Math.Round(Broj(v), t.Skala, MidpointRounding.AwayFromZero).ToString("F" & t.Skala, ic), ic)
                 Case "float" : Return Convert.ToDouble(If(TypeOf v Is String, Broj(v), v), ic)
                 Case "real" : Return Convert.ToSingle(If(TypeOf v Is String, Broj(v), v), ic)
                 Case "datetime" : Return Datum(v)

@@ -110,6 +110,15 @@ Partial Public Class Motor
                     End If
                 Next
                 Sql(k, "CREATE " & If(ime.StartsWith("#"), "TEMP ", "") & "TABLE " & Prevodilac.Q(ime) & " (" & String.Join(", ", delovi) & ")")
+                ' Dates written as literals ('20240101', '2024-01-02 10:11') are kept in one sortable form.
+                Dim datumi = ct.Definition.ColumnDefinitions.Where(Function(cd) cd.DataType IsNot Nothing AndAlso TipIz(Prevodilac.TekstTipa(cd.DataType)).Tip = "datetime").
+                    Select(Function(cd) Prevodilac.Q(cd.ColumnIdentifier.Value) & " = srv_cast(" & Prevodilac.Q(cd.ColumnIdentifier.Value) & ", 'datetime', NULL)").ToList()
+                If datumi.Count > 0 Then
+                    For Each dogadjaj In {"INSERT", "UPDATE"}
+                        okidaci.Add("CREATE TRIGGER " & Prevodilac.Q("__dt" & dogadjaj & "_" & ime) & " AFTER " & dogadjaj & " ON " & Prevodilac.Q(ime) & " BEGIN UPDATE " &
+                                    Prevodilac.Q(ime) & " SET " & String.Join(", ", datumi) & " WHERE rowid = NEW.rowid; END")
+                    Next
+                End If
             Case TypeOf s Is AlterTableAddTableElementStatement
                 Dim at = DirectCast(s, AlterTableAddTableElementStatement)
                 Dim ime = at.SchemaObjectName.BaseIdentifier.Value
