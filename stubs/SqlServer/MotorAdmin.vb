@@ -70,7 +70,8 @@ Partial Public Class Motor
         For Each c In cd.Constraints
             Select Case True
                 Case TypeOf c Is NullableConstraintDefinition
-                    If Not DirectCast(c, NullableConstraintDefinition).Nullable Then sb.Append(" NOT NULL")
+                    ' A rowversion gets its value from the trigger after the row is in.
+                    If Not DirectCast(c, NullableConstraintDefinition).Nullable AndAlso kol.Tip <> "timestamp" Then sb.Append(" NOT NULL")
                 Case TypeOf c Is UniqueConstraintDefinition
                     sb.Append(If(DirectCast(c, UniqueConstraintDefinition).IsPrimaryKey, " PRIMARY KEY", " UNIQUE"))
                 Case TypeOf c Is ForeignKeyConstraintDefinition
