@@ -15,9 +15,11 @@ Module Program
         ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=" & NazivBaze & ";User ID=sa;Password=sa;Pooling=false"
 
         If Not BazaPostoji() Then
-            Dim folder As String = Path.GetTempPath()
-            Call New clsDBAdminData().KreirajBazuPodataka(NazivBaze, Path.Combine(folder, NazivBaze & ".mdf"), Path.Combine(folder, NazivBaze & "_log.ldf"))
-            PrimeniSemu()
+            ' No file names: the server puts the files in its own data folder.
+            Izvrsi(ConnStringMaster, "CREATE DATABASE " & NazivBaze)
+            For Each deo As String In DeloviSeme()
+                Izvrsi(ConnString, deo)
+            Next
             Console.WriteLine("Database " & NazivBaze & " created, schema applied.")
         Else
             Console.WriteLine("Database " & NazivBaze & " already there.")
@@ -62,29 +64,33 @@ Module Program
         End Using
     End Function
 
+    Private Sub Izvrsi(ByVal konekcija As String, ByVal sql As String)
+        Using veza As New SqlClient.SqlConnection(konekcija)
+            veza.Open()
+            Using komanda As New SqlClient.SqlCommand(sql, veza)
+                komanda.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>
-    ''' Runs every file of 002_LogisticData/sql in name order, cut at '|' as the updater cuts its
-    ''' scripts.
+    ''' The batches of every file of 002_LogisticData/sql in name order, cut at '|' as the updater
+    ''' cuts its scripts.
     ''' </summary>
-    Private Sub PrimeniSemu()
+    Private Function DeloviSeme() As List(Of String)
         Dim koren As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(koren, "Logistic.sln"))
             koren = Path.GetDirectoryName(koren.TrimEnd(Path.DirectorySeparatorChar))
         Loop
         Dim fajlovi() As String = Directory.GetFiles(Path.Combine(koren, "002_LogisticData", "sql"), "*.sql")
         Array.Sort(fajlovi, StringComparer.Ordinal)
-        Using konekcija As New SqlClient.SqlConnection(ConnString)
-            konekcija.Open()
-            For Each fajl As String In fajlovi
-                For Each deo As String In File.ReadAllText(fajl).Split("|"c)
-                    If deo.Trim() <> "" Then
-                        Using komanda As New SqlClient.SqlCommand(deo, konekcija)
-                            komanda.ExecuteNonQuery()
-                        End Using
-                    End If
-                Next
+        Dim delovi As New List(Of String)
+        For Each fajl As String In fajlovi
+            For Each deo As String In File.ReadAllText(fajl).Split("|"c)
+                If deo.Trim() <> "" Then delovi.Add(deo)
             Next
-        End Using
-    End Sub
+        Next
+        Return delovi
+    End Function
 
 End Module

@@ -78,7 +78,7 @@ Public Class DBAdminTests
     Public Sub AttachBazePodataka_BazaPostoji()
         Podaci.KreirajBazuPodataka("Izvor", Fajl("Izvor.mdf"), Fajl("Izvor_log.ldf"))
         File.Copy(Fajl("Izvor.mdf"), Fajl("Prikacena.mdf"))
-        File.Copy(Fajl("Izvor_log.ldf"), Fajl("Prikacena_log.ldf"))
+        If File.Exists(Fajl("Izvor_log.ldf")) Then File.Copy(Fajl("Izvor_log.ldf"), Fajl("Prikacena_log.ldf"))
         Podaci.AttachBazePodataka("Prikacena", Fajl("Prikacena.mdf"), Fajl("Prikacena_log.ldf"))
         Assert.True(Postoji("Prikacena"))
     End Sub
