@@ -1055,12 +1055,12 @@ Public Class clsJCIData
 
         Try
             ' {0} is replaced with the WHERE clause built below, or with nothing.
-            Dim sqlStr = <![CDATA[SELECT * FROM BrojDokumenta {0}]]>.Value
+            Dim sqlStr = <![CDATA[SELECT * FROM vDeklaracija {0}]]>.Value
             ' Parameter names come from the array index. Example: three numbers give
             ' @BrojDeklaracije0, @BrojDeklaracije1 and @BrojDeklaracije2.
             Dim paramNames = brojeviDeklaracija.Select(Function(s, i) "@BrojDeklaracije" & i.ToString()).ToArray()
             ' An empty array produces no WHERE clause, so the query is not filtered at all.
-            Dim whereStr As String = If(brojeviDeklaracija.Length > 0, String.Format("WHERE Name IN ({0})", String.Join(",", paramNames)), "")
+            Dim whereStr As String = If(brojeviDeklaracija.Length > 0, String.Format("WHERE BrojDokumenta IN ({0})", String.Join(",", paramNames)), "")
             Dim komanda = New SqlCommand(String.Format(sqlStr, whereStr))
             komanda.Connection = Konekcija
             For i = 0 To brojeviDeklaracija.Length - 1

@@ -1,0 +1,6 @@
+''' <summary>
+''' Vrsta dokumenta koja se upisuje u kolonu TipDokumenta.
+''' </summary>
+Public Enum TipDokumenta As Byte
+    Deklaracija = 1
+End Enum
