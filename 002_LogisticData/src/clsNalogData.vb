@@ -140,7 +140,7 @@ Public Class clsNalogData
                     cm.Parameters.Add("@Isprave", SqlDbType.NVarChar).Value = .Isprave
                     cm.Parameters.Add("@EUR", SqlDbType.Bit).Value = .EUR
                     ' A null TarifnaOznakaK is stored as an empty string rather than as NULL.
-                    cm.Parameters.Add("@TarifnaOznakaK", SqlDbType.VarChar).Value = IIf(.IsTarifnaOznakaKNull(), "", .TarifnaOznakaK)
+                    cm.Parameters.Add("@TarifnaOznakaK", SqlDbType.VarChar).Value = If(.IsTarifnaOznakaKNull(), "", .TarifnaOznakaK)
                     cm.Parameters.Add("@BrutoTezina", SqlDbType.Decimal).Value = .BrutoTezina
                     cm.Parameters.Add("@PrethIsprava", SqlDbType.VarChar).Value = .PrethIsprava
 
