@@ -1,6 +1,6 @@
 Imports System.Security.Cryptography
 Namespace SharedModule
-    Module _Shared
+    Public Module _Shared
         Public ConnString As String = ""
         Public Kljuc As String = "YOUR_KLJUC_HERE"
         Public sKey As Encryption.Data
