@@ -79,7 +79,10 @@ Partial Public Class Motor
             End Select
         Next
         If cd.DefaultConstraint IsNot Nothing Then sb.Append(" DEFAULT (" & p.Prevedi(cd.DefaultConstraint.Expression) & ")")
-        If {"varchar", "nvarchar", "char", "nchar", "text", "ntext"}.Contains(kol.Tip) Then sb.Append(" COLLATE SRV")
+        If {"varchar", "nvarchar", "char", "nchar", "text", "ntext"}.Contains(kol.Tip) Then
+            ' SQL Server's default collation ignores case; a declared _CS_ collation does not.
+            sb.Append(If(cd.Collation IsNot Nothing AndAlso cd.Collation.Value.ToUpperInvariant().Contains("_CS"), " COLLATE BINARY", " COLLATE SRV"))
+        End If
         Return sb.ToString()
     End Function
 
@@ -280,8 +283,11 @@ Partial Public Class Motor
                 If prvi IsNot Nothing Then citaj(prvi, logicno, fajl)
                 If cd.LogOn.Count > 0 Then citaj(cd.LogOn(0), logicnoLog, logFajl)
                 If File.Exists(fajl) Then Throw New GreskaSrv(5170, "Cannot create file '" & fajl & "' because it already exists. Change the file path or the file name, and retry the operation.")
+                logFajl = If(logFajl, Path.Combine(Folder, ime & "_log.ldf"))
+                ' SQLite keeps no separate log; the file is there as SQL Server would leave it.
+                If Not File.Exists(logFajl) Then File.WriteAllBytes(logFajl, {})
                 Using b = Otvori(fajl)
-                    Pripremi(b, logicno, fajl, If(logFajl, Path.Combine(Folder, ime & "_log.ldf")))
+                    Pripremi(b, logicno, fajl, logFajl)
                     Izvrsi(b, "UPDATE __fajlovi SET LogicalName = $1 WHERE fileid = 2", logicnoLog)
                 End Using
                 Registruj(ime, fajl)
@@ -372,6 +378,9 @@ Partial Public Class Motor
                 Next
             End Using
         End Using
+        For Each f In fajlovi.Where(Function(x) CStr(x(2)) = "L")
+            If Not File.Exists(putanje(CStr(f(0)))) Then File.WriteAllBytes(putanje(CStr(f(0))), {})
+        Next
         Registruj(ime, cilj)
     End Sub
 

@@ -472,6 +472,8 @@ Friend Class Prevodilac
                                                    End Select
                                                    Return DBNull.Value
                                                End Function)
+        k.CreateFunction("upper", Function(t As String) t?.ToUpperInvariant())
+        k.CreateFunction("lower", Function(t As String) t?.ToLowerInvariant())
         k.CreateFunction("srv_ime", Function(ime As String) If(ime Is Nothing, Nothing, Motor.ImeObjekta(ime)))
         k.CreateFunction("like", Function(u As String, t As String) As Object
                                      If u Is Nothing OrElse t Is Nothing Then Return DBNull.Value
