@@ -3,6 +3,7 @@
 -- Tipovi kolona prate SqlDbType parametara koje updater šalje. usp_SnimiPropis upisuje propis,
 -- ili menja postojeći sa istim PropisID.
 CREATE TABLE CarinskaTarifa (
+    CTID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     TarifniBroj varchar(20) NOT NULL,
     RedniBroj int NOT NULL,
     ExBroj varchar(20) NOT NULL,

@@ -153,6 +153,8 @@ Public Class UpdaterTests
         Dim tabele As New List(Of String)
         For Each f As KeyValuePair(Of String, DataSet) In fajlovi
             For Each t As DataTable In f.Value.Tables
+                ' Tables the data part reads beside the updater's (DSTarifa, DSSifarnik, DSZemljeEU) stay empty.
+                If {"Odeljak", "Glava", "vCarinskaTarifa", "SifarnikTip", "vZemljeEU"}.Contains(t.TableName) Then Continue For
                 Dim red As DataRow = t.NewRow()
                 For Each k As DataColumn In t.Columns
                     If k.AllowDBNull AndAlso t.TableName = "CarinskaTarifa" Then Continue For
