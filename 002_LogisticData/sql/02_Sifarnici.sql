@@ -2,6 +2,7 @@
 -- (usp_SnimiPropis). Delovi skripta su odvojeni znakom za razdvajanje koji updater seče.
 -- Tipovi kolona prate SqlDbType parametara koje updater šalje. usp_SnimiPropis upisuje propis,
 -- ili menja postojeći sa istim PropisID.
+-- CTID je kljuc reda koji pogled vCarinskaTarifa (05_Sifarnici.sql) daje clsSifranikData.
 CREATE TABLE CarinskaTarifa (
     CTID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     TarifniBroj varchar(20) NOT NULL,

@@ -2,7 +2,8 @@
 -- udf_EUPovlastica i procedure koje pozivaju clsSifranikData, clsSifarnikKCData, clsSifarnikRobeData,
 -- clsInterniSifarnikData, clsKursnaListaData, clsGarancijeData, clsUgovoriData i clsKomintentData.
 -- Tabele koje puni updater su u 02_Sifarnici.sql. Skripta je u obliku skripti za azuriranje: delovi
--- se seku na uspravnoj crti. Procedure "Snimi" sa kljucem 0 upisuju novi red i vracaju njegov kljuc.
+-- se seku na uspravnoj crti. usp_SnimiGaranciju i usp_SnimiKomintenta sa kljucem 0 upisuju novi red i
+-- vracaju njegov kljuc, inace menjaju red; procedure Insert vracaju kljuc novog reda.
 CREATE TABLE PosaoVrsta (
     PosaoVrstaID int NOT NULL PRIMARY KEY,
     Naziv nvarchar(100) NOT NULL
