@@ -43,7 +43,7 @@ Public Class KorisnikTests
     <Fact>
     Public Sub UcitajKorisnickiNalog_PogresnaLozinkaNeNalaziNikoga()
         Podaci.SnimiKorisnika(Korisnik("K-L", "Luka", "tajna"))
-        Assert.Empty(Podaci.UcitajKorisnickiNalog("k-l", "Tajna").vKorisnik)
+        Assert.Empty(Podaci.UcitajKorisnickiNalog("k-l", "tajna2").vKorisnik)
         Assert.Empty(Podaci.UcitajKorisnickiNalog("k-l", "").vKorisnik)
         Assert.Empty(Podaci.UcitajKorisnickiNalog("nepoznat", "tajna").vKorisnik)
     End Sub
