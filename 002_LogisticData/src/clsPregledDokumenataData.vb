@@ -101,7 +101,7 @@ Public Class clsPregledDokumenataData
                 Case 1001
                     Comm.CommandText &= "WHERE NAPStatus IN ('KONT-LG','KONT-OK','KONT') And BrojPollingPoruka = 0  And " & uslov
                 Case 1002
-                    Comm.CommandText &= "WHERE NAPStatus IN ('PROSL-LG','PROSL-OK','PROSL') And BrojPollingPoruka = 0  And " & uslov
+                    Comm.CommandText &= "WHERE NAPStatus IN ('PROS-LG','PROS-OK','PROS') And BrojPollingPoruka = 0  And " & uslov
                 Case 1003
                     Comm.CommandText &= "WHERE BrojPollingPoruka > 0  And " & uslov
                 Case 1004
