@@ -2,7 +2,8 @@
 -- kolone, tabele, pogledi, funkcija i procedure koje pozivaju clsEPDData, clsEPDNAPData, clsCDExchangeData
 -- i clsPregledDokumenataData. Vrste dokumenata: 1 Deklaracija, 2 SazetaDeklaracija, 5 CMR, 6 EUR, 7 CIM,
 -- 8 AWB, 9 FBL, 10 CT2. EPDStatus: 1, 2 za standardno slanje, 11, 12 za slanje sa sertifikatom, 3 i 13 poslato.
-ALTER TABLE Deklaracija ADD Datum datetime NULL, NAP int NULL, NAPStatus varchar(50) NULL,
+-- Datum deklaracije je dan kad je uneta; procedure deklaracije ga ne salju.
+ALTER TABLE Deklaracija ADD Datum datetime NULL DEFAULT GETDATE(), NAP int NULL, NAPStatus varchar(50) NULL,
     NAPPoruka varchar(max) NULL, ScenarioID varchar(100) NULL, PackageID varchar(100) NULL, Autorizovan int NULL,
     EPDUpdate int NULL, EPDVerzija int NULL, BrojAgenta nvarchar(100) NULL, DatumCarinskeOznake datetime NULL
 |

@@ -29,14 +29,13 @@ Public Class EPDTests
         Return tabela.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("MessageID"))).ToArray()
     End Function
 
-    Private Function Poruka(ByVal broj As String, ByVal id As String, ByVal rezultat As String, Optional ByVal operacija As String = "SEND",
-                            Optional ByVal sifra As String = "", Optional ByVal prilog As String = Nothing) As EPDStatusnaPoruka
+    Private Sub Poruka(ByVal broj As String, ByVal id As String, ByVal rezultat As String, Optional ByVal operacija As String = "SEND",
+                            Optional ByVal sifra As String = "", Optional ByVal prilog As String = Nothing)
         Dim p As New EPDStatusnaPoruka With {.BrojDokumenta = broj, .IDPoruke = id, .Rezultat = rezultat, .Operacija = operacija,
             .TipPoruke = "STATUS", .SifraPoruke = sifra, .Prilog = prilog, .ScenarioID = "SC-" & broj, .DatumPoruke = New Date(2026, 5, 1),
             .SifraGreske = "", .KorisnikID = "epd"}
         nap.SnimiStatusnuPoruku(p)
-        Return p
-    End Function
+    End Sub
 
     <Fact>
     Public Sub ObeleziZaEPD_ListeStandardICert_ObeleziEPDPoslat()
