@@ -69,4 +69,12 @@ Public Class EPDRazmenaTests
         Assert.StartsWith("Ne možete podtvrditi dokument sa datim statusom!", ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub GetCustDocType_VrstaPoslaPostupka()
+        Sql("INSERT INTO PosaoPodvrsta (PodvrstaID, PosaoVrstaID, Sifra, Naziv) VALUES (940, 7, 'R', N'Razmena')")
+        Sql("INSERT INTO PosaoPostupak (PostupakID, PodvrstaID, Naziv) VALUES (9400, 940, N'Uvoz')")
+        Assert.Equal(7, razmena.GetCustDocType(9400))
+        Assert.Equal(0, razmena.GetCustDocType(9401))
+    End Sub
+
 End Class
