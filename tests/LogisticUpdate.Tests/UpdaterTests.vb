@@ -168,9 +168,7 @@ Public Class UpdaterTests
 
         Assert.Contains("uspešno završeno!", kraj)
         Assert.Equal(16, tabele.Count)
-        For Each t As String In tabele
-            Assert.Equal(1, CInt(Upit("SELECT COUNT(*) FROM " & t)))
-        Next
+        Assert.Equal(tabele.Select(Function(t) t & " 1"), tabele.Select(Function(t) t & " " & CInt(Upit("SELECT COUNT(*) FROM " & t))))
         Assert.True(IsDBNull(Upit("SELECT AL FROM CarinskaTarifa")))
         Assert.Equal(15, Poruke("StavkaObradjena").Where(Function(p) p = "OK!" & vbCrLf).Count())
     End Sub
