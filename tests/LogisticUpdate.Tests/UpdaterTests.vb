@@ -7,7 +7,8 @@ Imports Logistic.Update.SharedModule
 ''' <summary>
 ''' Each test lays out IZMENE and POMOCNI beside the test host (Application.StartupPath, where
 ''' clsUpdater looks for them) and a program folder of its own, runs one update through
-''' PokreniUpdate and reads what its events reported.
+''' PokreniUpdate and reads what its events reported. Every test run on this machine shares that
+''' folder, so a lock file lets one test at a time use it.
 ''' </summary>
 Public Class UpdaterTests
     Implements IClassFixture(Of StandIn), IDisposable
@@ -21,19 +22,43 @@ Public Class UpdaterTests
     ''' <summary>Event name, Poruka and Broj of each event, in the order they came.</summary>
     Private ReadOnly _dogadjaji As New List(Of Tuple(Of String, String, Integer))
 
+    Private ReadOnly _brava As FileStream = Zakljucaj(Path.Combine(Path.GetTempPath(), "LogisticUpdate.Tests.lock"))
+
     Public Sub New(ByVal baza As StandIn)
         _baza = baza
         _Shared.ConnString = baza.ConnString
-        Directory.CreateDirectory(_izmene)
-        Directory.CreateDirectory(_pomocni)
-        Directory.CreateDirectory(_program)
+        Try
+            If Directory.Exists(_izmene) Then Directory.Delete(_izmene, True)
+            If Directory.Exists(_pomocni) Then Directory.Delete(_pomocni, True)
+            Directory.CreateDirectory(_izmene)
+            Directory.CreateDirectory(_pomocni)
+            Directory.CreateDirectory(_program)
+        Catch
+            _brava.Dispose()
+            Throw
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_izmene, True)
-        Directory.Delete(_pomocni, True)
-        Directory.Delete(_koren, True)
+        Try
+            Directory.Delete(_izmene, True)
+            Directory.Delete(_pomocni, True)
+            Directory.Delete(_koren, True)
+        Finally
+            _brava.Dispose()
+        End Try
     End Sub
+
+    ''' <summary>Creates the lock file, waiting while another run holds it; one older than two minutes was left behind.</summary>
+    Private Shared Function Zakljucaj(ByVal fajl As String) As FileStream
+        Do
+            Try
+                Return New FileStream(fajl, FileMode.CreateNew, FileAccess.Write, FileShare.None, 1, FileOptions.DeleteOnClose)
+            Catch ex As IOException
+                If File.GetLastWriteTimeUtc(fajl) < DateTime.UtcNow.AddMinutes(-2) Then File.Delete(fajl) Else Thread.Sleep(100)
+            End Try
+        Loop
+    End Function
 
     ''' <summary>
     ''' Hands every posted callback on at once, on the worker's thread, so the events arrive in the
