@@ -163,8 +163,8 @@ Public Class UpdaterTests
     End Sub
 
     ''' <summary>
-    ''' Writes one row into every table of the 15 DataSets with the DataSet's own WriteXml, so
-    ''' each file carries its DataSet's XML namespace. The tariff's nullable columns stay empty.
+    ''' Writes one row into each of the 16 tables the reload fills, with its DataSet's own WriteXml,
+    ''' so each file carries the DataSet's XML namespace. The tariff's nullable columns stay empty.
     ''' </summary>
     <Fact>
     Public Sub SifarniciSePuneIzXmlFajlova()
@@ -175,16 +175,18 @@ Public Class UpdaterTests
             {"PosebneOznake", New DSCTPosebneOznake}, {"NaknadaRezerve", New DSNaknadaRezerve},
             {"NaknadaEE", New DSNaknadaEE}, {"NaknadaEkoTaksa", New DSNaknadaEkoTaksa},
             {"Otrovi", New DSOtrovi}, {"ZemljeEU", New DSZemljeEU}, {"ZemljeEAEU", New DSZemljeEAEU}}
-        Dim tabele As New List(Of String)
+        Dim tabele() As String = {"CarinskaTarifa", "Akciza", "Sifarnik", "PPDazbine", "SezonskeStope",
+            "Povlastice", "Kvota", "KoletarnaTaksa", "TipPosebneOznake", "CTPosebneOznake", "NaknadaRezerve",
+            "NaknadaEE", "NaknadaEkoTaksa", "Otrovi", "ZemljeEU", "ZemljeEAEU"}
         For Each f As KeyValuePair(Of String, DataSet) In fajlovi
             For Each t As DataTable In f.Value.Tables
+                If Not tabele.Contains(t.TableName) Then Continue For
                 Dim red As DataRow = t.NewRow()
                 For Each k As DataColumn In t.Columns
                     If k.AllowDBNull AndAlso t.TableName = "CarinskaTarifa" Then Continue For
                     red(k) = If(k.DataType Is GetType(String), CObj("7"), If(k.DataType Is GetType(Date), CObj(#1/15/2024#), Convert.ChangeType(7, k.DataType)))
                 Next
                 t.Rows.Add(red)
-                tabele.Add(t.TableName)
             Next
             f.Value.WriteXml(Path.Combine(_izmene, f.Key & ".xml"))
         Next
@@ -192,7 +194,6 @@ Public Class UpdaterTests
         Dim kraj As String = Pokreni("", False, False, True, False)
 
         Assert.Contains("uspešno završeno!", kraj)
-        Assert.Equal(16, tabele.Count)
         Assert.Equal(tabele.Select(Function(t) t & " 1"), tabele.Select(Function(t) t & " " & CInt(Upit("SELECT COUNT(*) FROM " & t))))
         Assert.True(IsDBNull(Upit("SELECT AL FROM CarinskaTarifa")))
         Assert.Equal(15, Poruke("StavkaObradjena").Where(Function(p) p = "OK!" & vbCrLf).Count())
