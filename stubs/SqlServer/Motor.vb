@@ -261,11 +261,15 @@ Partial Public Class Motor
     Private Sub Zastiti(k As Kontekst, posao As Action)
         Try
             posao()
+        Catch ex As Povratak
         Catch ex As GreskaSrv
             k.Izlaz.Add(New IzlazGreska With {.Broj = ex.Broj, .Ozbiljnost = ex.Ozbiljnost, .Poruka = ex.Message, .Procedura = k.Procedura})
         Catch ex As SqliteException
             Dim g = Prevodilac.Greska(ex, k.Sesija.Baza, k.St.Vrsta)
-            k.Izlaz.Add(New IzlazGreska With {.Broj = g.Broj, .Poruka = g.Message, .Procedura = k.Procedura})
+            k.Izlaz.Add(New IzlazGreska With {.Broj = g.Broj, .Ozbiljnost = g.Ozbiljnost, .Poruka = g.Message, .Procedura = k.Procedura})
+        Catch ex As Exception
+            Console.Error.WriteLine(ex.ToString())
+            k.Izlaz.Add(New IzlazGreska With {.Broj = 50000, .Poruka = ex.Message, .Procedura = k.Procedura})
         End Try
     End Sub
 
@@ -273,7 +277,7 @@ Partial Public Class Motor
     Friend Function Parsiraj(sql As String) As TSqlScript
         Return DirectCast(_tekstovi.GetOrAdd(sql, Function(t)
                                                        Dim greske As IList(Of ParseError) = Nothing
-                                                       Dim f = New TSql160Parser(False).Parse(New StringReader(t), greske)
+                                                       Dim f = New TSql160Parser(True).Parse(New StringReader(t), greske)
                                                        If greske.Count > 0 Then
                                                            Dim g = greske(0)
                                                            Dim poruka = g.Message
@@ -527,6 +531,7 @@ Partial Public Class Motor
                 v.Vrednost = UTip(Vrednost(p.Value, pk), v.Tip)
                 If a IsNot Nothing Then veze(p) = a
             Else
+                k.Procedura = ime
                 Throw New GreskaSrv(201, "Procedure or function '" & ime & "' expects parameter '" & p.VariableName.Value & "', which was not supplied.")
             End If
         Next
@@ -738,7 +743,7 @@ Partial Public Class Motor
             If d = Decimal.Truncate(d) AndAlso Math.Abs(d) < Long.MaxValue Then Return CLng(d)
             Return CDbl(d)
         End If
-        If TypeOf v Is Byte() AndAlso t IsNot Nothing AndAlso (t.Tip = "timestamp" OrElse (t.Tip = "binary" AndAlso t.Duzina = 8)) Then Return CLng(Broj(v))
+        If TypeOf v Is Byte() AndAlso t IsNot Nothing AndAlso (t.Tip = "timestamp" OrElse ((t.Tip = "binary" OrElse t.Tip = "varbinary") AndAlso t.Duzina = 8)) Then Return CLng(Broj(v))
         If TypeOf v Is Integer OrElse TypeOf v Is Short OrElse TypeOf v Is Byte Then Return Convert.ToInt64(v, CultureInfo.InvariantCulture)
         If TypeOf v Is Single Then Return CDbl(DirectCast(v, Single))
         Return v

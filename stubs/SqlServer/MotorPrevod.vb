@@ -117,7 +117,7 @@ Friend Class Prevodilac
         Select Case t.TokenType
             Case TSqlTokenType.WhiteSpace, TSqlTokenType.SingleLineComment, TSqlTokenType.MultilineComment : Return " "
             Case TSqlTokenType.Semicolon, TSqlTokenType.Exists : Return ""
-            Case TSqlTokenType.QuotedIdentifier : Return Q(t.Text.Substring(1, t.Text.Length - 2).Replace("]]", "]"))
+            Case TSqlTokenType.QuotedIdentifier : Return Q(t.Text.Substring(1, t.Text.Length - 2).Replace("]]", "]").Replace("""""", """"))
             Case TSqlTokenType.UnicodeStringLiteral : Return t.Text.Substring(1)
             Case TSqlTokenType.HexLiteral : Return If(t.Text.Length > 2, "X'" & t.Text.Substring(2) & "'", "X''")
         End Select
