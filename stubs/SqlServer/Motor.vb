@@ -635,6 +635,7 @@ Partial Public Class Motor
     ''' <summary>A type from its T-SQL text ("nvarchar(50)", "decimal(18, 2)", "rowversion").</summary>
     Friend Shared Function TipIz(tekst As String) As Kolona
         Dim t = tekst.ToLowerInvariant().Replace("[", "").Replace("]", "").Replace("""", "").Trim()
+        If t.EndsWith("_real", StringComparison.Ordinal) Then t = t.Substring(0, t.Length - 5)
         If t.Contains("_"c) AndAlso Not t.Contains("("c) Then
             Dim d = t.Split("_"c)
             t = d(0) & "(" & String.Join(",", d.Skip(1)) & ")"
@@ -740,7 +741,7 @@ Partial Public Class Motor
         If TypeOf v Is Boolean Then Return If(CBool(v), 1L, 0L)
         If TypeOf v Is Decimal Then
             Dim d = DirectCast(v, Decimal)
-            If d = Decimal.Truncate(d) AndAlso Math.Abs(d) < Long.MaxValue Then Return CLng(d)
+            If (t Is Nothing OrElse (t.Tip <> "decimal" AndAlso t.Tip <> "money")) AndAlso d = Decimal.Truncate(d) AndAlso Math.Abs(d) < Long.MaxValue Then Return CLng(d)
             Return CDbl(d)
         End If
         If TypeOf v Is Byte() AndAlso t IsNot Nothing AndAlso (t.Tip = "timestamp" OrElse ((t.Tip = "binary" OrElse t.Tip = "varbinary") AndAlso t.Duzina = 8)) Then Return CLng(Broj(v))
@@ -782,10 +783,10 @@ Partial Public Class Motor
     End Function
 
     ''' <summary>The declared type of a result column (through views too), or Nothing for expressions.
-    ''' Declared types are kept lower case ("nvarchar_50"); SQLite's own storage names are upper case.</summary>
+    ''' Without one, SQLite names the storage class of the value instead.</summary>
     Friend Shared Function Deklarisan(r As SqliteDataReader, i As Integer) As String
         Dim t = r.GetDataTypeName(i)
-        Return If(String.IsNullOrEmpty(t) OrElse t = t.ToUpperInvariant(), Nothing, t)
+        Return If(String.IsNullOrEmpty(t) OrElse {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(t), Nothing, t.ToLowerInvariant())
     End Function
 
     Private Shared ReadOnly ObrazacDatuma As New Text.RegularExpressions.Regex("^\d{4}-\d{2}-\d{2}( \d{2}:\d{2}(:\d{2}(\.\d{1,7})?)?)?$")

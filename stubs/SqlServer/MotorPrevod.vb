@@ -44,7 +44,9 @@ Friend Class Prevodilac
 
     ''' <summary>A type as declared to SQLite: lower case, its arguments after underscores ("decimal_18_2").</summary>
     Public Shared Function Deklaracija(tekstTipa As String) As String
-        Return tekstTipa.Replace("(", "_").Replace(",", "_").Replace(")", "")
+        ' decimal and money get SQLite's REAL affinity ("_real"), so that 100 / 3 divides as SQL Server does.
+        Dim realan = {"decimal", "money"}.Contains(Motor.TipIz(tekstTipa).Tip)
+        Return tekstTipa.Replace("(", "_").Replace(",", "_").Replace(")", "") & If(realan, "_real", "")
     End Function
 
     Private Class Sakupljac
@@ -186,7 +188,7 @@ Friend Class Prevodilac
 
     Private Function Globalna(ime As String) As String
         Select Case ime.ToLowerInvariant()
-            Case "@@identity" : Return Vezi("@__identity", Motor.ZaSqlite(_k.St.Identitet, Nothing))
+            Case "@@identity" : Return Vezi("@__identity", Motor.ZaSqlite(_k.St.Identitet, Motor.TipIz("bigint")))
             Case "@@rowcount" : Return Vezi("@__rowcount", _k.St.BrojRedova)
             Case "@@trancount" : Return Vezi("@__trancount", _k.St.BrojTransakcija)
             Case "@@error" : Return "0"
@@ -218,7 +220,7 @@ Friend Class Prevodilac
             Case "datediff" : Return "srv_datediff(" & deo() & ", " & a(1) & ", " & a(2) & ")"
             Case "datepart" : Return "srv_datepart(" & deo() & ", " & a(1) & ")"
             Case "year", "month", "day" : Return "srv_datepart('" & f.FunctionName.Value.ToLowerInvariant() & "', " & a(0) & ")"
-            Case "scope_identity" : Return Vezi("@__identity", Motor.ZaSqlite(_k.St.Identitet, Nothing))
+            Case "scope_identity" : Return Vezi("@__identity", Motor.ZaSqlite(_k.St.Identitet, Motor.TipIz("bigint")))
             Case "serverproperty" : Return "srv_serverproperty(" & a(0) & ")"
             Case "db_name" : Return "'" & _k.Sesija.Baza.Replace("'", "''") & "'"
             Case "object_id" : Return "(SELECT id FROM (" & _m.SistemskaTabela(_k, Nothing, Nothing, "sysobjects") & ") WHERE name = srv_ime(" & a(0) & "))"
@@ -352,6 +354,23 @@ Friend Class Prevodilac
     Private Function TipIzraza(e As ScalarExpression) As Kolona
         Select Case True
             Case TypeOf e Is ColumnReferenceExpression : Return TipKolone(DirectCast(e, ColumnReferenceExpression))
+            Case TypeOf e Is IntegerLiteral : Return Motor.TipIz("int")
+            Case TypeOf e Is NumericLiteral
+                Dim v = DirectCast(e, NumericLiteral).Value
+                Return Motor.TipIz("decimal(38," & If(v.Contains("."c), v.Length - v.IndexOf("."c) - 1, 0) & ")")
+            Case TypeOf e Is UnaryExpression : Return TipIzraza(DirectCast(e, UnaryExpression).Expression)
+            Case TypeOf e Is BinaryExpression
+                ' SQL Server's precedence: money, then decimal, then float, then the integers.
+                Dim b = DirectCast(e, BinaryExpression)
+                Dim t1 = TipIzraza(b.FirstExpression), t2 = TipIzraza(b.SecondExpression)
+                If t1 Is Nothing OrElse t2 Is Nothing Then Return Nothing
+                For Each t In {"float", "money", "decimal", "bigint", "int", "smallint", "tinyint"}
+                    If t1.Tip = t OrElse t2.Tip = t Then
+                        If t = "decimal" Then Return Motor.TipIz("decimal(38," & Math.Max(Math.Max(t1.Skala, t2.Skala), If(b.BinaryExpressionType = BinaryExpressionType.Divide, 6, 0)) & ")")
+                        Return Motor.TipIz(t)
+                    End If
+                Next
+                Return Nothing
             Case TypeOf e Is CastCall : Return Motor.TipIz(TekstTipa(DirectCast(e, CastCall).DataType))
             Case TypeOf e Is ConvertCall : Return Motor.TipIz(TekstTipa(DirectCast(e, ConvertCall).DataType))
             Case TypeOf e Is VariableReference : Return Kopija(_m.NadjiPromenljivu(_k, DirectCast(e, VariableReference).Name).Tip)
@@ -371,7 +390,8 @@ Friend Class Prevodilac
                     Case "scope_identity" : Return Motor.TipIz("decimal(38,0)")
                     Case "getdate", "dateadd" : Return Motor.TipIz("datetime")
                     Case "serverproperty" : Return Motor.TipIz("nvarchar(128)")
-                    Case "isnull", "max", "min", "sum", "avg" : Return If(f.Parameters.Count > 0, TipIzraza(f.Parameters(0)), Nothing)
+                    Case "isnull" : Return If(TipIzraza(f.Parameters(0)), TipIzraza(f.Parameters(1)))
+                    Case "max", "min", "sum", "avg" : Return If(f.Parameters.Count > 0, TipIzraza(f.Parameters(0)), Nothing)
                 End Select
         End Select
         Return Nothing
