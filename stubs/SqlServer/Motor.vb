@@ -86,7 +86,8 @@ Partial Public Class Motor
                "CREATE TABLE IF NOT EXISTS __objekti (ime TEXT PRIMARY KEY COLLATE NOCASE, vrsta TEXT, tekst TEXT);" &
                "CREATE TABLE IF NOT EXISTS __dbts (v INTEGER);" &
                "INSERT INTO __dbts SELECT 2000 WHERE NOT EXISTS (SELECT 1 FROM __dbts);" &
-               "CREATE TABLE IF NOT EXISTS __fajlovi (fileid INTEGER PRIMARY KEY, LogicalName TEXT, PhysicalName TEXT, Type TEXT)")
+               "CREATE TABLE IF NOT EXISTS __fajlovi (fileid INTEGER PRIMARY KEY, LogicalName TEXT, PhysicalName TEXT, Type TEXT);" &
+               "CREATE TABLE IF NOT EXISTS __kolone (objekat TEXT COLLATE NOCASE, kolona TEXT COLLATE NOCASE, tip TEXT)")
         Using c = k.CreateCommand()
             c.CommandText = "INSERT INTO __fajlovi SELECT 1, $i, $f, 'D' WHERE NOT EXISTS (SELECT 1 FROM __fajlovi);" &
                             "INSERT INTO __fajlovi SELECT 2, $i || '_log', $l, 'L' WHERE NOT EXISTS (SELECT 1 FROM __fajlovi WHERE fileid = 2)"
@@ -404,7 +405,7 @@ Partial Public Class Motor
                 End While
                 Broj(k, n)
             Else
-                Dim skup = Citaj(r, p.Nagovestaji(s))
+                Dim skup = Citaj(r, p.Nagovestaji(s), Zapamceni(k, s))
                 k.Izlaz.Add(skup)
                 Broj(k, skup.Redovi.Count)
             End If
@@ -662,6 +663,13 @@ Partial Public Class Motor
         Return kol
     End Function
 
+    ''' <summary>A type back as T-SQL text, for TipIz.</summary>
+    Friend Shared Function TekstTipa(t As Kolona) As String
+        If t.Tip = "decimal" Then Return "decimal(" & t.Preciznost & "," & t.Skala & ")"
+        If {"varchar", "nvarchar", "char", "nchar", "varbinary", "binary"}.Contains(t.Tip) Then Return t.Tip & "(" & If(t.Duzina < 0, "max", CStr(t.Duzina)) & ")"
+        Return t.Tip
+    End Function
+
     Private Shared ReadOnly FormatiDatuma As String() = {"yyyy-MM-dd HH:mm:ss.fff", "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd", "yyyyMMdd", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm:ss.fff", "yyyy-MM-dd HH:mm", "yyyy-MM-dd HH:mm:ss.FFFFFFF"}
     Friend Const FormatDatuma As String = "yyyy-MM-dd HH:mm:ss.fff"
 
@@ -751,7 +759,17 @@ Partial Public Class Motor
     End Function
 
     ''' <summary>Reads a result set; column types from the declared types, the hints, else the values.</summary>
-    Private Shared Function Citaj(r As SqliteDataReader, nagovestaji As List(Of Tuple(Of String, Kolona))) As IzlazSkup
+    ''' <summary>Types SQLite cannot tell (identity columns, expression columns of views), kept when the
+    ''' table or view was made; for a SELECT from that one table or view.</summary>
+    Private Function Zapamceni(k As Kontekst, s As SelectStatement) As Dictionary(Of String, Kolona)
+        Dim qs = TryCast(s.QueryExpression, QuerySpecification)
+        Dim t = If(qs?.FromClause?.TableReferences.Count = 1, TryCast(qs.FromClause.TableReferences(0), NamedTableReference), Nothing)
+        If t Is Nothing Then Return Nothing
+        Return Upit2(k, "SELECT kolona, tip FROM __kolone WHERE objekat = $1", t.SchemaObject.BaseIdentifier.Value).
+            ToDictionary(Function(red) CStr(red(0)), Function(red) TipIz(CStr(red(1))), StringComparer.OrdinalIgnoreCase)
+    End Function
+
+    Private Shared Function Citaj(r As SqliteDataReader, nagovestaji As List(Of Tuple(Of String, Kolona)), zapamceni As Dictionary(Of String, Kolona)) As IzlazSkup
         Dim skup As New IzlazSkup
         Dim sirovi As New List(Of Object())
         Dim deklarisani = Enumerable.Range(0, r.FieldCount).Select(Function(i) Deklarisan(r, i)).ToArray()
@@ -770,6 +788,8 @@ Partial Public Class Motor
                 kol = TipIz(dekl)
             ElseIf nag IsNot Nothing AndAlso nag.Item2 IsNot Nothing Then
                 kol = nag.Item2
+            ElseIf zapamceni IsNot Nothing AndAlso zapamceni.TryGetValue(r.GetName(i), kol) Then
+                kol = New Kolona With {.Tip = kol.Tip, .Duzina = kol.Duzina, .Preciznost = kol.Preciznost, .Skala = kol.Skala}
             Else
                 kol = TipPoVrednostima(sirovi.Select(Function(x) x(i)))
             End If

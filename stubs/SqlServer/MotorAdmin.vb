@@ -57,6 +57,7 @@ Partial Public Class Motor
             Dim korak = If(cd.IdentityOptions.IdentityIncrement Is Nothing, 1D, Broj(Vrednost(cd.IdentityOptions.IdentityIncrement, k)))
             Dim jedini = cd.Constraints.OfType(Of UniqueConstraintDefinition)().Any(Function(u) u.IsPrimaryKey) OrElse
                 (pk IsNot Nothing AndAlso pk.Columns.Count = 1 AndAlso String.Equals(pk.Columns(0).Column.MultiPartIdentifier.Identifiers.Last().Value, ime, StringComparison.OrdinalIgnoreCase))
+            okidaci.Add("INSERT INTO __kolone VALUES ('" & tabela.Replace("'", "''") & "', '" & ime.Replace("'", "''") & "', '" & tip & "')")
             If jedini AndAlso korak = 1 Then
                 If pocetak <> 1 Then okidaci.Add("INSERT INTO sqlite_sequence (name, seq) VALUES ('" & tabela.Replace("'", "''") & "', " & (pocetak - 1).ToString(CultureInfo.InvariantCulture) & ")")
                 Return Prevodilac.Q(ime) & " integer PRIMARY KEY AUTOINCREMENT"
@@ -142,6 +143,13 @@ Partial Public Class Motor
                 Sacuvaj(k, ime, "V", TekstNaredbe(s), nov)
                 Sql(k, "CREATE VIEW " & Prevodilac.Q(ime) & If(v.Columns.Count = 0, "", " (" & String.Join(", ", v.Columns.Select(Function(c) Prevodilac.Q(c.Value))) & ")") &
                     " AS " & p.Prevedi(v.SelectStatement))
+                Sql(k, "DELETE FROM __kolone WHERE objekat = $1", ime)
+                Dim nag = p.Nagovestaji(v.SelectStatement, True)
+                If nag IsNot Nothing AndAlso v.Columns.Count = 0 Then
+                    For Each n In nag.Where(Function(x) x.Item1 <> "" AndAlso x.Item2 IsNot Nothing)
+                        Sql(k, "INSERT INTO __kolone VALUES ($1, $2, $3)", ime, n.Item1, TekstTipa(n.Item2))
+                    Next
+                End If
             Case TypeOf s Is ProcedureStatementBody
                 Dim pr = DirectCast(s, ProcedureStatementBody)
                 Sacuvaj(k, pr.ProcedureReference.Name.BaseIdentifier.Value, "P", TekstNaredbe(s), TypeOf s Is CreateProcedureStatement)
@@ -167,6 +175,7 @@ Partial Public Class Motor
                     End If
                     If vrsta = "table" OrElse vrsta = "view" Then Sql(k, "DROP " & vrsta.ToUpperInvariant() & " " & Prevodilac.Q(ime))
                     If vrsta <> "table" Then Sql(k, "DELETE FROM __objekti WHERE ime = $1", ime)
+                    Sql(k, "DELETE FROM __kolone WHERE objekat = $1", ime)
                 Next
         End Select
         For Each o In okidaci

@@ -312,16 +312,7 @@ Friend Class Prevodilac
     ''' <summary>The FROM list as text; finds the table (and its alias) the target names.</summary>
     Private Function Iz(od As FromClause, cilj As NamedTableReference, ByRef pravi As String, ByRef oznaka As String) As String
         Dim ime = cilj.SchemaObject.BaseIdentifier.Value
-        Dim tabele As New List(Of NamedTableReference)
-        Dim skupi As Action(Of TableReference) = Nothing
-        skupi = Sub(t)
-                    If TypeOf t Is NamedTableReference Then tabele.Add(DirectCast(t, NamedTableReference))
-                    If TypeOf t Is JoinTableReference Then skupi(DirectCast(t, JoinTableReference).FirstTableReference) : skupi(DirectCast(t, JoinTableReference).SecondTableReference)
-                End Sub
-        For Each t In od.TableReferences
-            skupi(t)
-        Next
-        Dim nadjena = tabele.FirstOrDefault(Function(t) String.Equals(If(t.Alias?.Value, t.SchemaObject.BaseIdentifier.Value), ime, StringComparison.OrdinalIgnoreCase))
+        Dim nadjena = Tabele(od).FirstOrDefault(Function(t) String.Equals(If(t.Alias?.Value, t.SchemaObject.BaseIdentifier.Value), ime, StringComparison.OrdinalIgnoreCase))
         If nadjena IsNot Nothing Then
             pravi = nadjena.SchemaObject.BaseIdentifier.Value
             oznaka = If(nadjena.Alias?.Value, pravi)
@@ -329,13 +320,15 @@ Friend Class Prevodilac
         Return String.Join(", ", od.TableReferences.Select(Function(t) Emit(t)))
     End Function
 
-    ''' <summary>Per column of a SELECT: the name SQL Server gives it and a type from its expression.</summary>
-    Public Function Nagovestaji(s As SelectStatement) As List(Of Tuple(Of String, Kolona))
+    ''' <summary>Per column of a SELECT: the name SQL Server gives it and a type from its expression
+    ''' (za: a view is being made, so plain columns are named too).</summary>
+    Public Function Nagovestaji(s As SelectStatement, Optional za As Boolean = False) As List(Of Tuple(Of String, Kolona))
         Dim qs = TryCast(s.QueryExpression, QuerySpecification)
         If qs Is Nothing OrElse qs.SelectElements.Any(Function(e) Not TypeOf e Is SelectScalarExpression) Then Return Nothing
         _od = qs.FromClause
         Return qs.SelectElements.Cast(Of SelectScalarExpression)().Select(Function(e)
                                                                                Dim ime = If(e.ColumnName?.Value, If(TypeOf e.Expression Is ColumnReferenceExpression, Nothing, ""))
+                                                                               If ime Is Nothing AndAlso za Then ime = DirectCast(e.Expression, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Last().Value
                                                                                Return Tuple.Create(ime, TipIzraza(e.Expression))
                                                                            End Function).ToList()
     End Function
@@ -347,8 +340,28 @@ Friend Class Prevodilac
         If _od Is Nothing OrElse c.ColumnType <> ColumnType.Regular Then Return Nothing
         Using cmd = _m.Komanda(_k, Me, "SELECT " & Emit(c) & " FROM " & String.Join(", ", _od.TableReferences.Select(Function(t) Emit(t))) & " LIMIT 0"), r = cmd.ExecuteReader()
             Dim t = Motor.Deklarisan(r, 0)
-            Return If(t Is Nothing, Nothing, Motor.TipIz(t))
+            If t IsNot Nothing Then Return Motor.TipIz(t)
         End Using
+        ' An identity column: its declared type was kept when the table was made.
+        Dim ime = c.MultiPartIdentifier.Identifiers.Last().Value
+        For Each tr In Tabele(_od)
+            Dim r = _m.Upit2(_k, "SELECT tip FROM __kolone WHERE objekat = $1 AND kolona = $2", tr.SchemaObject.BaseIdentifier.Value, ime)
+            If r.Count > 0 Then Return Motor.TipIz(CStr(r(0)(0)))
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function Tabele(od As FromClause) As List(Of NamedTableReference)
+        Dim lista As New List(Of NamedTableReference)
+        Dim skupi As Action(Of TableReference) = Nothing
+        skupi = Sub(t)
+                    If TypeOf t Is NamedTableReference Then lista.Add(DirectCast(t, NamedTableReference))
+                    If TypeOf t Is JoinTableReference Then skupi(DirectCast(t, JoinTableReference).FirstTableReference) : skupi(DirectCast(t, JoinTableReference).SecondTableReference)
+                End Sub
+        For Each t In od.TableReferences
+            skupi(t)
+        Next
+        Return lista
     End Function
 
     Private Function TipIzraza(e As ScalarExpression) As Kolona
@@ -359,11 +372,21 @@ Friend Class Prevodilac
                 Dim v = DirectCast(e, NumericLiteral).Value
                 Return Motor.TipIz("decimal(38," & If(v.Contains("."c), v.Length - v.IndexOf("."c) - 1, 0) & ")")
             Case TypeOf e Is UnaryExpression : Return TipIzraza(DirectCast(e, UnaryExpression).Expression)
+            Case TypeOf e Is StringLiteral
+                Dim sl = DirectCast(e, StringLiteral)
+                Return Motor.TipIz(If(sl.IsNational, "nvarchar(", "varchar(") & Math.Max(1, sl.Value.Length) & ")")
+            Case TypeOf e Is LeftFunctionCall : Return TipIzraza(DirectCast(e, LeftFunctionCall).Parameters(0))
+            Case TypeOf e Is RightFunctionCall : Return TipIzraza(DirectCast(e, RightFunctionCall).Parameters(0))
             Case TypeOf e Is BinaryExpression
                 ' SQL Server's precedence: money, then decimal, then float, then the integers.
                 Dim b = DirectCast(e, BinaryExpression)
                 Dim t1 = TipIzraza(b.FirstExpression), t2 = TipIzraza(b.SecondExpression)
                 If t1 Is Nothing OrElse t2 Is Nothing Then Return Nothing
+                Dim niske = {"varchar", "nvarchar", "char", "nchar"}
+                If niske.Contains(t1.Tip) AndAlso niske.Contains(t2.Tip) Then
+                    Dim n = If(t1.Tip.StartsWith("n") OrElse t2.Tip.StartsWith("n"), "nvarchar", "varchar")
+                    Return Motor.TipIz(n & "(" & If(t1.Duzina < 0 OrElse t2.Duzina < 0, "max", CStr(Math.Min(t1.Duzina + t2.Duzina, If(n = "nvarchar", 4000, 8000)))) & ")")
+                End If
                 For Each t In {"float", "money", "decimal", "bigint", "int", "smallint", "tinyint"}
                     If t1.Tip = t OrElse t2.Tip = t Then
                         If t = "decimal" Then Return Motor.TipIz("decimal(38," & Math.Max(Math.Max(t1.Skala, t2.Skala), If(b.BinaryExpressionType = BinaryExpressionType.Divide, 6, 0)) & ")")
@@ -391,7 +414,7 @@ Friend Class Prevodilac
                     Case "getdate", "dateadd" : Return Motor.TipIz("datetime")
                     Case "serverproperty" : Return Motor.TipIz("nvarchar(128)")
                     Case "isnull" : Return If(TipIzraza(f.Parameters(0)), TipIzraza(f.Parameters(1)))
-                    Case "max", "min", "sum", "avg" : Return If(f.Parameters.Count > 0, TipIzraza(f.Parameters(0)), Nothing)
+                    Case "max", "min", "sum", "avg", "substring", "upper", "lower", "ltrim", "rtrim", "replace" : Return If(f.Parameters.Count > 0, TipIzraza(f.Parameters(0)), Nothing)
                 End Select
         End Select
         Return Nothing
