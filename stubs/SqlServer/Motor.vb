@@ -24,6 +24,7 @@ Partial Public Class Motor
         Public BrojRedova As Integer
         Public NoCount As Boolean
         Public Vrsta As String
+        Public Linija As Integer = 1
     End Class
 
     ''' <summary>A variable or parameter: its declared type and its .NET value.</summary>
@@ -47,6 +48,7 @@ Partial Public Class Motor
         Inherits Exception
         Public Broj As Integer
         Public Ozbiljnost As Byte = 16
+        Public Linija As Integer
         Public Sub New(broj As Integer, poruka As String, Optional ozbiljnost As Byte = 16)
             MyBase.New(poruka)
             Me.Broj = broj
@@ -264,10 +266,10 @@ Partial Public Class Motor
             posao()
         Catch ex As Povratak
         Catch ex As GreskaSrv
-            k.Izlaz.Add(New IzlazGreska With {.Broj = ex.Broj, .Ozbiljnost = ex.Ozbiljnost, .Poruka = ex.Message, .Procedura = k.Procedura})
+            k.Izlaz.Add(New IzlazGreska With {.Broj = ex.Broj, .Ozbiljnost = ex.Ozbiljnost, .Poruka = ex.Message, .Procedura = k.Procedura, .Linija = If(ex.Linija > 0, ex.Linija, k.St.Linija)})
         Catch ex As SqliteException
             Dim g = Prevodilac.Greska(ex, k.Sesija.Baza, k.St.Vrsta)
-            k.Izlaz.Add(New IzlazGreska With {.Broj = g.Broj, .Ozbiljnost = g.Ozbiljnost, .Poruka = g.Message, .Procedura = k.Procedura})
+            k.Izlaz.Add(New IzlazGreska With {.Broj = g.Broj, .Ozbiljnost = g.Ozbiljnost, .Poruka = g.Message, .Procedura = k.Procedura, .Linija = k.St.Linija})
         Catch ex As Exception
             Console.Error.WriteLine(ex.ToString())
             k.Izlaz.Add(New IzlazGreska With {.Broj = 50000, .Poruka = ex.Message, .Procedura = k.Procedura})
@@ -282,7 +284,7 @@ Partial Public Class Motor
                                                        If greske.Count > 0 Then
                                                            Dim g = greske(0)
                                                            Dim poruka = g.Message
-                                                           Throw New GreskaSrv(If(poruka.StartsWith("Incorrect syntax near", StringComparison.Ordinal), 102, 156), poruka)
+                                                           Throw New GreskaSrv(102, poruka, 15) With {.Linija = g.Line}
                                                        End If
                                                        Return f
                                                    End Function), TSqlScript)
@@ -310,6 +312,7 @@ Partial Public Class Motor
 
     ''' <summary>One statement. The text is the batch's own (for storing procedure texts).</summary>
     Private Sub IzvrsiNaredbu(s As TSqlStatement, k As Kontekst, sql As String)
+        k.St.Linija = s.StartLine
         Select Case True
             Case TypeOf s Is SelectStatement
                 IzvrsiSelect(DirectCast(s, SelectStatement), k)
@@ -415,7 +418,6 @@ Partial Public Class Motor
     Friend Function Komanda(k As Kontekst, p As Prevodilac, tekst As String) As SqliteCommand
         Dim c = k.St.Konekcija.CreateCommand()
         c.CommandText = tekst
-        If Environment.GetEnvironmentVariable("MOTOR_SQL") IsNot Nothing Then Console.Error.WriteLine("SQL: " & tekst)
         c.Transaction = k.St.Transakcija
         For Each par In p.Parametri
             c.Parameters.AddWithValue(par.Key, par.Value)
