@@ -793,7 +793,8 @@ Partial Public Class Motor
             ElseIf zapamceni IsNot Nothing AndAlso zapamceni.TryGetValue(r.GetName(i), kol) Then
                 kol = New Kolona With {.Tip = kol.Tip, .Duzina = kol.Duzina, .Preciznost = kol.Preciznost, .Skala = kol.Skala}
             Else
-                kol = TipPoVrednostima(sirovi.Select(Function(x) x(i)))
+                Dim j = i
+                kol = TipPoVrednostima(sirovi.Select(Function(x) x(j)))
             End If
             kol.Ime = ime
             skup.Kolone.Add(kol)

@@ -291,6 +291,9 @@ Partial Public Class Motor
                 Dim prvi = cd.FileGroups.SelectMany(Function(g) g.FileDeclarations).FirstOrDefault()
                 If prvi IsNot Nothing Then citaj(prvi, logicno, fajl)
                 If cd.LogOn.Count > 0 Then citaj(cd.LogOn(0), logicnoLog, logFajl)
+                For Each f In {fajl, logFajl}.Where(Function(x) x IsNot Nothing AndAlso Not Directory.Exists(Path.GetDirectoryName(x)))
+                    Throw New GreskaSrv(5133, "Directory lookup for the file """ & f & """ failed with the operating system error 3(The system cannot find the path specified.).")
+                Next
                 If File.Exists(fajl) Then Throw New GreskaSrv(5170, "Cannot create file '" & fajl & "' because it already exists. Change the file path or the file name, and retry the operation.")
                 logFajl = If(logFajl, Path.Combine(Folder, ime & "_log.ldf"))
                 ' SQLite keeps no separate log; the file is there as SQL Server would leave it.
@@ -323,6 +326,9 @@ Partial Public Class Motor
                 Dim izvor = PostojecaBaza(ime)
                 Dim pocetak = DateTime.Now
                 Dim cilj = FajlUredjaja(b.Devices(0), k)
+                If Not Directory.Exists(Path.GetDirectoryName(cilj)) Then
+                    Throw New GreskaSrv(3201, "Cannot open backup device '" & cilj & "'. Operating system error 3(The system cannot find the path specified.).")
+                End If
                 If File.Exists(cilj) Then File.Delete(cilj)
                 Using iz = Otvori(izvor), u = Otvori(cilj)
                     iz.BackupDatabase(u)

@@ -522,6 +522,10 @@ Friend Class Prevodilac
                                      If u Is Nothing OrElse t Is Nothing Then Return DBNull.Value
                                      Return If(Uzorak(u).IsMatch(t), 1L, 0L)
                                  End Function)
+        k.CreateFunction("like", Function(u As String, t As String, e As String) As Object
+                                     If u Is Nothing OrElse t Is Nothing Then Return DBNull.Value
+                                     Return If(Uzorak(u, e).IsMatch(t), 1L, 0L)
+                                 End Function)
     End Sub
 
     Private Shared Function FormatStila(stil As Integer) As String
@@ -539,13 +543,17 @@ Friend Class Prevodilac
     End Function
 
     ''' <summary>A LIKE pattern (%, _, [set]) as a case-insensitive regular expression.</summary>
-    Private Shared Function Uzorak(tekst As String) As Regex
-        Return Uzorci.GetOrAdd(tekst, Function(u)
+    Private Shared Function Uzorak(tekst As String, Optional izuzetak As String = Nothing) As Regex
+        Return Uzorci.GetOrAdd(izuzetak & ChrW(0) & tekst, Function(kljuc)
+                                           Dim u = tekst
                                            Dim sb As New StringBuilder("^")
                                            Dim i = 0
                                            While i < u.Length
                                                Dim c = u(i)
-                                               If c = "%"c Then
+                                               If Not String.IsNullOrEmpty(izuzetak) AndAlso c = izuzetak(0) AndAlso i + 1 < u.Length Then
+                                                   i += 1
+                                                   sb.Append(Regex.Escape(u(i).ToString()))
+                                               ElseIf c = "%"c Then
                                                    sb.Append(".*")
                                                ElseIf c = "_"c Then
                                                    sb.Append("."c)
