@@ -153,9 +153,12 @@ Partial Public Class Motor
         If fajl Is Nothing OrElse Not File.Exists(fajl) Then
             Throw New GreskaSrv(911, "Database '" & baza & "' does not exist. Make sure that the name is entered correctly.")
         End If
-        If st.Transakcija IsNot Nothing Then st.Transakcija.Rollback() : st.Transakcija = Nothing : st.BrojTransakcija = 0
-        If st.Konekcija IsNot Nothing Then st.Konekcija.Dispose()
-        st.Konekcija = Otvori(fajl)
+        If st.Konekcija Is Nothing OrElse Not String.Equals(st.Konekcija.DataSource, fajl, StringComparison.Ordinal) Then
+            ' A SQLite transaction cannot follow the session into another file.
+            If st.Transakcija IsNot Nothing Then st.Transakcija.Rollback() : st.Transakcija = Nothing : st.BrojTransakcija = 0
+            If st.Konekcija IsNot Nothing Then st.Konekcija.Dispose()
+            st.Konekcija = Otvori(fajl)
+        End If
         Dim stara = s.Baza
         s.Baza = If(String.Equals(baza, "master", StringComparison.OrdinalIgnoreCase), "master", baza)
         izlaz.Add(New IzlazBaza With {.Stara = stara, .Nova = s.Baza})
