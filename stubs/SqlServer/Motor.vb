@@ -24,6 +24,7 @@ Partial Public Class Motor
         Public BrojRedova As Integer
         Public NoCount As Boolean
         Public Vrsta As String
+        Public Linija As Integer = 1
     End Class
 
     ''' <summary>A variable or parameter: its declared type and its .NET value.</summary>
@@ -47,6 +48,7 @@ Partial Public Class Motor
         Inherits Exception
         Public Broj As Integer
         Public Ozbiljnost As Byte = 16
+        Public Linija As Integer
         Public Sub New(broj As Integer, poruka As String, Optional ozbiljnost As Byte = 16)
             MyBase.New(poruka)
             Me.Broj = broj
@@ -86,7 +88,8 @@ Partial Public Class Motor
                "CREATE TABLE IF NOT EXISTS __objekti (ime TEXT PRIMARY KEY COLLATE NOCASE, vrsta TEXT, tekst TEXT);" &
                "CREATE TABLE IF NOT EXISTS __dbts (v INTEGER);" &
                "INSERT INTO __dbts SELECT 2000 WHERE NOT EXISTS (SELECT 1 FROM __dbts);" &
-               "CREATE TABLE IF NOT EXISTS __fajlovi (fileid INTEGER PRIMARY KEY, LogicalName TEXT, PhysicalName TEXT, Type TEXT)")
+               "CREATE TABLE IF NOT EXISTS __fajlovi (fileid INTEGER PRIMARY KEY, LogicalName TEXT, PhysicalName TEXT, Type TEXT);" &
+               "CREATE TABLE IF NOT EXISTS __kolone (objekat TEXT COLLATE NOCASE, kolona TEXT COLLATE NOCASE, tip TEXT)")
         Using c = k.CreateCommand()
             c.CommandText = "INSERT INTO __fajlovi SELECT 1, $i, $f, 'D' WHERE NOT EXISTS (SELECT 1 FROM __fajlovi);" &
                             "INSERT INTO __fajlovi SELECT 2, $i || '_log', $l, 'L' WHERE NOT EXISTS (SELECT 1 FROM __fajlovi WHERE fileid = 2)"
@@ -150,9 +153,12 @@ Partial Public Class Motor
         If fajl Is Nothing OrElse Not File.Exists(fajl) Then
             Throw New GreskaSrv(911, "Database '" & baza & "' does not exist. Make sure that the name is entered correctly.")
         End If
-        If st.Transakcija IsNot Nothing Then st.Transakcija.Rollback() : st.Transakcija = Nothing : st.BrojTransakcija = 0
-        If st.Konekcija IsNot Nothing Then st.Konekcija.Dispose()
-        st.Konekcija = Otvori(fajl)
+        If st.Konekcija Is Nothing OrElse Not String.Equals(st.Konekcija.DataSource, fajl, StringComparison.Ordinal) Then
+            ' A SQLite transaction cannot follow the session into another file.
+            If st.Transakcija IsNot Nothing Then st.Transakcija.Rollback() : st.Transakcija = Nothing : st.BrojTransakcija = 0
+            If st.Konekcija IsNot Nothing Then st.Konekcija.Dispose()
+            st.Konekcija = Otvori(fajl)
+        End If
         Dim stara = s.Baza
         s.Baza = If(String.Equals(baza, "master", StringComparison.OrdinalIgnoreCase), "master", baza)
         izlaz.Add(New IzlazBaza With {.Stara = stara, .Nova = s.Baza})
@@ -261,11 +267,15 @@ Partial Public Class Motor
     Private Sub Zastiti(k As Kontekst, posao As Action)
         Try
             posao()
+        Catch ex As Povratak
         Catch ex As GreskaSrv
-            k.Izlaz.Add(New IzlazGreska With {.Broj = ex.Broj, .Ozbiljnost = ex.Ozbiljnost, .Poruka = ex.Message, .Procedura = k.Procedura})
+            k.Izlaz.Add(New IzlazGreska With {.Broj = ex.Broj, .Ozbiljnost = ex.Ozbiljnost, .Poruka = ex.Message, .Procedura = k.Procedura, .Linija = If(ex.Linija > 0, ex.Linija, k.St.Linija)})
         Catch ex As SqliteException
             Dim g = Prevodilac.Greska(ex, k.Sesija.Baza, k.St.Vrsta)
-            k.Izlaz.Add(New IzlazGreska With {.Broj = g.Broj, .Poruka = g.Message, .Procedura = k.Procedura})
+            k.Izlaz.Add(New IzlazGreska With {.Broj = g.Broj, .Ozbiljnost = g.Ozbiljnost, .Poruka = g.Message, .Procedura = k.Procedura, .Linija = k.St.Linija})
+        Catch ex As Exception
+            Console.Error.WriteLine(ex.ToString())
+            k.Izlaz.Add(New IzlazGreska With {.Broj = 50000, .Poruka = ex.Message, .Procedura = k.Procedura})
         End Try
     End Sub
 
@@ -273,11 +283,11 @@ Partial Public Class Motor
     Friend Function Parsiraj(sql As String) As TSqlScript
         Return DirectCast(_tekstovi.GetOrAdd(sql, Function(t)
                                                        Dim greske As IList(Of ParseError) = Nothing
-                                                       Dim f = New TSql160Parser(False).Parse(New StringReader(t), greske)
+                                                       Dim f = New TSql160Parser(True).Parse(New StringReader(t), greske)
                                                        If greske.Count > 0 Then
                                                            Dim g = greske(0)
                                                            Dim poruka = g.Message
-                                                           Throw New GreskaSrv(If(poruka.StartsWith("Incorrect syntax near", StringComparison.Ordinal), 102, 156), poruka)
+                                                           Throw New GreskaSrv(102, poruka, 15) With {.Linija = g.Line}
                                                        End If
                                                        Return f
                                                    End Function), TSqlScript)
@@ -305,6 +315,7 @@ Partial Public Class Motor
 
     ''' <summary>One statement. The text is the batch's own (for storing procedure texts).</summary>
     Private Sub IzvrsiNaredbu(s As TSqlStatement, k As Kontekst, sql As String)
+        k.St.Linija = s.StartLine
         Select Case True
             Case TypeOf s Is SelectStatement
                 IzvrsiSelect(DirectCast(s, SelectStatement), k)
@@ -400,7 +411,7 @@ Partial Public Class Motor
                 End While
                 Broj(k, n)
             Else
-                Dim skup = Citaj(r, p.Nagovestaji(s))
+                Dim skup = Citaj(r, p.Nagovestaji(s), Zapamceni(k, s))
                 k.Izlaz.Add(skup)
                 Broj(k, skup.Redovi.Count)
             End If
@@ -410,7 +421,6 @@ Partial Public Class Motor
     Friend Function Komanda(k As Kontekst, p As Prevodilac, tekst As String) As SqliteCommand
         Dim c = k.St.Konekcija.CreateCommand()
         c.CommandText = tekst
-        If Environment.GetEnvironmentVariable("MOTOR_SQL") IsNot Nothing Then Console.Error.WriteLine("SQL: " & tekst)
         c.Transaction = k.St.Transakcija
         For Each par In p.Parametri
             c.Parameters.AddWithValue(par.Key, par.Value)
@@ -527,6 +537,7 @@ Partial Public Class Motor
                 v.Vrednost = UTip(Vrednost(p.Value, pk), v.Tip)
                 If a IsNot Nothing Then veze(p) = a
             Else
+                k.Procedura = ime
                 Throw New GreskaSrv(201, "Procedure or function '" & ime & "' expects parameter '" & p.VariableName.Value & "', which was not supplied.")
             End If
         Next
@@ -630,6 +641,7 @@ Partial Public Class Motor
     ''' <summary>A type from its T-SQL text ("nvarchar(50)", "decimal(18, 2)", "rowversion").</summary>
     Friend Shared Function TipIz(tekst As String) As Kolona
         Dim t = tekst.ToLowerInvariant().Replace("[", "").Replace("]", "").Replace("""", "").Trim()
+        If t.EndsWith("_real", StringComparison.Ordinal) Then t = t.Substring(0, t.Length - 5)
         If t.Contains("_"c) AndAlso Not t.Contains("("c) Then
             Dim d = t.Split("_"c)
             t = d(0) & "(" & String.Join(",", d.Skip(1)) & ")"
@@ -654,6 +666,13 @@ Partial Public Class Motor
             Case Else : kol.Tip = "nvarchar" : kol.Duzina = 4000
         End Select
         Return kol
+    End Function
+
+    ''' <summary>A type back as T-SQL text, for TipIz.</summary>
+    Friend Shared Function TekstTipa(t As Kolona) As String
+        If t.Tip = "decimal" Then Return "decimal(" & t.Preciznost & "," & t.Skala & ")"
+        If {"varchar", "nvarchar", "char", "nchar", "varbinary", "binary"}.Contains(t.Tip) Then Return t.Tip & "(" & If(t.Duzina < 0, "max", CStr(t.Duzina)) & ")"
+        Return t.Tip
     End Function
 
     Private Shared ReadOnly FormatiDatuma As String() = {"yyyy-MM-dd HH:mm:ss.fff", "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd", "yyyyMMdd", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm:ss.fff", "yyyy-MM-dd HH:mm", "yyyy-MM-dd HH:mm:ss.FFFFFFF"}
@@ -735,17 +754,27 @@ Partial Public Class Motor
         If TypeOf v Is Boolean Then Return If(CBool(v), 1L, 0L)
         If TypeOf v Is Decimal Then
             Dim d = DirectCast(v, Decimal)
-            If d = Decimal.Truncate(d) AndAlso Math.Abs(d) < Long.MaxValue Then Return CLng(d)
+            If (t Is Nothing OrElse (t.Tip <> "decimal" AndAlso t.Tip <> "money")) AndAlso d = Decimal.Truncate(d) AndAlso Math.Abs(d) < Long.MaxValue Then Return CLng(d)
             Return CDbl(d)
         End If
-        If TypeOf v Is Byte() AndAlso t IsNot Nothing AndAlso (t.Tip = "timestamp" OrElse (t.Tip = "binary" AndAlso t.Duzina = 8)) Then Return CLng(Broj(v))
+        If TypeOf v Is Byte() AndAlso t IsNot Nothing AndAlso (t.Tip = "timestamp" OrElse ((t.Tip = "binary" OrElse t.Tip = "varbinary") AndAlso t.Duzina = 8)) Then Return CLng(Broj(v))
         If TypeOf v Is Integer OrElse TypeOf v Is Short OrElse TypeOf v Is Byte Then Return Convert.ToInt64(v, CultureInfo.InvariantCulture)
         If TypeOf v Is Single Then Return CDbl(DirectCast(v, Single))
         Return v
     End Function
 
     ''' <summary>Reads a result set; column types from the declared types, the hints, else the values.</summary>
-    Private Shared Function Citaj(r As SqliteDataReader, nagovestaji As List(Of Tuple(Of String, Kolona))) As IzlazSkup
+    ''' <summary>Types SQLite cannot tell (identity columns, expression columns of views), kept when the
+    ''' table or view was made; for a SELECT from that one table or view.</summary>
+    Private Function Zapamceni(k As Kontekst, s As SelectStatement) As Dictionary(Of String, Kolona)
+        Dim qs = TryCast(s.QueryExpression, QuerySpecification)
+        Dim t = If(qs?.FromClause?.TableReferences.Count = 1, TryCast(qs.FromClause.TableReferences(0), NamedTableReference), Nothing)
+        If t Is Nothing Then Return Nothing
+        Return Upit2(k, "SELECT kolona, tip FROM __kolone WHERE objekat = $1", t.SchemaObject.BaseIdentifier.Value).
+            ToDictionary(Function(red) CStr(red(0)), Function(red) TipIz(CStr(red(1))), StringComparer.OrdinalIgnoreCase)
+    End Function
+
+    Private Shared Function Citaj(r As SqliteDataReader, nagovestaji As List(Of Tuple(Of String, Kolona)), zapamceni As Dictionary(Of String, Kolona)) As IzlazSkup
         Dim skup As New IzlazSkup
         Dim sirovi As New List(Of Object())
         Dim deklarisani = Enumerable.Range(0, r.FieldCount).Select(Function(i) Deklarisan(r, i)).ToArray()
@@ -764,8 +793,11 @@ Partial Public Class Motor
                 kol = TipIz(dekl)
             ElseIf nag IsNot Nothing AndAlso nag.Item2 IsNot Nothing Then
                 kol = nag.Item2
+            ElseIf zapamceni IsNot Nothing AndAlso zapamceni.TryGetValue(r.GetName(i), kol) Then
+                kol = New Kolona With {.Tip = kol.Tip, .Duzina = kol.Duzina, .Preciznost = kol.Preciznost, .Skala = kol.Skala}
             Else
-                kol = TipPoVrednostima(sirovi.Select(Function(x) x(i)))
+                Dim j = i
+                kol = TipPoVrednostima(sirovi.Select(Function(x) x(j)))
             End If
             kol.Ime = ime
             skup.Kolone.Add(kol)
@@ -777,10 +809,10 @@ Partial Public Class Motor
     End Function
 
     ''' <summary>The declared type of a result column (through views too), or Nothing for expressions.
-    ''' Declared types are kept lower case ("nvarchar_50"); SQLite's own storage names are upper case.</summary>
+    ''' Without one, SQLite names the storage class of the value instead.</summary>
     Friend Shared Function Deklarisan(r As SqliteDataReader, i As Integer) As String
         Dim t = r.GetDataTypeName(i)
-        Return If(String.IsNullOrEmpty(t) OrElse t = t.ToUpperInvariant(), Nothing, t)
+        Return If(String.IsNullOrEmpty(t) OrElse {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(t), Nothing, t.ToLowerInvariant())
     End Function
 
     Private Shared ReadOnly ObrazacDatuma As New Text.RegularExpressions.Regex("^\d{4}-\d{2}-\d{2}( \d{2}:\d{2}(:\d{2}(\.\d{1,7})?)?)?$")
