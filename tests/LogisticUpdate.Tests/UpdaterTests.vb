@@ -7,7 +7,8 @@ Imports Logistic.Update.SharedModule
 ''' <summary>
 ''' Each test lays out IZMENE and POMOCNI beside the test host (Application.StartupPath, where
 ''' clsUpdater looks for them) and a program folder of its own, runs one update through
-''' PokreniUpdate and reads what its events reported.
+''' PokreniUpdate and reads what its events reported. Every test run on this machine shares that
+''' folder, so a lock file lets one test at a time use it.
 ''' </summary>
 Public Class UpdaterTests
     Implements IClassFixture(Of StandIn), IDisposable
@@ -21,19 +22,43 @@ Public Class UpdaterTests
     ''' <summary>Event name, Poruka and Broj of each event, in the order they came.</summary>
     Private ReadOnly _dogadjaji As New List(Of Tuple(Of String, String, Integer))
 
+    Private ReadOnly _brava As FileStream = Zakljucaj(Path.Combine(Path.GetTempPath(), "LogisticUpdate.Tests.lock"))
+
     Public Sub New(ByVal baza As StandIn)
         _baza = baza
         _Shared.ConnString = baza.ConnString
-        Directory.CreateDirectory(_izmene)
-        Directory.CreateDirectory(_pomocni)
-        Directory.CreateDirectory(_program)
+        Try
+            If Directory.Exists(_izmene) Then Directory.Delete(_izmene, True)
+            If Directory.Exists(_pomocni) Then Directory.Delete(_pomocni, True)
+            Directory.CreateDirectory(_izmene)
+            Directory.CreateDirectory(_pomocni)
+            Directory.CreateDirectory(_program)
+        Catch
+            _brava.Dispose()
+            Throw
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_izmene, True)
-        Directory.Delete(_pomocni, True)
-        Directory.Delete(_koren, True)
+        Try
+            Directory.Delete(_izmene, True)
+            Directory.Delete(_pomocni, True)
+            Directory.Delete(_koren, True)
+        Finally
+            _brava.Dispose()
+        End Try
     End Sub
+
+    ''' <summary>Creates the lock file, waiting while another run holds it; one older than two minutes was left behind.</summary>
+    Private Shared Function Zakljucaj(ByVal fajl As String) As FileStream
+        Do
+            Try
+                Return New FileStream(fajl, FileMode.CreateNew, FileAccess.Write, FileShare.None, 1, FileOptions.DeleteOnClose)
+            Catch ex As IOException
+                If File.GetLastWriteTimeUtc(fajl) < DateTime.UtcNow.AddMinutes(-2) Then File.Delete(fajl) Else Thread.Sleep(100)
+            End Try
+        Loop
+    End Function
 
     ''' <summary>
     ''' Hands every posted callback on at once, on the worker's thread, so the events arrive in the
@@ -138,8 +163,8 @@ Public Class UpdaterTests
     End Sub
 
     ''' <summary>
-    ''' Writes one row into every table of the 15 DataSets with the DataSet's own WriteXml, so
-    ''' each file carries its DataSet's XML namespace. The tariff's nullable columns stay empty.
+    ''' Writes one row into each of the 16 tables the reload fills, with its DataSet's own WriteXml,
+    ''' so each file carries the DataSet's XML namespace. The tariff's nullable columns stay empty.
     ''' </summary>
     <Fact>
     Public Sub SifarniciSePuneIzXmlFajlova()
@@ -150,18 +175,18 @@ Public Class UpdaterTests
             {"PosebneOznake", New DSCTPosebneOznake}, {"NaknadaRezerve", New DSNaknadaRezerve},
             {"NaknadaEE", New DSNaknadaEE}, {"NaknadaEkoTaksa", New DSNaknadaEkoTaksa},
             {"Otrovi", New DSOtrovi}, {"ZemljeEU", New DSZemljeEU}, {"ZemljeEAEU", New DSZemljeEAEU}}
-        Dim tabele As New List(Of String)
+        Dim tabele() As String = {"CarinskaTarifa", "Akciza", "Sifarnik", "PPDazbine", "SezonskeStope",
+            "Povlastice", "Kvota", "KoletarnaTaksa", "TipPosebneOznake", "CTPosebneOznake", "NaknadaRezerve",
+            "NaknadaEE", "NaknadaEkoTaksa", "Otrovi", "ZemljeEU", "ZemljeEAEU"}
         For Each f As KeyValuePair(Of String, DataSet) In fajlovi
             For Each t As DataTable In f.Value.Tables
-                ' Tables the data part reads beside the updater's (DSTarifa, DSSifarnik, DSZemljeEU) stay empty.
-                If {"Odeljak", "Glava", "vCarinskaTarifa", "SifarnikTip", "vZemljeEU"}.Contains(t.TableName) Then Continue For
+                If Not tabele.Contains(t.TableName) Then Continue For
                 Dim red As DataRow = t.NewRow()
                 For Each k As DataColumn In t.Columns
                     If k.AllowDBNull AndAlso t.TableName = "CarinskaTarifa" Then Continue For
                     red(k) = If(k.DataType Is GetType(String), CObj("7"), If(k.DataType Is GetType(Date), CObj(#1/15/2024#), Convert.ChangeType(7, k.DataType)))
                 Next
                 t.Rows.Add(red)
-                tabele.Add(t.TableName)
             Next
             f.Value.WriteXml(Path.Combine(_izmene, f.Key & ".xml"))
         Next
@@ -169,10 +194,7 @@ Public Class UpdaterTests
         Dim kraj As String = Pokreni("", False, False, True, False)
 
         Assert.Contains("uspešno završeno!", kraj)
-        Assert.Equal(16, tabele.Count)
-        For Each t As String In tabele
-            Assert.Equal(1, CInt(Upit("SELECT COUNT(*) FROM " & t)))
-        Next
+        Assert.Equal(tabele.Select(Function(t) t & " 1"), tabele.Select(Function(t) t & " " & CInt(Upit("SELECT COUNT(*) FROM " & t))))
         Assert.True(IsDBNull(Upit("SELECT AL FROM CarinskaTarifa")))
         Assert.Equal(15, Poruke("StavkaObradjena").Where(Function(p) p = "OK!" & vbCrLf).Count())
     End Sub
