@@ -57,6 +57,7 @@ Partial Public Class Motor
             Dim korak = If(cd.IdentityOptions.IdentityIncrement Is Nothing, 1D, Broj(Vrednost(cd.IdentityOptions.IdentityIncrement, k)))
             Dim jedini = cd.Constraints.OfType(Of UniqueConstraintDefinition)().Any(Function(u) u.IsPrimaryKey) OrElse
                 (pk IsNot Nothing AndAlso pk.Columns.Count = 1 AndAlso String.Equals(pk.Columns(0).Column.MultiPartIdentifier.Identifiers.Last().Value, ime, StringComparison.OrdinalIgnoreCase))
+            okidaci.Add("INSERT INTO __kolone VALUES ('" & tabela.Replace("'", "''") & "', '" & ime.Replace("'", "''") & "', '" & tip & "')")
             If jedini AndAlso korak = 1 Then
                 If pocetak <> 1 Then okidaci.Add("INSERT INTO sqlite_sequence (name, seq) VALUES ('" & tabela.Replace("'", "''") & "', " & (pocetak - 1).ToString(CultureInfo.InvariantCulture) & ")")
                 Return Prevodilac.Q(ime) & " integer PRIMARY KEY AUTOINCREMENT"
@@ -142,6 +143,13 @@ Partial Public Class Motor
                 Sacuvaj(k, ime, "V", TekstNaredbe(s), nov)
                 Sql(k, "CREATE VIEW " & Prevodilac.Q(ime) & If(v.Columns.Count = 0, "", " (" & String.Join(", ", v.Columns.Select(Function(c) Prevodilac.Q(c.Value))) & ")") &
                     " AS " & p.Prevedi(v.SelectStatement))
+                Sql(k, "DELETE FROM __kolone WHERE objekat = $1", ime)
+                Dim nag = p.Nagovestaji(v.SelectStatement, True)
+                If nag IsNot Nothing AndAlso v.Columns.Count = 0 Then
+                    For Each n In nag.Where(Function(x) x.Item1 <> "" AndAlso x.Item2 IsNot Nothing)
+                        Sql(k, "INSERT INTO __kolone VALUES ($1, $2, $3)", ime, n.Item1, TekstTipa(n.Item2))
+                    Next
+                End If
             Case TypeOf s Is ProcedureStatementBody
                 Dim pr = DirectCast(s, ProcedureStatementBody)
                 Sacuvaj(k, pr.ProcedureReference.Name.BaseIdentifier.Value, "P", TekstNaredbe(s), TypeOf s Is CreateProcedureStatement)
@@ -167,6 +175,7 @@ Partial Public Class Motor
                     End If
                     If vrsta = "table" OrElse vrsta = "view" Then Sql(k, "DROP " & vrsta.ToUpperInvariant() & " " & Prevodilac.Q(ime))
                     If vrsta <> "table" Then Sql(k, "DELETE FROM __objekti WHERE ime = $1", ime)
+                    Sql(k, "DELETE FROM __kolone WHERE objekat = $1", ime)
                 Next
         End Select
         For Each o In okidaci
@@ -282,6 +291,9 @@ Partial Public Class Motor
                 Dim prvi = cd.FileGroups.SelectMany(Function(g) g.FileDeclarations).FirstOrDefault()
                 If prvi IsNot Nothing Then citaj(prvi, logicno, fajl)
                 If cd.LogOn.Count > 0 Then citaj(cd.LogOn(0), logicnoLog, logFajl)
+                For Each f In {fajl, logFajl}.Where(Function(x) x IsNot Nothing AndAlso Not Directory.Exists(Path.GetDirectoryName(x)))
+                    Throw New GreskaSrv(5133, "Directory lookup for the file """ & f & """ failed with the operating system error 3(The system cannot find the path specified.).")
+                Next
                 If File.Exists(fajl) Then Throw New GreskaSrv(5170, "Cannot create file '" & fajl & "' because it already exists. Change the file path or the file name, and retry the operation.")
                 logFajl = If(logFajl, Path.Combine(Folder, ime & "_log.ldf"))
                 ' SQLite keeps no separate log; the file is there as SQL Server would leave it.
@@ -314,6 +326,9 @@ Partial Public Class Motor
                 Dim izvor = PostojecaBaza(ime)
                 Dim pocetak = DateTime.Now
                 Dim cilj = FajlUredjaja(b.Devices(0), k)
+                If Not Directory.Exists(Path.GetDirectoryName(cilj)) Then
+                    Throw New GreskaSrv(3201, "Cannot open backup device '" & cilj & "'. Operating system error 3(The system cannot find the path specified.).")
+                End If
                 If File.Exists(cilj) Then File.Delete(cilj)
                 Using iz = Otvori(izvor), u = Otvori(cilj)
                     iz.BackupDatabase(u)
