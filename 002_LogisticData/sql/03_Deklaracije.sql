@@ -86,7 +86,7 @@ CREATE TABLE SazetaDeklaracija (
     RUB5P1 nvarchar(255), RUB5P2 nvarchar(255), RUB6P1 nvarchar(255), RUB6P2 nvarchar(255), RUB6P3 nvarchar(255),
     RUB6P4 nvarchar(255), RUB6P5 nvarchar(255), RUB12P1 nvarchar(255), RUB12P2 nvarchar(255),
     RUB12P3 nvarchar(255), RUBAP1 nvarchar(255), RUBAP2 nvarchar(255), RUBCP1 nvarchar(255), Datum datetime,
-    Izmena timestamp
+    Izmena timestamp, ERPStatus int
 )
 |
 CREATE TABLE SazetaDeklaracijaNaimenovanje (

@@ -261,6 +261,7 @@ Partial Public Class clsERPData
             mySQLCmd.Parameters.Clear()
             ' The order number is limited to 14 characters for the procedure call.
             mySQLCmd.Parameters.Add("@BrojNaloga", SqlDbType.VarChar, 14).Value = objDSNalog.NalogSS(0).BrojNaloga
+            mySQLCmd.Parameters("@BrojNaloga").Direction = ParameterDirection.InputOutput
             mySQLCmd.Parameters.Add("@Pozicija", SqlDbType.NVarChar).Value = objDSNalog.NalogSS(0).Pozicija
             mySQLCmd.Parameters.Add("@Postupak", SqlDbType.Int).Value = objDSNalog.NalogSS(0).Postupak
             mySQLCmd.Parameters.Add("@TipNaloga", SqlDbType.Int).Value = objDSNalog.NalogSS(0).TipNaloga

@@ -3,4 +3,6 @@
 ''' </summary>
 Public Enum TipDokumenta As Byte
     Deklaracija = 1
+    Export = 2
+    SAZETADEKLARACIJA = 3
 End Enum
