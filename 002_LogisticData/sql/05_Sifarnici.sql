@@ -281,14 +281,7 @@ DELETE FROM Garancija WHERE GarancijaID = @GarancijaID
 -- Ugovore i njihove stavke upisuje ERP deo (clsERPData.SnimiUgovor).
 CREATE TABLE Ugovor (
     UgovorID bigint NOT NULL PRIMARY KEY,
-    BrojUgovora varchar(50) NOT NULL,
-    DelvBr nvarchar(50) NULL, PIB varchar(20) NULL, KomintentNaziv nvarchar(255) NULL,
-    KomintentAdresa nvarchar(255) NULL, KomintentMesto nvarchar(100) NULL, TipUgovoraID int NULL,
-    TipNaziv nvarchar(255) NULL, DatumPotpisivanja datetime NULL, RokUsluga int NULL, RokCarina int NULL,
-    StatusID int NULL, RokFinansiranja int NULL, IznosFinansiranja decimal(18, 4) NULL,
-    NacinPlacanjaID varchar(20) NULL, NacinPlacanjaNaziv nvarchar(255) NULL, DepSredstva bit NULL,
-    RBAneks int NULL, DatumVazenja datetime NULL, AneksUgovoraID bigint NULL, OrgJedID varchar(20) NULL,
-    OrgJedNaziv nvarchar(100) NULL, Granicni varchar(10) NULL
+    BrojUgovora varchar(50) NOT NULL
 )
 |
 CREATE TABLE UgovorCene (

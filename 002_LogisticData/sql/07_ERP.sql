@@ -72,25 +72,11 @@ CREATE PROCEDURE usp_SnimiUgovor
     @DatumVazenja datetime = NULL, @AneksUgovoraID bigint = NULL, @OrgJedID varchar(20) = NULL,
     @OrgJedNaziv nvarchar(100) = NULL, @Granicni varchar(10) = NULL
 AS
+-- Tabela Ugovor cuva samo ono sto se iz nje cita (UgovorID, BrojUgovora).
 IF EXISTS (SELECT UgovorID FROM Ugovor WHERE UgovorID = @UgovorID)
-    UPDATE Ugovor SET BrojUgovora = @BrojUgovora, DelvBr = @DelvBr, PIB = @PIB, KomintentNaziv = @KomintentNaziv,
-        KomintentAdresa = @KomintentAdresa, KomintentMesto = @KomintentMesto, TipUgovoraID = @TipUgovoraID,
-        TipNaziv = @TipNaziv, DatumPotpisivanja = @DatumPotpisivanja, RokUsluga = @RokUsluga,
-        RokCarina = @RokCarina, StatusID = @StatusID, RokFinansiranja = @RokFinansiranja,
-        IznosFinansiranja = @IznosFinansiranja, NacinPlacanjaID = @NacinPlacanjaID,
-        NacinPlacanjaNaziv = @NacinPlacanjaNaziv, DepSredstva = @DepSredstva, RBAneks = @RBAneks,
-        DatumVazenja = @DatumVazenja, AneksUgovoraID = @AneksUgovoraID, OrgJedID = @OrgJedID,
-        OrgJedNaziv = @OrgJedNaziv, Granicni = @Granicni
-    WHERE UgovorID = @UgovorID
+    UPDATE Ugovor SET BrojUgovora = @BrojUgovora WHERE UgovorID = @UgovorID
 ELSE
-    INSERT INTO Ugovor (UgovorID, BrojUgovora, DelvBr, PIB, KomintentNaziv, KomintentAdresa, KomintentMesto,
-        TipUgovoraID, TipNaziv, DatumPotpisivanja, RokUsluga, RokCarina, StatusID, RokFinansiranja,
-        IznosFinansiranja, NacinPlacanjaID, NacinPlacanjaNaziv, DepSredstva, RBAneks, DatumVazenja,
-        AneksUgovoraID, OrgJedID, OrgJedNaziv, Granicni)
-    VALUES (@UgovorID, @BrojUgovora, @DelvBr, @PIB, @KomintentNaziv, @KomintentAdresa, @KomintentMesto,
-        @TipUgovoraID, @TipNaziv, @DatumPotpisivanja, @RokUsluga, @RokCarina, @StatusID, @RokFinansiranja,
-        @IznosFinansiranja, @NacinPlacanjaID, @NacinPlacanjaNaziv, @DepSredstva, @RBAneks, @DatumVazenja,
-        @AneksUgovoraID, @OrgJedID, @OrgJedNaziv, @Granicni)
+    INSERT INTO Ugovor (UgovorID, BrojUgovora) VALUES (@UgovorID, @BrojUgovora)
 |
 CREATE PROCEDURE usp_InsertUgovorCene
     @UgovorID bigint, @SifraUsluge varchar(20), @NazivUsluge nvarchar(255), @Iznos decimal(18, 4)
@@ -124,3 +110,17 @@ CREATE PROCEDURE usp_PotvrdiNalogSS
     @BrojNaloga varchar(14)
 AS
 UPDATE NalogSS SET StatusNaloga = 1 WHERE BrojNaloga = @BrojNaloga
+|
+-- Primaoci dokumenata (ERPPrimalac) sa nazivom organizacione jedinice.
+CREATE VIEW vERPPrimalac AS
+SELECT p.BrojDokumenta, p.VrstaDokumentaID, p.OrgJedID, o.Naziv
+FROM ERPPrimalac p LEFT JOIN OrgJed o ON o.OrgJedID = p.OrgJedID
+|
+-- Jedan primalac po dokumentu: postojeci se premesta na @OrgJedID.
+CREATE PROCEDURE usp_SnimiPrimaoca
+    @OrgJedID varchar(100), @BrojDokumenta varchar(14), @VrstaDokumentaID int
+AS
+IF EXISTS (SELECT BrojDokumenta FROM ERPPrimalac WHERE BrojDokumenta = @BrojDokumenta AND VrstaDokumentaID = @VrstaDokumentaID)
+    UPDATE ERPPrimalac SET OrgJedID = @OrgJedID WHERE BrojDokumenta = @BrojDokumenta AND VrstaDokumentaID = @VrstaDokumentaID
+ELSE
+    INSERT INTO ERPPrimalac (BrojDokumenta, OrgJedID, VrstaDokumentaID) VALUES (@BrojDokumenta, @OrgJedID, @VrstaDokumentaID)

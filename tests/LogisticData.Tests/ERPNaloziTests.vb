@@ -54,7 +54,7 @@ Public Class ERPNaloziTests
     Public Sub ListeNalogaSS_ObelezeniPoStranama_PotvrdaSlanjaIhSkida()
         Dim broj = NoviNalogSS("OJ-L").NalogSS(0).BrojNaloga
         Assert.Equal(0, ERP.DajListuNalogaSSKomERP("OJ-L").vNalogSS.Count)
-        Sql("UPDATE NalogSS SET ERPStatus = 1 WHERE BrojNaloga = '" & broj & "'")
+        ERP.ObeleziNalogSSZaERP(broj)
         Assert.Equal(broj, ERP.DajListuNalogaSSKomERP("OJ-L").vNalogSS(0).Broj)
         Assert.Equal(0, ERP.DajListuNalogaSSCarERP("OJ-L").vNalogSS.Count)
         Sql("UPDATE NalogSS SET TipNaloga = 2 WHERE BrojNaloga = '" & broj & "'")
@@ -149,7 +149,6 @@ Public Class ERPNaloziTests
         ERP.SnimiUgovor(ds)
         Dim broj = Function(t As String) CInt(Sql("SELECT COUNT(*) FROM " & t & " WHERE UgovorID = 77"))
         Assert.Equal("U-77", CStr(Sql("SELECT BrojUgovora FROM Ugovor WHERE UgovorID = 77")))
-        Assert.True(Sql("SELECT DatumVazenja FROM Ugovor WHERE UgovorID = 77") Is DBNull.Value)
         For Each t In {"UgovorCene", "Ugovor_OrgJed", "Ugovor_VrstaUsluge", "UgovorenaKamata"}
             Assert.Equal(1, broj(t))
         Next
