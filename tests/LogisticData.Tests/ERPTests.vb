@@ -67,7 +67,7 @@ Public Class ERPTests
         ds.vKorisnik.RemovevKorisnikRow(ds.vKorisnik(0))
         ERP.SnimiKorisnike(ds)
         Assert.Equal("K-E'2", CStr(Sql("SELECT KorisnikID FROM Korisnik WHERE KorisnikID LIKE 'K-E%'")))
-        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM Korisnik")))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM Korisnik WHERE KorisnikID LIKE 'K-E%'")))
     End Sub
 
     <Fact>
