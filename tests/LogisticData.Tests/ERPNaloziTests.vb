@@ -42,9 +42,6 @@ Public Class ERPNaloziTests
 
     <Fact>
     Public Sub DajNalogSSMaxBroj_NajveciBrojKomercijalnogNaloga()
-        ' The count reads the digits after a five-character prefix; the short numbers
-        ' usp_SnimiNalogSS generates have none, so the orders other tests saved are left out.
-        Sql("DELETE NalogSS WHERE TipNaloga = 1 AND LEN(BrojNaloga) <= 5")
         NoviNalogSS("OJ-M", "SS-249000017")
         NoviNalogSS("OJ-M", "SS-249000003")
         Assert.Equal(9000017, ERP.DajNalogSSMaxBroj())
