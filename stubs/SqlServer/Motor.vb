@@ -349,11 +349,6 @@ Partial Public Class Motor
                 ElseIf i.ElseStatement IsNot Nothing Then
                     IzvrsiNaredbu(i.ElseStatement, k, sql)
                 End If
-            Case TypeOf s Is WhileStatement
-                Dim w = DirectCast(s, WhileStatement)
-                While Uslov(w.Predicate, k)
-                    IzvrsiNaredbu(w.Statement, k, sql)
-                End While
             Case TypeOf s Is BeginEndBlockStatement
                 IzvrsiListu(DirectCast(s, BeginEndBlockStatement).StatementList, k)
             Case TypeOf s Is ReturnStatement
@@ -372,20 +367,10 @@ Partial Public Class Motor
                 Dim ps = DirectCast(s, PredicateSetStatement)
                 If (ps.Options And SetOptions.NoCount) <> 0 Then k.St.NoCount = ps.IsOn
             Case TypeOf s Is SetOnOffStatement, TypeOf s Is PrintStatement, TypeOf s Is SetTransactionIsolationLevelStatement
-            Case TypeOf s Is RaiseErrorStatement
-                Dim re = DirectCast(s, RaiseErrorStatement)
-                Dim poruka = Convert.ToString(Vrednost(re.FirstParameter, k), CultureInfo.InvariantCulture)
-                For Each o In re.OptionalParameters
-                    Dim arg = Convert.ToString(Vrednost(o, k), CultureInfo.InvariantCulture)
-                    Dim m = Text.RegularExpressions.Regex.Match(poruka, "%[sdi]")
-                    If m.Success Then poruka = poruka.Substring(0, m.Index) & arg & poruka.Substring(m.Index + 2)
-                Next
-                Dim oz = CInt(UTip(Vrednost(re.SecondParameter, k), TipIz("int")))
-                If oz > 10 Then Throw New GreskaSrv(50000, poruka, CByte(Math.Min(oz, 25)))
             Case TypeOf s Is UseStatement
                 Promeni(k.Sesija, DirectCast(s, UseStatement).DatabaseName.Value, k.Izlaz)
             Case TypeOf s Is CreateTableStatement, TypeOf s Is ViewStatementBody, TypeOf s Is DropObjectsStatement,
-                 TypeOf s Is ProcedureStatementBody, TypeOf s Is FunctionStatementBody, TypeOf s Is CreateIndexStatement,
+                 TypeOf s Is ProcedureStatementBody, TypeOf s Is FunctionStatementBody,
                  TypeOf s Is AlterTableAddTableElementStatement, TypeOf s Is AlterTableDropTableElementStatement
                 Ddl(s, k)
             Case Else
@@ -566,12 +551,7 @@ Partial Public Class Motor
     Private Sub IzvrsiExec(s As ExecuteStatement, k As Kontekst)
         Dim spec = s.ExecuteSpecification
         Dim ref = TryCast(spec.ExecutableEntity, ExecutableProcedureReference)
-        If ref Is Nothing Then
-            Dim deo = DirectCast(spec.ExecutableEntity, ExecutableStringList)
-            Dim tekst = String.Concat(deo.Strings.Select(Function(x) Convert.ToString(Vrednost(x, k), CultureInfo.InvariantCulture)))
-            IzvrsiTekst(tekst, New Kontekst With {.Sesija = k.Sesija, .St = k.St, .Izlaz = k.Izlaz})
-            Return
-        End If
+        If ref Is Nothing Then Throw New GreskaSrv(102, "The stand-in does not run EXEC of a string.")
         Dim argumenti As New List(Of Argument)
         For Each p In ref.Parameters
             Dim a As New Argument With {.Ime = If(p.Variable Is Nothing, "", p.Variable.Name), .Izlazni = p.IsOutput}

@@ -114,7 +114,7 @@ Partial Public Class Motor
                         delovi.Add("FOREIGN KEY (" & String.Join(", ", fk.Columns.Select(Function(x) Prevodilac.Q(x.Value))) & ") REFERENCES " & StraniKljuc(fk))
                     End If
                 Next
-                Sql(k, "CREATE " & If(ime.StartsWith("#"), "TEMP ", "") & "TABLE " & Prevodilac.Q(ime) & " (" & String.Join(", ", delovi) & ")")
+                Sql(k, "CREATE TABLE " & Prevodilac.Q(ime) & " (" & String.Join(", ", delovi) & ")")
                 ' Dates written as literals ('20240101', '2024-01-02 10:11') are kept in one sortable form.
                 Dim datumi = ct.Definition.ColumnDefinitions.Where(Function(cd) cd.DataType IsNot Nothing AndAlso TipIz(Prevodilac.TekstTipa(cd.DataType)).Tip = "datetime").
                     Select(Function(cd) Prevodilac.Q(cd.ColumnIdentifier.Value) & " = srv_cast(" & Prevodilac.Q(cd.ColumnIdentifier.Value) & ", 'datetime', NULL)").ToList()
@@ -156,11 +156,6 @@ Partial Public Class Motor
             Case TypeOf s Is FunctionStatementBody
                 Dim f = DirectCast(s, FunctionStatementBody)
                 Sacuvaj(k, f.Name.BaseIdentifier.Value, If(TypeOf f.ReturnType Is SelectFunctionReturnType, "IF", "FN"), TekstNaredbe(s), TypeOf s Is CreateFunctionStatement)
-            Case TypeOf s Is CreateIndexStatement
-                Dim ci = DirectCast(s, CreateIndexStatement)
-                Dim tabela = ci.OnName.BaseIdentifier.Value
-                Sql(k, "CREATE " & If(ci.Unique, "UNIQUE ", "") & "INDEX " & Prevodilac.Q(tabela & "_" & ci.Name.Value) & " ON " & Prevodilac.Q(tabela) &
-                    " (" & String.Join(", ", ci.Columns.Select(Function(c) Prevodilac.Q(c.Column.MultiPartIdentifier.Identifiers.Last().Value) & If(c.SortOrder = SortOrder.Descending, " DESC", ""))) & ")")
             Case TypeOf s Is DropObjectsStatement
                 Dim d = DirectCast(s, DropObjectsStatement)
                 Dim vrsta = If(TypeOf s Is DropTableStatement, "table", If(TypeOf s Is DropViewStatement, "view", If(TypeOf s Is DropProcedureStatement, "P", If(TypeOf s Is DropFunctionStatement, "F", ""))))
@@ -200,17 +195,6 @@ Partial Public Class Motor
                     Return Redovi({"database_name", "backup_start_date", "backup_finish_date", "type", "physical_device_name"},
                                   Upit(m, "SELECT database_name, backup_start_date, backup_finish_date, type, physical_device_name FROM backupset"))
                 End Using
-            Case "sysobjects", "objects"
-                Return "SELECT name, rowid AS id, CASE type WHEN 'table' THEN 'U' ELSE 'V' END AS xtype, CASE type WHEN 'table' THEN 'U' ELSE 'V' END AS type FROM sqlite_master " &
-                       "WHERE type IN ('table', 'view') AND substr(name, 1, 2) <> '__' AND name NOT LIKE 'sqlite%' UNION ALL " &
-                       "SELECT ime, 1000000 + rowid, vrsta, vrsta FROM __objekti WHERE vrsta <> 'V'"
-            Case "tables"
-                If Not String.Equals(shema, "information_schema", StringComparison.OrdinalIgnoreCase) Then Return Nothing
-                Return "SELECT name AS TABLE_NAME, 'dbo' AS TABLE_SCHEMA, CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM sqlite_master " &
-                       "WHERE type IN ('table', 'view') AND substr(name, 1, 2) <> '__' AND name NOT LIKE 'sqlite%'"
-            Case "columns"
-                If Not String.Equals(shema, "information_schema", StringComparison.OrdinalIgnoreCase) Then Return Nothing
-                Return "SELECT m.name AS TABLE_NAME, c.name AS COLUMN_NAME FROM sqlite_master m JOIN pragma_table_info(m.name) c WHERE m.type IN ('table', 'view')"
         End Select
         Return Nothing
     End Function
@@ -303,17 +287,6 @@ Partial Public Class Motor
                     Izvrsi(b, "UPDATE __fajlovi SET LogicalName = $1 WHERE fileid = 2", logicnoLog)
                 End Using
                 Registruj(ime, fajl)
-            Case TypeOf s Is DropDatabaseStatement
-                For Each d In DirectCast(s, DropDatabaseStatement).Databases
-                    Dim fajl = PostojecaBaza(d.Value)
-                    Using m = OtvoriMaster()
-                        Izvrsi(m, "DELETE FROM baze WHERE ime = $1", d.Value)
-                    End Using
-                    SqliteConnection.ClearAllPools()
-                    For Each f In {fajl, fajl & "-wal", fajl & "-shm"}
-                        If File.Exists(f) Then File.Delete(f)
-                    Next
-                Next
             Case TypeOf s Is AlterDatabaseStatement
                 ' SINGLE_USER / MULTI_USER and other options: accepted; sessions here never block a restore.
                 PostojecaBaza(DirectCast(s, AlterDatabaseStatement).DatabaseName.Value)

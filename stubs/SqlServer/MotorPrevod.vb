@@ -64,7 +64,7 @@ Friend Class Prevodilac
     Private Function Zanimljiv(n As TSqlFragment) As Boolean
         Select Case True
             Case TypeOf n Is NamedTableReference, TypeOf n Is SchemaObjectFunctionTableReference, TypeOf n Is FunctionCall,
-                 TypeOf n Is CastCall, TypeOf n Is ConvertCall, TypeOf n Is SelectSetVariable, TypeOf n Is ParameterlessCall,
+                 TypeOf n Is CastCall, TypeOf n Is ConvertCall, TypeOf n Is SelectSetVariable,
                  TypeOf n Is GlobalVariableExpression, TypeOf n Is VariableReference, TypeOf n Is LeftFunctionCall, TypeOf n Is RightFunctionCall,
                  TypeOf n Is ExistsPredicate
                 Return True
@@ -167,8 +167,6 @@ Friend Class Prevodilac
             Case TypeOf n Is ColumnReferenceExpression
                 Dim ids = DirectCast(n, ColumnReferenceExpression).MultiPartIdentifier.Identifiers
                 Return Q(ids(ids.Count - 2).Value) & "." & Q(ids(ids.Count - 1).Value)
-            Case TypeOf n Is ParameterlessCall
-                Return If(DirectCast(n, ParameterlessCall).ParameterlessCallType = ParameterlessCallType.CurrentTimestamp, "srv_getdate()", "'dbo'")
             Case TypeOf n Is GlobalVariableExpression
                 Return Globalna(DirectCast(n, GlobalVariableExpression).Name)
             Case TypeOf n Is VariableReference
@@ -214,16 +212,11 @@ Friend Class Prevodilac
             Case "isnull" : Return "ifnull(" & a(0) & ", " & a(1) & ")"
             Case "len" : Return "length(rtrim(" & a(0) & "))"
             Case "substring" : Return "substr(" & String.Join(", ", a) & ")"
-            Case "charindex" : Return "instr(" & a(1) & ", " & a(0) & ")"
-            Case "getdate", "sysdatetime", "current_timestamp" : Return "srv_getdate()"
+            Case "getdate" : Return "srv_getdate()"
             Case "dateadd" : Return "srv_dateadd(" & deo() & ", " & a(1) & ", " & a(2) & ")"
-            Case "datediff" : Return "srv_datediff(" & deo() & ", " & a(1) & ", " & a(2) & ")"
-            Case "datepart" : Return "srv_datepart(" & deo() & ", " & a(1) & ")"
-            Case "year", "month", "day" : Return "srv_datepart('" & f.FunctionName.Value.ToLowerInvariant() & "', " & a(0) & ")"
             Case "scope_identity" : Return Vezi("@__identity", Motor.ZaSqlite(_k.St.Identitet, Motor.TipIz("bigint")))
             Case "serverproperty" : Return "srv_serverproperty(" & a(0) & ")"
             Case "db_name" : Return "'" & _k.Sesija.Baza.Replace("'", "''") & "'"
-            Case "object_id" : Return "(SELECT id FROM (" & _m.SistemskaTabela(_k, Nothing, Nothing, "sysobjects") & ") WHERE name = srv_ime(" & a(0) & "))"
         End Select
         Return Opseg(f.FirstTokenIndex, f.LastTokenIndex)
     End Function
@@ -257,7 +250,14 @@ Friend Class Prevodilac
                 Dim spec = DirectCast(s, InsertStatement).InsertSpecification
                 Tabela = DirectCast(spec.Target, NamedTableReference).SchemaObject.BaseIdentifier.Value
                 Dim sb As New StringBuilder("INSERT INTO " & Q(Tabela))
-                If spec.Columns.Count > 0 Then sb.Append(" (" & String.Join(", ", spec.Columns.Select(Function(c) Kolona(c))) & ")")
+                If spec.Columns.Count > 0 Then
+                    sb.Append(" (" & String.Join(", ", spec.Columns.Select(Function(c) Kolona(c))) & ")")
+                ElseIf TypeOf spec.InsertSource IsNot ValuesInsertSource OrElse Not DirectCast(spec.InsertSource, ValuesInsertSource).IsDefaultValues Then
+                    ' Without a column list SQL Server fills every column but the identity and the rowversion.
+                    Dim kolone = _m.Upit2(_k, "SELECT name FROM pragma_table_info($1) WHERE lower(type) NOT IN ('rowversion', 'timestamp') " &
+                                          "AND name NOT IN (SELECT kolona FROM __kolone WHERE objekat = $1) ORDER BY cid", Tabela)
+                    If kolone.Count > 0 Then sb.Append(" (" & String.Join(", ", kolone.Select(Function(r) Q(CStr(r(0))))) & ")")
+                End If
                 Select Case True
                     Case TypeOf spec.InsertSource Is ValuesInsertSource
                         Dim v = DirectCast(spec.InsertSource, ValuesInsertSource)
@@ -408,13 +408,13 @@ Friend Class Prevodilac
             Case TypeOf e Is FunctionCall
                 Dim f = DirectCast(e, FunctionCall)
                 Select Case f.FunctionName.Value.ToLowerInvariant()
-                    Case "count", "len", "charindex", "datediff", "datepart", "year", "month", "day" : Return Motor.TipIz("int")
+                    Case "count", "len" : Return Motor.TipIz("int")
                     Case "count_big" : Return Motor.TipIz("bigint")
                     Case "scope_identity" : Return Motor.TipIz("decimal(38,0)")
                     Case "getdate", "dateadd" : Return Motor.TipIz("datetime")
                     Case "serverproperty" : Return Motor.TipIz("nvarchar(128)")
                     Case "isnull" : Return If(TipIzraza(f.Parameters(0)), TipIzraza(f.Parameters(1)))
-                    Case "max", "min", "sum", "avg", "substring", "upper", "lower", "ltrim", "rtrim", "replace" : Return If(f.Parameters.Count > 0, TipIzraza(f.Parameters(0)), Nothing)
+                    Case "max", "min", "sum", "avg", "substring", "ltrim", "rtrim", "replace" : Return If(f.Parameters.Count > 0, TipIzraza(f.Parameters(0)), Nothing)
                 End Select
         End Select
         Return Nothing
@@ -469,30 +469,6 @@ Friend Class Prevodilac
                                             End Select
                                             Return x.ToString(Motor.FormatDatuma, ic)
                                         End Function)
-        k.CreateFunction("srv_datediff", Function(deo As String, a As Object, b As Object) As Object
-                                             If Nista(a) OrElse Nista(b) Then Return DBNull.Value
-                                             Dim x = Motor.Datum(a), y = Motor.Datum(b)
-                                             Select Case deo
-                                                 Case "year", "yy", "yyyy" : Return CLng(y.Year - x.Year)
-                                                 Case "month", "mm", "m" : Return CLng((y.Year - x.Year) * 12 + y.Month - x.Month)
-                                                 Case "day", "dd", "d" : Return CLng((y.Date - x.Date).TotalDays)
-                                                 Case "hour", "hh" : Return CLng(Math.Floor((y - x).TotalHours))
-                                                 Case "minute", "mi", "n" : Return CLng(Math.Floor((y - x).TotalMinutes))
-                                                 Case Else : Return CLng(Math.Floor((y - x).TotalSeconds))
-                                             End Select
-                                         End Function)
-        k.CreateFunction("srv_datepart", Function(deo As String, d As Object) As Object
-                                             If Nista(d) Then Return DBNull.Value
-                                             Dim x = Motor.Datum(d)
-                                             Select Case deo
-                                                 Case "year", "yy", "yyyy" : Return CLng(x.Year)
-                                                 Case "month", "mm", "m" : Return CLng(x.Month)
-                                                 Case "hour", "hh" : Return CLng(x.Hour)
-                                                 Case "minute", "mi", "n" : Return CLng(x.Minute)
-                                                 Case "weekday", "dw" : Return CLng(x.DayOfWeek) + 1
-                                                 Case Else : Return CLng(x.Day)
-                                             End Select
-                                         End Function)
         k.CreateFunction("srv_cast", Function(v As Object, tip As String, stil As Object) As Object
                                          Dim t = Motor.TipIz(tip)
                                          If Nista(v) Then Return DBNull.Value
@@ -515,9 +491,6 @@ Friend Class Prevodilac
                                                    End Select
                                                    Return DBNull.Value
                                                End Function)
-        k.CreateFunction("upper", Function(t As String) t?.ToUpperInvariant())
-        k.CreateFunction("lower", Function(t As String) t?.ToLowerInvariant())
-        k.CreateFunction("srv_ime", Function(ime As String) If(ime Is Nothing, Nothing, Motor.ImeObjekta(ime)))
         k.CreateFunction("like", Function(u As String, t As String) As Object
                                      If u Is Nothing OrElse t Is Nothing Then Return DBNull.Value
                                      Return If(Uzorak(u).IsMatch(t), 1L, 0L)
@@ -591,6 +564,9 @@ Friend Class Prevodilac
         End If
         g = Regex.Match(poruka, "^(table|view|index|trigger) ""?(\w+)""? already exists")
         If g.Success Then Return New Motor.GreskaSrv(2714, "There is already an object named '" & g.Groups(2).Value & "' in the database.")
+        If Regex.IsMatch(poruka, "^(table \w+ has \d+ columns but \d+ values were supplied|\d+ values for \d+ columns)") Then
+            Return New Motor.GreskaSrv(213, "Column name or number of supplied values does not match table definition.")
+        End If
         g = Regex.Match(poruka, "^no such function: (\w+)")
         If g.Success Then Return New Motor.GreskaSrv(195, "'" & g.Groups(1).Value & "' is not a recognized built-in function name.", 15)
         g = Regex.Match(poruka, "^near ""(.*)"": syntax error")
