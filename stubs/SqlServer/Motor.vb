@@ -296,7 +296,7 @@ Partial Public Class Motor
     Friend Sub IzvrsiTekst(sql As String, k As Kontekst)
         For Each b In Parsiraj(sql).Batches
             For Each s In b.Statements
-                IzvrsiNaredbu(s, k, sql)
+                IzvrsiNaredbu(s, k)
             Next
         Next
     End Sub
@@ -304,7 +304,7 @@ Partial Public Class Motor
     Private Sub IzvrsiListu(lista As StatementList, k As Kontekst)
         If lista Is Nothing Then Return
         For Each s In lista.Statements
-            IzvrsiNaredbu(s, k, Nothing)
+            IzvrsiNaredbu(s, k)
         Next
     End Sub
 
@@ -313,8 +313,8 @@ Partial Public Class Motor
         k.Izlaz.Add(New IzlazBrojRedova With {.Broj = If(k.St.NoCount, -1, n)})
     End Sub
 
-    ''' <summary>One statement. The text is the batch's own (for storing procedure texts).</summary>
-    Private Sub IzvrsiNaredbu(s As TSqlStatement, k As Kontekst, sql As String)
+    ''' <summary>One statement of a batch or a procedure body.</summary>
+    Private Sub IzvrsiNaredbu(s As TSqlStatement, k As Kontekst)
         k.St.Linija = s.StartLine
         Select Case True
             Case TypeOf s Is SelectStatement
@@ -338,16 +338,15 @@ Partial Public Class Motor
                 Dim v = NadjiPromenljivu(k, sv.Variable.Name)
                 Dim p As New Prevodilac(Me, k)
                 Dim izraz = p.Prevedi(sv.Expression)
-                If sv.AssignmentKind = AssignmentKind.AddEquals Then izraz = "srv_plus(" & p.Prevedi(sv.Variable) & ", " & izraz & ")"
                 Using c = Komanda(k, p, "SELECT " & izraz)
                     v.Vrednost = UTip(c.ExecuteScalar(), v.Tip)
                 End Using
             Case TypeOf s Is IfStatement
                 Dim i = DirectCast(s, IfStatement)
                 If Uslov(i.Predicate, k) Then
-                    IzvrsiNaredbu(i.ThenStatement, k, sql)
+                    IzvrsiNaredbu(i.ThenStatement, k)
                 ElseIf i.ElseStatement IsNot Nothing Then
-                    IzvrsiNaredbu(i.ElseStatement, k, sql)
+                    IzvrsiNaredbu(i.ElseStatement, k)
                 End If
             Case TypeOf s Is BeginEndBlockStatement
                 IzvrsiListu(DirectCast(s, BeginEndBlockStatement).StatementList, k)
