@@ -181,7 +181,7 @@ Partial Public Class Motor
     ' ---- system tables ----
 
     ''' <summary>The SQL of a system table the project reads, or Nothing for a user table.</summary>
-    Friend Function SistemskaTabela(k As Kontekst, baza As String, shema As String, ime As String) As String
+    Friend Function SistemskaTabela(ime As String) As String
         Select Case ime.ToLowerInvariant()
             Case "sysfiles"
                 Return "SELECT fileid, LogicalName AS name, PhysicalName AS filename FROM __fajlovi"
@@ -203,7 +203,7 @@ Partial Public Class Motor
     Private Shared Function Redovi(imena As String(), podaci As List(Of Object())) As String
         Dim lit = Function(v As Object) As String
                       If v Is Nothing OrElse v Is DBNull.Value Then Return "NULL"
-                      If TypeOf v Is String Then Return "'" & CStr(v).Replace("'", "''") & "'"
+                      If TypeOf v Is String Then Return "'" & CStr(v).Replace("'", "''") & "' COLLATE SRV"
                       Return Convert.ToString(v, CultureInfo.InvariantCulture)
                   End Function
         If podaci.Count = 0 Then Return "SELECT " & String.Join(", ", imena.Select(Function(i) "NULL AS " & i)) & " WHERE 0"

@@ -132,7 +132,7 @@ Friend Class Prevodilac
                 Dim t = DirectCast(n, NamedTableReference)
                 Dim so = t.SchemaObject
                 Dim ime = so.BaseIdentifier.Value
-                Dim sis = _m.SistemskaTabela(_k, so.DatabaseIdentifier?.Value, so.SchemaIdentifier?.Value, ime)
+                Dim sis = _m.SistemskaTabela(ime)
                 If sis IsNot Nothing Then Return "(" & sis & ") AS " & Q(If(t.Alias?.Value, ime))
                 Return Q(ime) & If(t.Alias Is Nothing, "", " AS " & Q(t.Alias.Value))
             Case TypeOf n Is SchemaObjectFunctionTableReference
