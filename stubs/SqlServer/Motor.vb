@@ -296,7 +296,7 @@ Partial Public Class Motor
     Friend Sub IzvrsiTekst(sql As String, k As Kontekst)
         For Each b In Parsiraj(sql).Batches
             For Each s In b.Statements
-                IzvrsiNaredbu(s, k, sql)
+                IzvrsiNaredbu(s, k)
             Next
         Next
     End Sub
@@ -304,7 +304,7 @@ Partial Public Class Motor
     Private Sub IzvrsiListu(lista As StatementList, k As Kontekst)
         If lista Is Nothing Then Return
         For Each s In lista.Statements
-            IzvrsiNaredbu(s, k, Nothing)
+            IzvrsiNaredbu(s, k)
         Next
     End Sub
 
@@ -313,8 +313,8 @@ Partial Public Class Motor
         k.Izlaz.Add(New IzlazBrojRedova With {.Broj = If(k.St.NoCount, -1, n)})
     End Sub
 
-    ''' <summary>One statement. The text is the batch's own (for storing procedure texts).</summary>
-    Private Sub IzvrsiNaredbu(s As TSqlStatement, k As Kontekst, sql As String)
+    ''' <summary>One statement of a batch or a procedure body.</summary>
+    Private Sub IzvrsiNaredbu(s As TSqlStatement, k As Kontekst)
         k.St.Linija = s.StartLine
         Select Case True
             Case TypeOf s Is SelectStatement
@@ -338,22 +338,16 @@ Partial Public Class Motor
                 Dim v = NadjiPromenljivu(k, sv.Variable.Name)
                 Dim p As New Prevodilac(Me, k)
                 Dim izraz = p.Prevedi(sv.Expression)
-                If sv.AssignmentKind = AssignmentKind.AddEquals Then izraz = "srv_plus(" & p.Prevedi(sv.Variable) & ", " & izraz & ")"
                 Using c = Komanda(k, p, "SELECT " & izraz)
                     v.Vrednost = UTip(c.ExecuteScalar(), v.Tip)
                 End Using
             Case TypeOf s Is IfStatement
                 Dim i = DirectCast(s, IfStatement)
                 If Uslov(i.Predicate, k) Then
-                    IzvrsiNaredbu(i.ThenStatement, k, sql)
+                    IzvrsiNaredbu(i.ThenStatement, k)
                 ElseIf i.ElseStatement IsNot Nothing Then
-                    IzvrsiNaredbu(i.ElseStatement, k, sql)
+                    IzvrsiNaredbu(i.ElseStatement, k)
                 End If
-            Case TypeOf s Is WhileStatement
-                Dim w = DirectCast(s, WhileStatement)
-                While Uslov(w.Predicate, k)
-                    IzvrsiNaredbu(w.Statement, k, sql)
-                End While
             Case TypeOf s Is BeginEndBlockStatement
                 IzvrsiListu(DirectCast(s, BeginEndBlockStatement).StatementList, k)
             Case TypeOf s Is ReturnStatement
@@ -372,20 +366,10 @@ Partial Public Class Motor
                 Dim ps = DirectCast(s, PredicateSetStatement)
                 If (ps.Options And SetOptions.NoCount) <> 0 Then k.St.NoCount = ps.IsOn
             Case TypeOf s Is SetOnOffStatement, TypeOf s Is PrintStatement, TypeOf s Is SetTransactionIsolationLevelStatement
-            Case TypeOf s Is RaiseErrorStatement
-                Dim re = DirectCast(s, RaiseErrorStatement)
-                Dim poruka = Convert.ToString(Vrednost(re.FirstParameter, k), CultureInfo.InvariantCulture)
-                For Each o In re.OptionalParameters
-                    Dim arg = Convert.ToString(Vrednost(o, k), CultureInfo.InvariantCulture)
-                    Dim m = Text.RegularExpressions.Regex.Match(poruka, "%[sdi]")
-                    If m.Success Then poruka = poruka.Substring(0, m.Index) & arg & poruka.Substring(m.Index + 2)
-                Next
-                Dim oz = CInt(UTip(Vrednost(re.SecondParameter, k), TipIz("int")))
-                If oz > 10 Then Throw New GreskaSrv(50000, poruka, CByte(Math.Min(oz, 25)))
             Case TypeOf s Is UseStatement
                 Promeni(k.Sesija, DirectCast(s, UseStatement).DatabaseName.Value, k.Izlaz)
             Case TypeOf s Is CreateTableStatement, TypeOf s Is ViewStatementBody, TypeOf s Is DropObjectsStatement,
-                 TypeOf s Is ProcedureStatementBody, TypeOf s Is FunctionStatementBody, TypeOf s Is CreateIndexStatement,
+                 TypeOf s Is ProcedureStatementBody, TypeOf s Is FunctionStatementBody,
                  TypeOf s Is AlterTableAddTableElementStatement, TypeOf s Is AlterTableDropTableElementStatement
                 Ddl(s, k)
             Case Else
@@ -566,12 +550,7 @@ Partial Public Class Motor
     Private Sub IzvrsiExec(s As ExecuteStatement, k As Kontekst)
         Dim spec = s.ExecuteSpecification
         Dim ref = TryCast(spec.ExecutableEntity, ExecutableProcedureReference)
-        If ref Is Nothing Then
-            Dim deo = DirectCast(spec.ExecutableEntity, ExecutableStringList)
-            Dim tekst = String.Concat(deo.Strings.Select(Function(x) Convert.ToString(Vrednost(x, k), CultureInfo.InvariantCulture)))
-            IzvrsiTekst(tekst, New Kontekst With {.Sesija = k.Sesija, .St = k.St, .Izlaz = k.Izlaz})
-            Return
-        End If
+        If ref Is Nothing Then Throw New GreskaSrv(102, "The stand-in does not run EXEC of a string.")
         Dim argumenti As New List(Of Argument)
         For Each p In ref.Parameters
             Dim a As New Argument With {.Ime = If(p.Variable Is Nothing, "", p.Variable.Name), .Izlazni = p.IsOutput}
