@@ -92,7 +92,7 @@ IF @BrojNaloga IS NULL OR @BrojNaloga = ''
 BEGIN
 	INSERT INTO Brojac (Tabela) VALUES ('NalogSS')
 	-- Five characters of prefix, then the count: DajNalogSSMaxBroj reads the digits after them.
-	SET @BrojNaloga = 'SS-' + RIGHT(CAST(YEAR(GETDATE()) AS varchar(4)), 2) + CAST(SCOPE_IDENTITY() AS varchar(9))
+	SET @BrojNaloga = 'SS-' + RIGHT(LEFT(CONVERT(varchar(8), GETDATE(), 112), 4), 2) + CAST(SCOPE_IDENTITY() AS varchar(9))
 END
 IF EXISTS (SELECT * FROM NalogSS WHERE BrojNaloga = @BrojNaloga)
 	UPDATE NalogSS SET Pozicija = @Pozicija, Postupak = @Postupak, TipNaloga = @TipNaloga, Opis = @Opis,
