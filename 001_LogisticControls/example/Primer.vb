@@ -56,6 +56,8 @@ Public Class Primer
             dugme.ButtonText = naziv
             Outlook.Controls.Add(dugme)
             dugme.OutlookbarItems = stavke
+            ' dodela grupe bira dugme; na pocetku je izabrana samo prva grupa
+            dugme.Selected = (naziv = "Deklaracije")
             dugme.SmallImage = SystemIcons.Information.ToBitmap()
         Next
         Dim razdvajac As New SplitterEx()

@@ -182,7 +182,7 @@ IF EXISTS (SELECT OrgJedID FROM OrgJed WHERE OrgJedID = @OrgJedID)
     WHERE OrgJedID = @OrgJedID
 ELSE
     INSERT INTO OrgJed (OrgJedID, Naziv, Mesto, OJNAPID, IsCurrent, VerID)
-    VALUES (@OrgJedID, @Naziv, @Mesto, @OJNAPID, ISNULL(@IsCurrent, 0), @VerID)
+    VALUES (@OrgJedID, @Naziv, @Mesto, @OJNAPID, ISNULL(@IsCurrent, 0), ISNULL(@VerID, 0))
 |
 CREATE PROCEDURE usp_InsertOrgJed
     @OrgJedID varchar(20),

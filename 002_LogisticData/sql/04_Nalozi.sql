@@ -1,11 +1,6 @@
 -- Work orders, the browsers of orders, forms and regulations, and the transport documents
 -- (clsNalogSSData, clsNalogData, clsPregled*Data, clsCIMData ... clsFBLData).
--- New order and document numbers come from Brojac: each one is the identity of a row inserted there.
-CREATE TABLE Brojac (
-	ID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-	Tabela varchar(30) NULL
-)
-|
+-- New order and document numbers come from Brojac (03_Deklaracije.sql): each one is the identity of a row inserted there.
 -- SS work orders (clsNalogSSData). ERPStatus is int: the ERP side stores 2 in it.
 CREATE TABLE NalogSS (
 	BrojNaloga varchar(14) NOT NULL, Pozicija nvarchar(255) NULL, Postupak int NULL,
@@ -222,7 +217,8 @@ CREATE TABLE NalogCarinjenjeStavka (
 	PRIMARY KEY (NalogID, RedniBroj)
 )
 |
--- clsNalogData sends no @ERPStatus, the ERP side no @Sortirano: an update keeps the one not sent.
+-- clsNalogData sends no @ERPStatus, the ERP side no @Sortirano: an update keeps the one not sent,
+-- a new order saved without a status is marked for the ERP (1).
 CREATE PROCEDURE usp_SnimiNalogCarinjenje
 	@NalogID varchar(14) = NULL OUTPUT, @VrstaNalogaID int = NULL, @VrstaPoslaID int = NULL,
 	@NazivFirme nvarchar(255) = NULL, @AdresaFirme nvarchar(255) = NULL, @PIB nvarchar(255) = NULL,
@@ -252,7 +248,7 @@ ELSE
 		NamenaUvoza, Kontrolnik, Sortirano, ERPStatus)
 	VALUES (@NalogID, @VrstaNalogaID, @VrstaPoslaID, @NazivFirme, @AdresaFirme, @PIB, @Datum, @OrgJed,
 		@Pozicija, @TipNaloga, @Status, @Valuta, @BrojJCI, @Napomena, @Paritet, @MestoPariteta,
-		@MetodVrednovanja, @NamenaUvoza, @Kontrolnik, ISNULL(@Sortirano, 0), @ERPStatus)
+		@MetodVrednovanja, @NamenaUvoza, @Kontrolnik, ISNULL(@Sortirano, 0), ISNULL(@ERPStatus, 1))
 |
 CREATE PROCEDURE usp_SnimiNalogCarinjenjeStavka
 	@NalogID varchar(14) = NULL, @RedniBroj int = NULL, @BrojFakture nvarchar(255) = NULL,

@@ -56,7 +56,7 @@ CREATE VIEW vDokumentacija AS
 SELECT BrojDokumenta, BrojDokumenta AS Broj, 1 AS VrstaDokumentaID, TipDokumenta, KorisnikID, Datum,
     KCDatum AS Datum2, EPDStatus, NAP, NAPStatus, ERPStatus, KCStatus FROM Deklaracija
 UNION ALL SELECT BrojDokumenta, BrojDokumenta, 2, TipDokumenta, KorisnikID, Datum, NULL, EPDStatus, NULL, NULL,
-    NULL, NULL FROM SazetaDeklaracija
+    ERPStatus, NULL FROM SazetaDeklaracija
 UNION ALL SELECT BrojDokumenta, BrojDokumenta, 5, TipDokumenta, KorisnikID, Datum, Datum2, NULL, NULL, NULL, NULL, NULL FROM CMR
 UNION ALL SELECT BrojDokumenta, BrojDokumenta, 6, TipDokumenta, KorisnikID, Datum, Datum2, NULL, NULL, NULL, NULL, NULL FROM EUR
 UNION ALL SELECT BrojDokumenta, BrojDokumenta, 7, TipDokumenta, KorisnikID, Datum, Datum2, NULL, NULL, NULL, NULL, NULL FROM CIM

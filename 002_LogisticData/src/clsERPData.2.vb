@@ -371,18 +371,18 @@ Partial Public Class clsERPData
                     .CommandType = CommandType.Text
                     ' Before the value declaration header is saved, this removes every stored
                     ' detail row of the document whose RedniBroj is above the number of DCVBIS
-                    ' rows in the dataset. A longer earlier list therefore leaves no tail behind
-                    ' the rows saved below. Example: the dataset holds 3 DCVBIS rows and the table
-                    ' holds 5 for this document, so rows 4 and 5 are deleted. With no DCVBIS rows
-                    ' the limit is 0, and every row with RedniBroj above 0 is removed.
+                    ' rows of this document in the dataset. A longer earlier list therefore leaves
+                    ' no tail behind the rows saved below. Example: the dataset holds 3 DCVBIS rows
+                    ' of this document and the table holds 5, so rows 4 and 5 are deleted. With no
+                    ' DCVBIS rows the limit is 0, and every row with RedniBroj above 0 is removed.
                     .CommandText = "DELETE DCVBIS WHERE BrojDokumenta=@BrojDokumenta AND RedniBroj>@RedniBroj"
                 End With
                 sqlCmd.Parameters.Clear()
-                ' The limit is the count of the whole DCVBIS table, not of the rows belonging to
-                ' this DCV document. It lines up with the saved rows only when they are numbered 1
-                ' to Count without gaps. Text commands bind parameters by name, so their order in
-                ' the collection does not matter.
-                sqlCmd.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = (Deklaracija.DCVBIS.Count)
+                ' The limit is the count of the DCVBIS rows belonging to this DCV document. It
+                ' lines up with the saved rows only when they are numbered 1 to Count without
+                ' gaps. Text commands bind parameters by name, so their order in the collection
+                ' does not matter.
+                sqlCmd.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = Deklaracija.DCVBIS.Cast(Of DSDeklaracijaERP.DCVBISRow)().Count(Function(r) r.BrojDokumenta = DCV.BrojDokumenta)
                 sqlCmd.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = (DCV.BrojDokumenta)
                 sqlCmd.ExecuteNonQuery()
 

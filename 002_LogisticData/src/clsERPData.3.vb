@@ -408,11 +408,12 @@ Partial Public Class clsERPData
                 _Command.Connection = _Connection
                 _Command.CommandType = CommandType.Text
                 ' The DCVBIS trimming runs once per DCV row. It is keyed by that row's document
-                ' number and bounded by the total DCVBIS count. With no DCV rows in the dataset no
-                ' DCVBIS row is deleted, though the DCVBIS loop below still saves its rows.
+                ' number and bounded by the count of that DCV's own DCVBIS rows. With no DCV rows in
+                ' the dataset no DCVBIS row is deleted, though the DCVBIS loop below still saves its
+                ' rows.
                 _Command.CommandText = "DELETE DCVBIS WHERE BrojDokumenta=@BrojDokumenta AND RedniBroj>@RedniBroj"
                 _Command.Parameters.Clear()
-                _Command.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = Deklaracija.DCVBIS.Count
+                _Command.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = Deklaracija.DCVBIS.Cast(Of DSDeklaracijaERP.DCVBISRow)().Count(Function(r) r.BrojDokumenta = _DCV.BrojDokumenta)
                 _Command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = _DCV.BrojDokumenta
                 _Command.ExecuteNonQuery()
                 _Command.CommandType = CommandType.StoredProcedure

@@ -67,6 +67,18 @@ Public Class TrakeTests
         End Using
     End Sub
 
+    ' the example starts as a host would: one group of its Outlook bar selected
+    <Fact>
+    Public Sub PrimerPocinjeSaJednomIzabranomGrupom()
+        Using f As New Logistic.Controls.Example.Primer()
+            f.Show()
+            Application.DoEvents()
+            Dim bar As OutlookBar = f.Controls.OfType(Of OutlookBar)().Single()
+            Dim izabrana = bar.Controls.OfType(Of OutlookbarButton)().Where(Function(d) d.Selected).Select(Function(d) d.ButtonText)
+            Assert.Equal({"Deklaracije"}, izabrana)
+        End Using
+    End Sub
+
     <DllImport("libX11.so.6")>
     Private Shared Function XOpenDisplay(ime As IntPtr) As IntPtr
     End Function

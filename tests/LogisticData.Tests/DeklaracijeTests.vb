@@ -143,13 +143,16 @@ Public Class DeklaracijeTests
     <Fact>
     Public Sub SazetaDeklaracija_SpecifikacijaVozila()
         Dim sz As New clsSazetaData
+        Dim sd As New clsSazetaDeklaracija With {.Opis = "SD", .Postupak = 1}
+        sz.SnimiSazetuDeklaraciju(sd)
+        Dim broj = sd.BrojDokumenta
         Dim ds As New DSSpecifikacijaVozila
-        ds.SpecifikacijaVozila.AddSpecifikacijaVozilaRow("SD-1", 1, "BG-1", "", "RS")
-        sz.SnimiSpecifikacijuVozila("SD-1", ds)
-        Assert.Equal("BG-1", sz.UcitajSpecifikacijuVozila("SD-1").SpecifikacijaVozila(0).RegBroj)
-        Assert.Equal(0, jci.UcitajSpecifikacijuVozila("SD-1").SpecifikacijaVozila.Count)
-        sz.ObrisiStavkuSpecifikacijeVozila("SD-1", 1)
-        Assert.Equal(0, sz.UcitajSpecifikacijuVozila("SD-1").SpecifikacijaVozila.Count)
+        ds.SpecifikacijaVozila.AddSpecifikacijaVozilaRow(broj, 1, "BG-1", "", "RS")
+        sz.SnimiSpecifikacijuVozila(broj, ds)
+        Assert.Equal("BG-1", sz.UcitajSpecifikacijuVozila(broj).SpecifikacijaVozila(0).RegBroj)
+        Assert.Equal(0, jci.UcitajSpecifikacijuVozila(broj).SpecifikacijaVozila.Count)
+        sz.ObrisiStavkuSpecifikacijeVozila(broj, 1)
+        Assert.Equal(0, sz.UcitajSpecifikacijuVozila(broj).SpecifikacijaVozila.Count)
     End Sub
 
     <Fact>
@@ -229,8 +232,70 @@ Public Class DeklaracijeTests
         Assert.Equal("Izmenjena", ds.Deklaracija(0).Opis)
         Assert.Equal(d.Izmena, ds.Deklaracija(0).Izmena)
         Assert.Equal(2, ds.DeklaracijaNaimenovanje.Count)
+        ' obracun izbacene stavke odlazi sa njom
+        Assert.Equal(2, ds.DeklaracijaObracun.Count)
         Assert.Single(ds.DeklaracijaObracun.Select("NaimRBr = 1 AND Iznos = '99.00'"))
         Assert.Equal(2, ds.NaimPrilozeneIsprave.Select("NaimRBr = 1").Length)
+    End Sub
+
+    Private Function Dece(ByVal tabela As String, ByVal broj As String) As Integer
+        Return CInt(Sql("SELECT COUNT(*) FROM " & tabela & " WHERE BrojDeklaracije = '" & broj & "'"))
+    End Function
+
+    ' Brisanje deklaracije i sazete deklaracije iz pregleda odnosi i sve njihove redove.
+    <Fact>
+    Public Sub ObrisiDeklaracijuISazetu_BriseIStavkeIspraveIVozila()
+        Dim d = Snimljena(2)
+        Dim isprave As New DSSpecifikacijaIsprava
+        isprave.SpecifikacijaIsprava.AddSpecifikacijaIspravaRow(d.BrojDokumenta, 2, 1, "10010", "N380", "F-2", "2026", 1, 1D, 1, "M")
+        jci.SnimiSpecifikacijuIsprava(isprave)
+        Dim vozila As New DSSpecifikacijaVozila
+        vozila.SpecifikacijaVozila.AddSpecifikacijaVozilaRow(d.BrojDokumenta, 1, "BG-1", "BG-P1", "RS")
+        jci.SnimiSpecifikacijuVozila(d.BrojDokumenta, vozila)
+        Dim sz As New clsSazetaData
+        Dim sd As New clsSazetaDeklaracija With {.Opis = "SD", .Postupak = 1, .Datum = Date.Today}
+        sd.Naimenovanja.Add(New clsSazetaNaimenovanje With {.RedniBroj = 1, .RUB8P1 = "Paketi"})
+        sz.SnimiSazetuDeklaraciju(sd)
+        sz.SnimiSpecifikacijuVozila(sd.BrojDokumenta, vozila)
+
+        Dim pregled As New clsPregledDokumenataData
+        pregled.ObrisiDeklaraciju(d.BrojDokumenta)
+        pregled.ObrisiSazetuDeklaraciju(sd.BrojDokumenta)
+        For Each t In {"DeklaracijaNaimenovanje", "DeklaracijaObracun", "NaimPrilozeneIsprave", "SpecifikacijaIsprava", "SpecifikacijaVozila"}
+            Assert.Equal(0, Dece(t, d.BrojDokumenta))
+        Next
+        Assert.Equal(0, Dece("SazetaDeklaracijaNaimenovanje", sd.BrojDokumenta))
+        Assert.Equal(0, Dece("SpecifikacijaVozilaSD", sd.BrojDokumenta))
+    End Sub
+
+    ' Nova sazeta deklaracija dobija dan unosa, pa se ucitana ponovo snima.
+    <Fact>
+    Public Sub SazetaDeklaracija_NovaDobijaDanUnosa()
+        Dim sz As New clsSazetaData
+        Dim sd As New clsSazetaDeklaracija With {.Opis = "Bez datuma", .Postupak = 1}
+        sz.SnimiSazetuDeklaraciju(sd)
+        sd.Datum = sz.UcitajSazetuDeklaraciju(sd.BrojDokumenta).SazetaDeklaracija(0).Datum
+        Assert.Equal(Date.Today, sd.Datum.Date)
+        sz.SnimiSazetuDeklaraciju(sd)
+    End Sub
+
+    ' Vozilo bez prikolice i red specifikacije isprava bez MRN (kako ga upise ERP) se snimaju i ponovo snimaju.
+    <Fact>
+    Public Sub PraznaOpcionaPolja_VoziloBezPrikoliceIspravaBezMRN()
+        Dim broj = Snimljena(1).BrojDokumenta
+        Dim vozila As New DSSpecifikacijaVozila
+        vozila.SpecifikacijaVozila.AddSpecifikacijaVozilaRow(broj, 1, "BG-1", Nothing, "RS")
+        jci.SnimiSpecifikacijuVozila(broj, vozila)
+        jci.SnimiSpecifikacijuVozila(broj, jci.UcitajSpecifikacijuVozila(broj))
+        Dim sz As New clsSazetaData
+        Dim sd As New clsSazetaDeklaracija With {.Opis = "SD", .Postupak = 1, .Datum = Date.Today}
+        sz.SnimiSazetuDeklaraciju(sd)
+        sz.SnimiSpecifikacijuVozila(sd.BrojDokumenta, vozila)
+
+        Sql("INSERT INTO SpecifikacijaIsprava (BrojDeklaracije, RBNaimenovanje, RedniBroj, CarinskaIspostava, VrstaIsprave, BrojIsprave, Godina, Naimenovanje, BrutoMasa, BrojKoleta) " &
+            "VALUES ('" & broj & "', 1, 1, '10010', 'N380', 'F-1', '2026', 1, 2.5, 1)")
+        jci.SnimiSpecifikacijuIsprava(jci.UcitajSpecifikacijuIsprava(broj, 1))
+        Assert.Equal("", CStr(Sql("SELECT MRN FROM SpecifikacijaIsprava WHERE BrojDeklaracije = '" & broj & "'")))
     End Sub
 
     <Fact>

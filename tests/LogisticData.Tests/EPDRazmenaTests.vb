@@ -27,6 +27,24 @@ Public Class EPDRazmenaTests
         Assert.Equal({"R-1", "R-2", "R-6"}, brojevi.Where(Function(b) b.StartsWith("R-")).OrderBy(Function(b) b))
     End Sub
 
+    ' Deklaracija snimljena jednom ima tip za razmenu; deklaracija i sazeta ne dele brojeve, pa se stanje jedne
+    ' ne mesa sa drugom.
+    <Fact>
+    Public Sub NovaDeklaracijaISazeta_URazmeniSvakaPodSvojimBrojem()
+        Dim d As New Documents.clsDeklaracija With {.Opis = "Razmena"}
+        Call New clsJCIData().SnimiDeklaraciju(d)
+        Dim s As New Documents.clsSazetaDeklaracija With {.Opis = "Razmena", .Postupak = 1}
+        Call New clsSazetaData().SnimiSazetuDeklaraciju(s)
+        Sql("UPDATE Deklaracija SET EPDStatus = 3 WHERE BrojDokumenta = '" & d.BrojDokumenta & "'")
+        Sql("UPDATE SazetaDeklaracija SET EPDStatus = 3 WHERE BrojDokumenta = '" & s.BrojDokumenta & "'")
+        Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM Deklaracija d JOIN SazetaDeklaracija s ON s.BrojDokumenta = d.BrojDokumenta")))
+        Dim brojevi = Function() razmena.GetCustDocs().vDokumentacija.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("BrojDokumenta"))).ToList()
+        Assert.Contains(s.BrojDokumenta, brojevi())
+        razmena.SaveCustDocStatus(s.BrojDokumenta, 5)
+        Assert.Contains(d.BrojDokumenta, brojevi())
+        Assert.DoesNotContain(s.BrojDokumenta, brojevi())
+    End Sub
+
     <Fact>
     Public Sub GetCustumsDocument_IGetSummDecl()
         Sql("INSERT INTO Deklaracija (BrojDokumenta, Opis) VALUES ('R-7', N'Uvoz')")

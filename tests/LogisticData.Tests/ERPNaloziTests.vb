@@ -40,6 +40,15 @@ Public Class ERPNaloziTests
         Assert.NotEqual(broj, NoviNalogSS("OJ-N").NalogSS(0).BrojNaloga)
     End Sub
 
+    ' Nalog iz ERP-a nema ERPStatus, BrojJCI, NaTockovima ni BrojPrijaveVozila; ucitan se ponovo snima.
+    <Fact>
+    Public Sub NalogSSIzERPa_UcitanSePonovoSnima()
+        Dim broj = NoviNalogSS("OJ-Z").NalogSS(0).BrojNaloga
+        Dim podaci As New clsNalogSSData
+        podaci.SnimiNalogKomercijala(podaci.UcitajNalog(broj))
+        Assert.Equal("", CStr(Sql("SELECT BrojJCI FROM NalogSS WHERE BrojNaloga = '" & broj & "'")))
+    End Sub
+
     <Fact>
     Public Sub DajNalogSSMaxBroj_NajveciBrojKomercijalnogNaloga()
         NoviNalogSS("OJ-M", "SS-249000017")

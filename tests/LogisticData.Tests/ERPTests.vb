@@ -132,6 +132,12 @@ Public Class ERPTests
         Assert.Equal(1, uListi())
         ERP.PotvrdiSlanjeDeklaracije("ERP-2")
         Assert.Equal(2, CInt(Sql("SELECT ERPStatus FROM Deklaracija WHERE BrojDokumenta = 'ERP-2'")))
+
+        ' sazeta deklaracija snimljena u programu, obelezena za ERP
+        Dim sazeta As New Documents.clsSazetaDeklaracija With {.Opis = "Lokalna", .Postupak = 1}
+        Call New clsSazetaData().SnimiSazetuDeklaraciju(sazeta)
+        ERP.ObeleziSazetuZaERP(sazeta.BrojDokumenta)
+        Assert.Single(ERP.DajListuDokumenataERP().vDokumentacija.Select("BrojDokumenta = '" & sazeta.BrojDokumenta & "'"))
     End Sub
 
     <Fact>
@@ -155,6 +161,9 @@ Public Class ERPTests
             Dim n = ds.SazetaDeklaracijaNaimenovanje.NewSazetaDeklaracijaNaimenovanjeRow()
             n.BrojDeklaracije = "SD-1" : n.RedniBroj = rb : n.RUB8P1 = "Red " & rb
             Red(n)
+            Dim v = ds.SpecifikacijaVozilaSD.NewSpecifikacijaVozilaSDRow()
+            v.BrojDeklaracije = "SD-1" : v.RedniBroj = rb : v.RegBroj = "NS-" & rb
+            Red(v)
         Next
         ERP.SnimiSazetuDeklaraciju(ds)
         ds.SazetaDeklaracija(0).Opis = "Izmena"
@@ -166,11 +175,40 @@ Public Class ERPTests
         Assert.Equal("Izmena", izvoz.SazetaDeklaracija(0).Opis)
         Assert.Equal(2, izvoz.SazetaDeklaracijaNaimenovanje.Count)
         Assert.Equal("Drugi", izvoz.SazetaDeklaracijaNaimenovanje.FindByBrojDeklaracijeRedniBroj("SD-1", 2).RUB8P1)
+        Assert.Equal(2, izvoz.SpecifikacijaVozilaSD.Count)
         Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM SazetaDeklaracija WHERE BrojDokumenta = 'SD-1'")))
 
         ERP.ObeleziSazetuZaERP("SD-1")
         Assert.Equal(1, CInt(Sql("SELECT ERPStatus FROM SazetaDeklaracija WHERE BrojDokumenta = 'SD-1'")))
         ERP.PotvrdiSlanjeSazete("SD-1")
         Assert.Equal(2, CInt(Sql("SELECT ERPStatus FROM SazetaDeklaracija WHERE BrojDokumenta = 'SD-1'")))
+    End Sub
+
+    ' Svaki DCV se skracuje na broj svojih redova DCVBIS, kod izmene i kod nove deklaracije.
+    <Fact>
+    Public Sub SnimiDeklaraciju_DCVBISSeSkracujePoSvomDCV()
+        Dim ds = Deklaracija("ERP-3")
+        For Each broj In {"DCV-A", "DCV-B"}
+            Dim d = ds.DCV.NewDCVRow()
+            d.ID = ds.DCV.Count + 1 : d.BrojDokumenta = broj : d.BrojOriginalDokumenta = "ERP-3"
+            Red(d)
+            For rb = 1 To 2
+                Dim b = ds.DCVBIS.NewDCVBISRow()
+                b.BrojDokumenta = broj : b.RedniBroj = rb
+                Red(b)
+            Next
+        Next
+        ERP.SnimiDeklaraciju(ds)
+        Dim redova = Function(broj As String) CInt(Sql("SELECT COUNT(*) FROM DCVBIS WHERE BrojDokumenta = '" & broj & "'"))
+        ds.DCVBIS.FindByBrojDokumentaRedniBroj("DCV-A", 2).Delete()
+        ds.AcceptChanges()
+        ERP.SnimiDeklaraciju(ds)
+        Assert.Equal({1, 2}, {redova("DCV-A"), redova("DCV-B")})
+
+        Sql("DELETE Deklaracija WHERE BrojDokumenta = 'ERP-3'")
+        ds.DCVBIS.FindByBrojDokumentaRedniBroj("DCV-B", 2).Delete()
+        ds.AcceptChanges()
+        ERP.SnimiDeklaraciju(ds)
+        Assert.Equal({1, 1}, {redova("DCV-A"), redova("DCV-B")})
     End Sub
 End Class

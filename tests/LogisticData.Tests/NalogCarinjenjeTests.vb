@@ -43,6 +43,20 @@ Public Class NalogCarinjenjeTests
         Assert.Equal("A", Podaci.UcitajNalog(id, True).NalogCarinjenjeStavka(0).BrojFakture)
     End Sub
 
+    ' Nalog snimljen lokalno (bez statusa) ide na listu za ERP dok se slanje ne potvrdi.
+    <Fact>
+    Public Sub SnimiNalog_NoviNalogIdeNaListuZaERP()
+        Dim ds = NoviNalog(1)
+        ds.NalogCarinjenje(0).TipNaloga = 1
+        Podaci.SnimiNalog(ds)
+        Dim id = ds.NalogCarinjenje(0).NalogID
+        Dim erp As New clsERPData
+        Dim naListi = Function() erp.DajListuNalogaERP().vNalogCarinjenje.Select("Broj = '" & id & "'").Length
+        Assert.Equal(1, naListi())
+        erp.PotvrdiSlanjeNaloga(id)
+        Assert.Equal(0, naListi())
+    End Sub
+
     <Fact>
     Public Sub UcitajNalog_SnimljenoSortiranoUvekSortira()
         Dim ds = NoviNalog(2, True)

@@ -37,6 +37,9 @@ Public Class PodesavanjeTests
         Assert.Equal("Pocetno", Podaci.UcitajOsnovnaPodesavanja().OsnovnaPodesavanja(0).NazivPreduzeca)
         Assert.Equal("OJ-P", New clsOrgJedData().UcitajDefaultOrgJedinicu().OrgJed(0).OrgJedID)
         Assert.Single(New clsKorisnikData().UcitajKorisnickiNalog("k-adm", "adm").vKorisnik)
+        ' jedinica bez verzije dobija 0, pa uskladjivanje sa ERP-om moze da pocne
+        Assert.Equal(0, CInt(Sql("SELECT VerID FROM OrgJed WHERE OrgJedID = 'OJ-P'")))
+        Call New clsERPData().DajOrgJedMaxVerziju()
     End Sub
 
     <Fact>
