@@ -71,7 +71,7 @@ Public Class CryptoClass
             Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
             Return encoding.GetString(ms.ToArray())
         Catch ex As System.Exception
-            Return ex.Message
+            Throw
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class CryptoClass
             cs.FlushFinalBlock()
             Return Convert.ToBase64String(ms.ToArray())
         Catch ex As System.Exception
-            Return ex.Message
+            Throw
         End Try
     End Function
 

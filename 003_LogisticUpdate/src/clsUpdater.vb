@@ -223,7 +223,11 @@ Public Class clsUpdater
         Catch ex As Exception
             _backgroundWorker.ReportProgress(0, New ProgressState("error", ex.Message))
             'Ako je došlo do greške vrati backup programskih fajlova
-            If ProgFajlovi IsNot Nothing Then RollbackProgramskiFajlovi(ProgFajlovi)
+            Try
+                If ProgFajlovi IsNot Nothing Then RollbackProgramskiFajlovi(ProgFajlovi)
+            Catch exRollback As Exception
+                _backgroundWorker.ReportProgress(0, New ProgressState("error", exRollback.Message))
+            End Try
             _backgroundWorker.ReportProgress(0, New ProgressState("status", "Ažuriranje završeno!" & vbCrLf & "POSTOJE GREŠKE!"))
             _backgroundWorker.ReportProgress(0, New ProgressState("end", vbCrLf & vbCrLf & "Ažuriranje programa nije završeno!" & vbCrLf))
         Finally
@@ -344,8 +348,10 @@ Public Class clsUpdater
 
             DestinationFajl = UpdateDirektorijum & NLL.InnerText
 
-            System.IO.File.Copy(SourceFajl, DestinationFajl, True)
-            _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Uspešno rollback-ovan fajl " & NLL.InnerText & "!" & vbCrLf))
+            If System.IO.File.Exists(SourceFajl) Then
+                System.IO.File.Copy(SourceFajl, DestinationFajl, True)
+                _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Uspešno rollback-ovan fajl " & NLL.InnerText & "!" & vbCrLf))
+            End If
             _backgroundWorker.ReportProgress(Counter, New ProgressState("increasecount", ""))
             Counter += 1
         Next
@@ -1110,8 +1116,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(Akcize.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje akciza..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole Akciza table with the rows of the XML file. An empty file table
@@ -1144,8 +1152,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(ati, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1161,8 +1171,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(Sifarnik.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje šifarnika..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole Sifarnik table with the rows of the XML file.
@@ -1198,8 +1210,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(si, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1214,8 +1228,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(PPDazbine.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje pp dažbina..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole PPDazbine table with the rows of the XML file.
@@ -1243,8 +1259,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(ppd, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1260,8 +1278,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(SezonskeStope.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje sezonskih stopa..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole SezonskeStope table with the rows of the XML file.
@@ -1289,7 +1309,9 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(sst, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1304,8 +1326,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(Povlastice.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje povlastica..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole Povlastice table with the rows of the XML file.
@@ -1334,8 +1358,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(pov, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1350,8 +1376,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(Kvote.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje kvota..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole Kvota table with the rows of the XML file.
@@ -1382,8 +1410,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(kv, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1398,8 +1428,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(KoletarnaTaksa.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje koletarne takse..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole KoletarnaTaksa table with the rows of the XML file.
@@ -1429,8 +1461,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(ko, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1447,8 +1481,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(DSPosebneOznake.TipPosebneOznake.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje posebnih oznaka..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
         Dim oznake As Integer = 1
 
         Try
@@ -1496,8 +1532,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(oznake, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             ' The number counts rows across both tables. With 10 types and a failure on the 3rd
             ' item row, the message says "Stavka 13".
             Throw New System.Exception(ex.Message & vbCrLf & "Stavka " & oznake.ToString())
@@ -1515,8 +1553,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(NaknadaRezerve.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje naknade za rezerve..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole NaknadaRezerve table with the rows of the XML file.
@@ -1543,8 +1583,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(na, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1559,8 +1601,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(NaknadaEE.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje naknade za energ. efikasnost..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole NaknadaEE table with the rows of the XML file.
@@ -1587,8 +1631,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(ne, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1603,8 +1649,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(NaknadaEkoTaksa.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje naknade za eko taksu..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole NaknadaEkoTaksa table with the rows of the XML file.
@@ -1631,8 +1679,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(net, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1647,8 +1697,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(Otrovi.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje liste otrova..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole Otrovi table with the rows of the XML file.
@@ -1677,8 +1729,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(ot, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             Bloker.Close()
@@ -1693,8 +1747,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(ZemljeEU.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje zemalja EU..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole ZemljeEU table with the rows of the XML file.
@@ -1718,8 +1774,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(zeu, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
         End Try
@@ -1732,8 +1790,10 @@ Public Class clsUpdater
         _backgroundWorker.ReportProgress(ZemljeEAEU.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje zemalja EAEU..." & vbCrLf))
 
         Bloker.Open()
+        Dim tran As SqlTransaction = Bloker.BeginTransaction()
         Motor.CommandType = CommandType.Text
         Motor.Connection = Bloker
+        Motor.Transaction = tran
 
         Try
             ' Replaces the whole ZemljeEAEU table with the rows of the XML file.
@@ -1758,8 +1818,10 @@ Public Class clsUpdater
             Next
 
             _backgroundWorker.ReportProgress(zeu, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            tran.Commit()
 
         Catch ex As Exception
+            tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
         End Try

@@ -263,4 +263,66 @@ Public Class UpdaterTests
         Assert.Equal({2}, Brojevi("ResetujBrojac"))
     End Sub
 
+    ''' <summary>
+    ''' The update adds Novi.dll, which has no backup. A failing script still brings back the replaced
+    ''' files on both sides of it, and the run ends.
+    ''' </summary>
+    <Fact>
+    Public Sub RollbackPreskaceFajlKojiJeUpdateDodao()
+        For Each f As String In {"Stari1.dll", "Novi.dll", "Stari2.dll"}
+            If f <> "Novi.dll" Then File.WriteAllText(Path.Combine(_program, f), "staro")
+            File.WriteAllText(Path.Combine(_izmene, f), "novo")
+        Next
+        File.WriteAllText(Path.Combine(_izmene, "s.sql"), "INSERT INTO NemaTabele (A) VALUES (1)")
+
+        Dim kraj As String = Pokreni("<Fajl>Stari1.dll</Fajl><Fajl>Novi.dll</Fajl><Fajl>Stari2.dll</Fajl><SQLScript>s.sql</SQLScript>",
+                                     True, True, False, False)
+
+        Assert.Contains("nije završeno!", kraj)
+        Assert.Equal("staro", File.ReadAllText(Path.Combine(_program, "Stari1.dll")))
+        Assert.Equal("staro", File.ReadAllText(Path.Combine(_program, "Stari2.dll")))
+    End Sub
+
+    ''' <summary>
+    ''' A row the insert rejects (an amount beyond money, a date before 1753, an empty row of
+    ''' poisons) leaves each code table with the rows it had.
+    ''' </summary>
+    <Fact>
+    Public Sub NeuspeoRedOstavljaStariSifarnik()
+        Dim fajlovi As New Dictionary(Of String, DataSet) From {
+            {"Akcize", New DSAkcize}, {"Sifarnik", New DSSifarnik}, {"PPDazbine", New DSPPDazbine},
+            {"SezonskeStope", New DSSezonskeStope}, {"Povlastice", New DSPovlastice},
+            {"KoletarnaTaksa", New DSKoletarnaTaksa}, {"NaknadaRezerve", New DSNaknadaRezerve},
+            {"NaknadaEE", New DSNaknadaEE}, {"NaknadaEkoTaksa", New DSNaknadaEkoTaksa}, {"Otrovi", New DSOtrovi}}
+        For Each f As KeyValuePair(Of String, DataSet) In fajlovi
+            Dim t As DataTable = f.Value.Tables(0)
+            Dim kolone As IEnumerable(Of DataColumn) = t.Columns.Cast(Of DataColumn)()
+            Upit("DELETE " & t.TableName)
+            Upit("INSERT INTO " & t.TableName & " (" & String.Join(",", kolone.Select(Function(k) k.ColumnName)) & ") VALUES (" &
+                 String.Join(",", kolone.Select(Function(k) If(k.DataType Is GetType(Date), "'2024-01-15'", "'7'"))) & ")")
+            Dim red As DataRow = t.NewRow()
+            For Each k As DataColumn In kolone.Where(Function(x) Not x.AllowDBNull)
+                red(k) = If(k.DataType Is GetType(String), CObj("7"), If(k.DataType Is GetType(Date), CObj(#1/1/1000#),
+                         If(k.DataType Is GetType(Decimal), CObj(1E+16D), Convert.ChangeType(7, k.DataType))))
+            Next
+            t.Rows.Add(red)
+            f.Value.WriteXml(Path.Combine(_izmene, f.Key & ".xml"))
+
+            Dim kraj As String = Pokreni("", False, False, True, False)
+
+            File.Delete(Path.Combine(_izmene, f.Key & ".xml"))
+            Assert.Contains("nije završeno!", kraj)
+            Assert.Equal(t.TableName & " 1", t.TableName & " " & CInt(Upit("SELECT COUNT(*) FROM " & t.TableName)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SifrovanjeSaLosimKljucemBacaGresku()
+        Dim c As New CryptoClass()
+        Assert.Equal("tekst", c.Decrypt(c.Encrypt("tekst", "kljuc123"), "kljuc123"))
+        Assert.ThrowsAny(Of Exception)(Function() c.Encrypt("tekst", "k"))
+        Assert.ThrowsAny(Of Exception)(Function() c.Decrypt(c.Encrypt("tekst", "kljuc123"), "k"))
+        Assert.ThrowsAny(Of Exception)(Function() c.Decrypt("nije base64!", "kljuc123"))
+    End Sub
+
 End Class
