@@ -40,7 +40,11 @@ Public Class DataGridEx
 		Try
 			' The column width comes from the first table style. Any failure here, such as no
 			' table style or a header hit, lands in the Catch and hides the tooltip.
-			If Me.CreateGraphics.MeasureString(Me(hti.Row, hti.Column), Me.Font).Width() > Me.TableStyles(0).GridColumnStyles(hti.Column).Width Then
+			Dim sirina As Single
+			Using g As Graphics = Me.CreateGraphics
+				sirina = g.MeasureString(Me(hti.Row, hti.Column), Me.Font).Width()
+			End Using
+			If sirina > Me.TableStyles(0).GridColumnStyles(hti.Column).Width Then
 				If ttip.Active Then
 					' While the pointer stays over the same cell, the tooltip is left as it
 					' is.

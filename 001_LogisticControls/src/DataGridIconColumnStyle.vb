@@ -92,7 +92,9 @@ Public Class DataGridIconColumnStyle
 	End Sub
 	Protected Overrides Sub Paint(ByVal g As System.Drawing.Graphics, ByVal bounds As System.Drawing.Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal alignToRight As Boolean)
 		' Without brushes, the background comes from the table style's BackColor.
-		Paint(g, bounds, source, rowNum, New SolidBrush(Me.DataGridTableStyle.BackColor), Brushes.Blue, alignToRight)
+		Using Pozadina As New SolidBrush(Me.DataGridTableStyle.BackColor)
+			Paint(g, bounds, source, rowNum, Pozadina, Brushes.Blue, alignToRight)
+		End Using
 	End Sub
 	Private Sub DataGridIconColumnStyle_WidthChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.WidthChanged
 		If _FixedWidth > 0 Then Width = _FixedWidth
@@ -117,6 +119,7 @@ Public Class DataGridIconColumnStyle
 			Dim selectionBrush As SolidBrush =
 			  New SolidBrush(Me.DataGridTableStyle.SelectionBackColor)
 			g.FillRectangle(selectionBrush, bounds)
+			selectionBrush.Dispose()
 		Else
 			g.FillRectangle(backBrush, bounds)
 		End If

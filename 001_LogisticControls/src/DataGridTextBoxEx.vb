@@ -187,14 +187,14 @@ Public Class DataGridTextBoxEx : Inherits TextBox
   End Sub
 
   ''' <summary>
-  ''' Allowed keys are digits, backspace, Enter and one '-' in any position. A separator is allowed
-  ''' only once, only after some text, and only when decimals are set.
+  ''' Allowed keys are digits, backspace, Enter, Ctrl+C/V/X and one '-' in any position. A separator
+  ''' is allowed only once, only after some text, and only when decimals are set.
   ''' </summary>
   Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
     If Me._NumberOnly Then
       Dim c As Integer = Asc(e.KeyChar)
       Select Case c
-        Case 48 To 57, 8, 13   ' Digits, backspace and enter are OK
+        Case 48 To 57, 8, 13, 3, 22, 24   ' Digits, backspace, enter and Ctrl+C/V/X are OK
         Case 45   ' dash 
           If InStr(Me.Text, "-") <> 0 Then c = 0 'Minus 
         Case 46, 44   ' period or comma 
@@ -208,6 +208,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
         e.Handled = False
       End If
     End If
+    MyBase.OnKeyPress(e)
   End Sub
 
   Private Sub TextBoxEx_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -247,7 +248,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
       'HOME KEY
       If m.Msg <> 257 Then Me.Select(0, 0)
       Return True
-    ElseIf m.WParam.Equals(New System.IntPtr(39)) And m.LParam.ToString <> 393217 Then
+    ElseIf m.WParam.Equals(New System.IntPtr(39)) And m.LParam.ToString <> 2621441 Then
       'Right Arrow KEY
       If Me.SelectionStart < Me.Text.Length And Me.SelectionLength < Me.Text.Length Then
         If m.Msg <> 257 Then Me.Select(Me.SelectionStart + 1, 0)

@@ -59,8 +59,8 @@ Public Class DataGridTextBoxExColumn : Inherits DataGridColumnStyle
   Protected Overrides Function Commit(ByVal dataSource As System.Windows.Forms.CurrencyManager, ByVal rowNum As Integer) As Boolean
     ' Hide the edit control.
     Me.TekstBox.Bounds = Rectangle.Empty
-    ' Add a handler for the TextChanged event.
-    AddHandler Me.TekstBox.TextChanged, AddressOf Me.TekstBoxTextChanged
+    ' Remove the TextChanged handler; Edit adds it again.
+    RemoveHandler Me.TekstBox.TextChanged, AddressOf Me.TekstBoxTextChanged
 
     If Not (Me.isEditing) Then
       Return True
@@ -105,6 +105,9 @@ Public Class DataGridTextBoxExColumn : Inherits DataGridColumnStyle
           End If
           Me.TekstBox.Focus()
           Me.TekstBox.SelectAll()
+          ' The grid calls Edit again without a Commit (on scrolling, for example), so the
+          ' handler is removed first to keep just one.
+          RemoveHandler Me.TekstBox.TextChanged, AddressOf Me.TekstBoxTextChanged
           AddHandler Me.TekstBox.TextChanged, AddressOf Me.TekstBoxTextChanged
         Else
           Me.TekstBox.Text = text

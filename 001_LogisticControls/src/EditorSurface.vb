@@ -234,7 +234,7 @@ Public Class EditorSurface
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         MyBase.OnPaint(e)
         ' Width - 1 and Height - 1 keep the right and bottom border lines inside the client area.
-        e.Graphics.DrawRectangle(New Pen(Color.Gray), 0, 0, Width - 1, Height - 1)
+        e.Graphics.DrawRectangle(Pens.Gray, 0, 0, Width - 1, Height - 1)
     End Sub
 
     ''' <summary>

@@ -21,9 +21,9 @@ Partial Friend Class FancyButton
             Return _Selected
         End Get
         Set(ByVal value As Boolean)
-            ' Changing this does not repaint; the new colours show at the next repaint, such
-            ' as a hover change or a resize.
+            ' The button is repainted at once in the new colours.
             _Selected = value
+            Me.Invalidate()
         End Set
     End Property
     Private _Hover As Boolean

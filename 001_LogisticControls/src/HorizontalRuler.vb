@@ -28,6 +28,8 @@ Public Class HorizontalRuler
         Dim UkupnoMilimetra As Integer = CInt(Width / _Razmera * 2.0)
 
         Dim j As Integer
+        Dim olovka As New Pen(ForeColor, 1)
+        Dim cetka As New SolidBrush(ForeColor)
 
         ' Step 5 puts a tick every 2.5 mm.
         For i As Integer = 0 To UkupnoMilimetra Step 5
@@ -39,15 +41,18 @@ Public Class HorizontalRuler
             If i Mod 2 = 0 Then
                 If i Mod 4 = 0 Then
                     Dim t As Graphics = CreateGraphics()
-                    g.DrawLine(New Pen(ForeColor, 1), j, 1, j, 18)
-                    g.DrawString(CStr(i / 20.0), Font, New SolidBrush(ForeColor), j, 0)
+                    t.Dispose()
+                    g.DrawLine(olovka, j, 1, j, 18)
+                    g.DrawString(CStr(i / 20.0), Font, cetka, j, 0)
                 Else
-                    g.DrawLine(New Pen(ForeColor, 1), j, 15, j, 18)
+                    g.DrawLine(olovka, j, 15, j, 18)
                 End If
             Else
-                g.DrawLine(New Pen(ForeColor, 1), j, 17, j, 18)
+                g.DrawLine(olovka, j, 17, j, 18)
             End If
         Next
+        olovka.Dispose()
+        cetka.Dispose()
     End Sub
 
     Private Function MilimeterToPixelWidth(value As Double, gr As Graphics) As Integer

@@ -67,6 +67,7 @@ Public Class Line
         Else
             grafika.DrawLine(pen, 0, _Sirina \ 2, Me.Width, _Sirina \ 2)
         End If
+        pen.Dispose()
 
 
     End Sub

@@ -6,6 +6,9 @@ Imports System.Runtime.InteropServices
 
 Public Class SplitterEx
 
+    ' The background made by DrawSplitter, let go when the next one replaces it.
+    Private _Pozadina As Bitmap
+
     Public Sub New()
         MyBase.New()
 
@@ -56,11 +59,16 @@ Public Class SplitterEx
 
                 ' The light colour starts at the origin. The gradient runs top to bottom for
                 ' Top or Bottom docking, otherwise left to right.
-                g.FillRectangle(New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(BigAdjustX, BigAdjustY), Color.FromArgb(220, 235, 255), Color.FromArgb(136, 175, 228)), New Rectangle(0, 0, Width, Height))
+                Using Gradijent As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(BigAdjustX, BigAdjustY), Color.FromArgb(220, 235, 255), Color.FromArgb(136, 175, 228))
+                    g.FillRectangle(Gradijent, New Rectangle(0, 0, Width, Height))
+                End Using
 
                 g.DrawImage(Splitter, New Rectangle(AdjustX, AdjustY, Splitter.Width, Splitter.Height))
+                Splitter.Dispose()
                 g.Dispose()
                 BackgroundImage = tbmp
+                If _Pozadina IsNot Nothing Then _Pozadina.Dispose()
+                _Pozadina = tbmp
             End If
         Catch ex As Exception
             ' Any failure, such as a missing resource, shows a message box on every resize.
@@ -371,8 +379,8 @@ Public Class TextBoxEx
         If _NumberOnly Then
             a = Asc(e.KeyChar)
             Select Case a
-                Case 48 To 57, 8
-                    'prihvatljivo
+                Case 48 To 57, 8, 3, 22, 24
+                    'prihvatljivo (Ctrl+C, Ctrl+V i Ctrl+X takodje)
                 Case 13
                     'enter, ovo bi trebalo da foru napradi u slucaju da je uglavljen parent control
                     'prihvatljivo
@@ -402,6 +410,7 @@ Public Class TextBoxEx
                 e.Handled = False
             End If
         End If
+        MyBase.OnKeyPress(e)
     End Sub
     Private Sub TextBoxEx_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode

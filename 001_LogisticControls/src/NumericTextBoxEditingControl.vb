@@ -79,11 +79,11 @@ Public Class NumericTextBoxEditingControl
         ' NumericTextBox Stuff to make sure that numbers, "-", ","
         ' backspace & delete are entered!
         Dim keyChar As Integer
-        ' Character codes: 48 to 57 are digits, 8 is backspace, 13 is Enter, 45 is minus, 46 is
-        ' the period and 44 is the comma.
+        ' Character codes: 48 to 57 are digits, 8 is backspace, 13 is Enter, 3, 22 and 24 are
+        ' Ctrl+C, Ctrl+V and Ctrl+X, 45 is minus, 46 is the period and 44 is the comma.
         keyChar = Asc(e.KeyChar)
         Select Case keyChar
-            Case 48 To 57, 8, 13
+            Case 48 To 57, 8, 13, 3, 22, 24
             Case 45
                 ' Only one minus sign is allowed, but its position is not checked. InStr returns 0
                 ' when the character is absent, so any other result means one is already there.
@@ -107,6 +107,7 @@ Public Class NumericTextBoxEditingControl
         Else
             e.Handled = False
         End If
+        MyBase.OnKeyPress(e)
     End Sub
     ''' <summary>
     ''' Message 258 is WM_CHAR. Returning True consumes the Enter character (single-line only) and

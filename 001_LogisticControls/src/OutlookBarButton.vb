@@ -251,7 +251,9 @@ Public Class OutlookbarButton
         e.Graphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         DrawImage(e.Graphics)
         DrawText(e.Graphics)
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(3, 56, 148), 1), 0, 0, Me.Width - 1, 0)
+        Using Linija As New Pen(Color.FromArgb(3, 56, 148), 1)
+            e.Graphics.DrawLine(Linija, 0, 0, Me.Width - 1, 0)
+        End Using
     End Sub
     Private Sub DrawImage(ByVal g As Graphics)
         If Not LargeImage Is Nothing Then
@@ -281,7 +283,9 @@ Public Class OutlookbarButton
         End If
 
         'Draw the gradient
-        g.FillRectangle(New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), cStart, cEnd), New RectangleF(0, 0, Me.Width, Me.Height))
+        Using Gradijent As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), cStart, cEnd)
+            g.FillRectangle(Gradijent, New RectangleF(0, 0, Me.Width, Me.Height))
+        End Using
     End Sub
 
     Private Sub DrawText(ByVal g As Graphics)
@@ -290,7 +294,7 @@ Public Class OutlookbarButton
         ' With Height 32 and text height 13 this gives 16 - 6.5 = 9.5, which CInt rounds to 10.
         Dim iHeight As Integer = CInt(Me.Height / 2 - sz.Height / 2)
         ' X = 36 leaves room for the 24 pixel image that starts at x = 4.
-        g.DrawString(ButtonText, Font, New SolidBrush(System.Drawing.Color.Black), 36, CSng(iHeight))
+        g.DrawString(ButtonText, Font, Brushes.Black, 36, CSng(iHeight))
     End Sub
 
 #End Region

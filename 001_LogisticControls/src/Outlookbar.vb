@@ -78,13 +78,18 @@ Public Class OutlookBar
         Dim img As New Bitmap(pnlTop.Width, pnlTop.Height)
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(img)
 
-        g.FillRectangle(New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, pnlTop.Height), Gradient1, Gradient2), New RectangleF(0, 0, pnlTop.Width, pnlTop.Height))
-        ' The black copy, offset by one pixel, sits under the white text as a shadow.
-        g.DrawString(text, New Font("Arial", 12, FontStyle.Bold), New SolidBrush(Color.Black), 1, 3)
-        g.DrawString(text, New Font("Arial", 12, FontStyle.Bold), New SolidBrush(Color.White), 0, 2)
+        Using Gradijent As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, pnlTop.Height), Gradient1, Gradient2), Slova As New Font("Arial", 12, FontStyle.Bold)
+            g.FillRectangle(Gradijent, New RectangleF(0, 0, pnlTop.Width, pnlTop.Height))
+            ' The black copy, offset by one pixel, sits under the white text as a shadow.
+            g.DrawString(text, Slova, Brushes.Black, 1, 3)
+            g.DrawString(text, Slova, Brushes.White, 0, 2)
+        End Using
 
         g.Dispose()
+        ' The previous picture was made here too, so it is let go once replaced.
+        Dim staraSlika As Image = pnlTop.BackgroundImage
         pnlTop.BackgroundImage = img
+        If staraSlika IsNot Nothing Then staraSlika.Dispose()
         _CurrentText = text
     End Sub
 
@@ -94,14 +99,16 @@ Public Class OutlookBar
     Private Sub PaintSplitter()
         Dim img As New Bitmap(Splitter1.Width, Splitter1.Height)
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(img)
-        g.FillRectangle( _
-            New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Splitter1.Height), Color.FromArgb(89, 135, 214), Color.FromArgb(3, 56, 148)), _
-            New Rectangle(0, 0, Splitter1.Width, Splitter1.Height))
+        Using Gradijent As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Splitter1.Height), Color.FromArgb(89, 135, 214), Color.FromArgb(3, 56, 148))
+            g.FillRectangle(Gradijent, New Rectangle(0, 0, Splitter1.Width, Splitter1.Height))
+        End Using
         ' This centres the grip image. For example, 246 / 2 - 38 / 2 = 104.
         Dim x As Integer = CInt((Splitter1.Width / 2) - (picGrid.Image.Width / 2))
         g.DrawImage(picGrid.Image, New Rectangle(x, 1, picGrid.Image.Width, picGrid.Image.Height))
         g.Dispose()
+        Dim staraSlika As Image = Splitter1.BackgroundImage
         Splitter1.BackgroundImage = img
+        If staraSlika IsNot Nothing Then staraSlika.Dispose()
     End Sub
 
     Public Sub Initialise()
@@ -146,7 +153,9 @@ Public Class OutlookBar
     Private Sub OutlookBar_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' Width - 1 and Height - 1 keep the right and bottom edges inside the control. DockPadding
         ' of 1 leaves this border clear of docked children.
-        e.Graphics.DrawRectangle(New Pen(_FrameColor, 1), New Rectangle(0, 0, Width - 1, Height - 1))
+        Using Okvir As New Pen(_FrameColor, 1)
+            e.Graphics.DrawRectangle(Okvir, New Rectangle(0, 0, Width - 1, Height - 1))
+        End Using
     End Sub
 
     Private Sub ButtonHandler(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -142,29 +142,33 @@ Public Class PrintField
         End Property
         Public ReadOnly Property WidthInMilimeters() As Double
             Get
-                Dim g As Graphics = Parent.CreateGraphics
-                ' Converts pixels to millimetres (1 inch = 25.4 mm) using the parent's DPI. For
-                ' example, 96 pixels at 96 DPI gives 25.4 mm. Parent must not be Nothing.
-                Return RealWidth / g.DpiX * 25.4
+                Using g As Graphics = Parent.CreateGraphics
+                    ' Converts pixels to millimetres (1 inch = 25.4 mm) using the parent's DPI. For
+                    ' example, 96 pixels at 96 DPI gives 25.4 mm. Parent must not be Nothing.
+                    Return RealWidth / g.DpiX * 25.4
+                End Using
             End Get
         End Property
         Public ReadOnly Property HeightInMilimeters() As Double
             Get
-                Dim g As Graphics = Parent.CreateGraphics
-                Return RealHeight / g.DpiY * 25.4
+                Using g As Graphics = Parent.CreateGraphics
+                    Return RealHeight / g.DpiY * 25.4
+                End Using
             End Get
         End Property
 
         Public ReadOnly Property LeftInMilimeters() As Double
             Get
-                Dim g As Graphics = Parent.CreateGraphics
-                Return RealLocation.X / g.DpiX * 25.4
+                Using g As Graphics = Parent.CreateGraphics
+                    Return RealLocation.X / g.DpiX * 25.4
+                End Using
             End Get
         End Property
         Public ReadOnly Property TopInMilimeters() As Double
             Get
-                Dim g As Graphics = Parent.CreateGraphics
-                Return RealLocation.Y / g.DpiY * 25.4
+                Using g As Graphics = Parent.CreateGraphics
+                    Return RealLocation.Y / g.DpiY * 25.4
+                End Using
             End Get
         End Property
 #End Region
@@ -228,8 +232,8 @@ Public Class PrintField
                 rct.Width = Width - 14
                 rct.Height = Height - 14
 
-                e.Graphics.DrawString(Text, Font, New SolidBrush(Color.Black), rct, sf)
-                e.Graphics.DrawRectangle(New Pen(Color.Gray), 7, 7, Width - 14, Height - 14)
+                e.Graphics.DrawString(Text, Font, Brushes.Black, rct, sf)
+                e.Graphics.DrawRectangle(Pens.Gray, 7, 7, Width - 14, Height - 14)
 
             Else
                 Dim rct As RectangleF
@@ -238,9 +242,10 @@ Public Class PrintField
                 rct.Y = 0
                 rct.Width = Width
                 rct.Height = Height
-                e.Graphics.DrawRectangle(New Pen(Color.Gray), 0, 0, Width - 1, Height - 1)
-                e.Graphics.DrawString(Text, Font, New SolidBrush(Color.Black), rct, sf)
+                e.Graphics.DrawRectangle(Pens.Gray, 0, 0, Width - 1, Height - 1)
+                e.Graphics.DrawString(Text, Font, Brushes.Black, rct, sf)
             End If
+            sf.Dispose()
         End Sub
         Private Sub DrawSizeBars(ByVal g As Graphics)
             Dim rct As Rectangle
@@ -290,6 +295,8 @@ Public Class PrintField
             rct.Y = (Height - 6) / 2
             g.FillRectangle(brush, rct)
             g.DrawRectangle(pn, rct)
+            pn.Dispose()
+            brush.Dispose()
         End Sub
         Private Sub ChekIfBarIsBellow(ByVal pt As Point)
             If _resizeMode Then Exit Sub
@@ -439,13 +446,15 @@ Public Class PrintField
 					_currentRect.X += dx
 					_currentRect.Y += dy
 					' If the drag would make the width or height zero or negative, it is not
-					' traced. The previous frame is XOR-erased and this step is dropped.
+					' traced. The previous frame is XOR-erased and this step is dropped; with no
+					' frame on screen, mouse up leaves the field as it is.
 					If _currentRect.Width - dx > 0 And _currentRect.Height - dy > 0 Then
 						_currentRect.Width = currentWidth - dx - 12
 						_currentRect.Height = currentHeight - dy - 12
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -460,6 +469,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -476,6 +486,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -489,6 +500,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -503,6 +515,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -516,6 +529,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -531,6 +545,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -545,6 +560,7 @@ Public Class PrintField
 					Else
 						If _lastRect.Equals(Nothing) = False Then
 							ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
+							_lastRect = New Rectangle
 						End If
 						Exit Sub
 					End If
@@ -592,6 +608,8 @@ Public Class PrintField
             End If
         End Sub
         Public Sub MouseUpAction(ByVal isOut As Boolean)
+            ' A resize is applied only from a frame on screen, the last valid trace.
+            Dim traced As Boolean = Not _lastRect.IsEmpty
             If _lastRect.Equals(Nothing) = False Then
                 ControlPaint.DrawReversibleFrame(_lastRect, Me.BackColor, FrameStyle.Thick)
                 _lastRect = New Rectangle
@@ -603,7 +621,7 @@ Public Class PrintField
                 ' example, a trace at screen (506, 306) with the parent client origin at screen
                 ' (400, 200) gives Location (100, 100).
                 Location = New Point(_currentRect.Location.X - Me.Parent.RectangleToScreen(Parent.ClientRectangle).Location.X - 6, _currentRect.Location.Y - Me.Parent.RectangleToScreen(Parent.ClientRectangle).Location.Y - 6)
-            ElseIf _resizeMode Then
+            ElseIf _resizeMode And traced Then
                 Location = New Point(_currentRect.Location.X - Me.Parent.RectangleToScreen(Parent.ClientRectangle).Location.X - 6, _currentRect.Location.Y - Me.Parent.RectangleToScreen(Parent.ClientRectangle).Location.Y - 6)
                 ' The trace holds the inner size, so the 12-pixel handle margin is added back
                 ' here.
@@ -693,9 +711,9 @@ Public Class PrintField
             End If
         End Sub
         Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
-            ' keyData includes modifier bits, so only unmodified arrows match these cases.
-            ' Returning True makes the arrows reach OnKeyDown instead of moving focus.
-            Select Case keyData
+            ' keyData includes modifier bits; Shift is taken off, so plain and Shift arrows match
+            ' these cases. Returning True makes the arrows reach OnKeyDown instead of moving focus.
+            Select Case keyData And Not Keys.Shift
                 Case Keys.Up
                 Case Keys.Down
                 Case Keys.Left

@@ -66,7 +66,12 @@ Public Class ToolBarEx
             Return _Buttons
         End Get
         Set(ByVal Value As ButtonCollection)
+            ' The add and remove handlers move to the new collection.
+            RemoveHandler _Buttons.ItemAdded, AddressOf Me.ButtonAdded
+            RemoveHandler _Buttons.ItemRemoved, AddressOf Me.ButtonRemoved
             _Buttons = Value
+            AddHandler _Buttons.ItemAdded, AddressOf Me.ButtonAdded
+            AddHandler _Buttons.ItemRemoved, AddressOf Me.ButtonRemoved
         End Set
     End Property
 
@@ -174,12 +179,15 @@ Public Class ToolBarEx
 
 
         ' The vertical gradient runs from BackColor at the top to BackColor2 at the bottom.
-        e.Graphics.FillRectangle(New LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), Me.BackColor, Me.BackColor2), _
-     New RectangleF(0, 0, Me.Width, Me.Height))
+        Using Gradijent As New LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), Me.BackColor, Me.BackColor2)
+            e.Graphics.FillRectangle(Gradijent, New RectangleF(0, 0, Me.Width, Me.Height))
+        End Using
         ' The two lines fill the last two pixel rows: LineColor at Height-2 and LineColor2 at
         ' Height-1.
-        e.Graphics.DrawLine(New Pen(_LineColor, 1), 0, Me.Height - 2, Me.Width, Me.Height - 2)
-        e.Graphics.DrawLine(New Pen(_LineColor2, 1), 0, Me.Height - 1, Me.Width, Me.Height - 1)
+        Using Linija As New Pen(_LineColor, 1), Linija2 As New Pen(_LineColor2, 1)
+            e.Graphics.DrawLine(Linija, 0, Me.Height - 2, Me.Width, Me.Height - 2)
+            e.Graphics.DrawLine(Linija2, 0, Me.Height - 1, Me.Width, Me.Height - 1)
+        End Using
         If (_Image IsNot Nothing) Then
             ' The picture is scaled into a fixed 200-pixel-wide area at the right edge, inset 4
             ' pixels top and bottom. For example, a 40-pixel-high toolbar gives a 200x32 area

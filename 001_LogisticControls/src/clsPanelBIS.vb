@@ -25,6 +25,9 @@ Public Class clsPanelBIS
         ' The image is drawn at a fixed 755 by 1240 starting at (1, 2), whatever the panel size,
         ' and is clipped to the panel.
         e.Graphics.DrawImage(mf, 1, 2, 755, 1240)
+        mf.Dispose()
+        file.Close()
+        hbr.Dispose()
 
     End Sub
 

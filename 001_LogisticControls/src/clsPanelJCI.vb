@@ -26,6 +26,9 @@ Public Class clsPanelJCI
         ' The image is drawn at a fixed 755 by 1240 starting at (0, 2), one pixel left of the BIS
         ' panel, and is clipped to the panel.
         e.Graphics.DrawImage(mf, 0, 2, 755, 1240)
+        mf.Dispose()
+        file.Close()
+        hbr.Dispose()
 
     End Sub
 

@@ -33,6 +33,17 @@ Public Class EditorTests
             Assert.Equal(39.688, polje.WidthInMilimeters, 3)
             Assert.Equal(13.229, polje.HeightInMilimeters, 3)
 
+            ' the top-left handle dragged past the opposite corner and let go there changes nothing
+            Mis(polje, WM_MOUSEMOVE, 2, 2)
+            Mis(polje, WM_LBUTTONDOWN, 2, 2, 1)
+            Mis(polje, WM_MOUSEMOVE, 12, 12, 1)
+            Mis(polje, WM_MOUSEMOVE, 250, 100, 1)
+            Mis(polje, WM_LBUTTONUP, 250, 100)
+            Assert.Equal(New Point(150, 140), polje.RealLocation)
+            Assert.Equal(New Size(150, 50), polje.RealSize)
+            ' Shift+arrow, the keyboard resize, reaches the field as an input key
+            Assert.True(CBool(Pozovi(polje, "IsInputKey", Keys.Shift Or Keys.Right)))
+
             ' a drag that leaves the surface puts nothing down
             Mis(polje, WM_LBUTTONDOWN, 20, 20, 1)
             Mis(polje, WM_MOUSEMOVE, 900, 20, 1)

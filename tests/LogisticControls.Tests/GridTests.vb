@@ -85,6 +85,52 @@ Public Class GridTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ApostrofSeUpisujeUTekst()
+        Dim box As New DataGridTextBoxEx() With {.Text = "ab"}
+        Using f As Form = Forma(box)
+            box.Select(1, 0)
+            ' the apostrophe as Windows sends it: WM_CHAR 39 with the scan code of its key, 0x28
+            Pozovi(box, "WndProc", Message.Create(box.Handle, WM_CHAR, New IntPtr(39), New IntPtr(&H280001)))
+            Assert.Equal("a'b", box.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KolonaDrziJedanRukovalacIzmene()
+        Dim tabela As New DataTable("T")
+        tabela.Columns.Add("A")
+        For i As Integer = 0 To 3
+            tabela.Rows.Add("a" & i)
+        Next
+        Dim kolona As New DataGridTextBoxExColumn() With {.MappingName = "A"}
+        Dim stil As New DataGridTableStyle() With {.MappingName = "T"}
+        stil.GridColumnStyles.Add(kolona)
+        Dim grid As New DataGridEx() With {.Size = New Size(300, 200)}
+        grid.TableStyles.Add(stil)
+        grid.DataSource = tabela
+        ' the column's handlers among the TextChanged handlers of its edit box
+        Dim rukovaoci = Function() As Integer
+                            Dim box As Control = kolona.TextBox
+                            Dim lista = CType(GetType(System.ComponentModel.Component).GetProperty("Events", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(box), System.ComponentModel.EventHandlerList)
+                            Dim kljucevi As New List(Of Object)
+                            Dim t As Type = box.GetType()
+                            While t IsNot Nothing
+                                kljucevi.AddRange(t.GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Where(Function(p) p.FieldType Is GetType(Object)).Select(Function(p) p.GetValue(Nothing)))
+                                t = t.BaseType
+                            End While
+                            Return kljucevi.Select(Function(k) lista(k)).OfType(Of [Delegate]).SelectMany(Function(d) d.GetInvocationList()).Count(Function(d) d.Method.Name = "TekstBoxTextChanged")
+                        End Function
+        Using f As Form = Forma(grid)
+            ' every move commits one cell and edits the next; the grid also edits again without a commit
+            For red As Integer = 0 To 3
+                grid.CurrentCell = New DataGridCell(red, 0)
+            Next
+            Pozovi(kolona, "Edit", grid.BindingContext(tabela), 3, grid.GetCellBounds(3, 0), False, Nothing, True)
+            Assert.Equal(1, rukovaoci())
+        End Using
+    End Sub
+
     Private Class PosebnaCelija
         Inherits NumericTextBoxCell
     End Class

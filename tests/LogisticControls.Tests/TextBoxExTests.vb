@@ -71,4 +71,34 @@ Public Class TextBoxExTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub KeyPressStizeDoDomacina()
+        Dim kutije() As TextBox = {New TextBoxEx() With {.NumberOnly = True}, New DataGridTextBoxEx() With {.NumberOnly = True, .Left = 150},
+                                   New NumericTextBoxEditingControl() With {.Left = 300}}
+        Dim pritisnute As New List(Of Object)
+        For Each k As TextBox In kutije
+            AddHandler k.KeyPress, Sub(s, e) pritisnute.Add(s)
+        Next
+        Using f As Form = Forma(kutije)
+            ' a refused letter too reaches the host's handler
+            For Each k As TextBox In kutije
+                Kucaj(k, "a")
+            Next
+            Assert.Equal(kutije, pritisnute)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KopiranjeILepljenjeProlazeFilter()
+        Dim kutije() As TextBox = {New NumericTextBoxEditingControl(), New TextBoxEx() With {.NumberOnly = True}, New DataGridTextBoxEx() With {.NumberOnly = True}}
+        ' Ctrl+C, Ctrl+V and Ctrl+X arrive as the characters 3, 22 and 24
+        For Each k As TextBox In kutije
+            For Each znak As Integer In {3, 22, 24}
+                Dim e As New KeyPressEventArgs(ChrW(znak))
+                Pozovi(k, "OnKeyPress", e)
+                Assert.False(e.Handled)
+            Next
+        Next
+    End Sub
+
 End Class

@@ -29,6 +29,12 @@ Public Class TrakeTests
             Klik(preklopno, 5, 5)
             Assert.False(preklopno.Pushed)
             Assert.Equal(2, klikovi)
+
+            ' buttons added to a new collection given to Buttons go onto the toolbar too
+            traka.Buttons = New ButtonCollection()
+            Dim novo As New ToolbarButtonEx() With {.Text = "D"}
+            traka.Buttons.Add(novo)
+            Assert.Same(traka, novo.Parent)
         End Using
     End Sub
 
@@ -60,6 +66,12 @@ Public Class TrakeTests
             Klik(strip.Controls(1), 5, 5)
             Assert.Same(dugmad(2), izabrani.Last())
             Assert.True(dugmad(2).OutlookbarItems.Visible)
+            ' choosing another group repaints that small button, now no longer selected
+            Dim malo As Control = strip.Controls(1)
+            Dim osvezavanja As Integer
+            AddHandler malo.Invalidated, Sub(s, e) osvezavanja += 1
+            Klik(dugmad(0), 5, 5)
+            Assert.NotEqual(0, osvezavanja)
             ' dragging up by more than a button brings it back
             Mis(razdelnik, WM_MOUSEMOVE, 10, -40, 1)
             Assert.True(dugmad(2).Visible)
