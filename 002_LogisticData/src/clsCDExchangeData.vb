@@ -134,6 +134,7 @@ Public Class clsCDExchangeData
             cmCommand.ExecuteNonQuery()
 
         Catch exc As Exception
+            Throw New Exception(exc.Message)
         Finally
             cmCommand.Dispose()
             cnLogistic.Close()
@@ -161,6 +162,8 @@ Public Class clsCDExchangeData
     Public Function SetTStatusForCGTDoc(brojDokumenta As String) As DSCGTDoc
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
+        Dim daAdapter As New SqlDataAdapter
+        Dim dtCGTDoc As New DSCGTDoc
         Try
             cmCommand.Connection = cnLogistic
             cnLogistic.Open()
@@ -172,7 +175,13 @@ Public Class clsCDExchangeData
             cmCommand.Parameters.Add("@DocNo", SqlDbType.VarChar).Value = brojDokumenta
             cmCommand.ExecuteNonQuery()
 
+            ' The document's CGTDoc row as it now stands is returned.
+            cmCommand.CommandText = "SELECT * FROM CGTDoc WHERE DocNo = @DocNo"
+            daAdapter.SelectCommand = cmCommand
+            daAdapter.Fill(dtCGTDoc.CGTDoc)
+            Return dtCGTDoc
         Catch exc As Exception
+            Throw New Exception(exc.Message)
         Finally
             cmCommand.Dispose()
             cnLogistic.Close()
@@ -197,6 +206,7 @@ Public Class clsCDExchangeData
             cmCommand.ExecuteNonQuery()
 
         Catch exc As Exception
+            Throw New Exception(exc.Message)
         Finally
             cmCommand.Dispose()
             cnLogistic.Close()

@@ -39,7 +39,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             ' The rethrown exception keeps the failure's message and source as text, but passes on
             ' only the failure's inner exception, not the failure itself.
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
@@ -300,7 +300,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()
@@ -388,7 +388,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()
@@ -422,7 +422,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()
@@ -455,7 +455,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()
@@ -521,8 +521,8 @@ Public Class clsEPDNAPData
             command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = brojDeklaraicje
             command.Parameters.Add("@NAPStatus", SqlDbType.VarChar).Value = napStatus
             ' @NAPPoruka is added on every path, even where the chosen statement does not
-            ' reference it.
-            command.Parameters.Add("@NAPPoruka", SqlDbType.VarChar).Value = napPoruka
+            ' reference it, so a missing message goes as DBNull.
+            command.Parameters.Add("@NAPPoruka", SqlDbType.VarChar).Value = If(napPoruka Is Nothing, DBNull.Value, CObj(napPoruka))
 
             connection.Open()
             command.Connection = connection
@@ -533,7 +533,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()
@@ -566,7 +566,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()
@@ -792,7 +792,7 @@ Public Class clsEPDNAPData
             transaction.Commit()
 
         Catch Exception As Exception
-            transaction.Rollback()
+            If transaction IsNot Nothing Then transaction.Rollback()
             Throw New Exception(Exception.Message + ", " + Exception.Source, Exception.InnerException)
         Finally
             command.Dispose()

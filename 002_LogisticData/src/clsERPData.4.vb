@@ -107,7 +107,7 @@ Partial Public Class clsERPData
 
             tr.Commit()
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             ' The new exception keeps the message and source text. Its inner exception is
             ' ex.InnerException, not ex itself.
             Throw New Exception(ex.Message + ", " + ex.Source, ex.InnerException)
@@ -146,7 +146,7 @@ Partial Public Class clsERPData
 
             tr.Commit()
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message + ", " + ex.Source, ex.InnerException)
         Finally
             Cmmnd.Dispose()
@@ -335,7 +335,7 @@ Partial Public Class clsERPData
 
             tr.Commit()
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message)
         Finally
             Cmmnd.Dispose()
@@ -442,7 +442,7 @@ Partial Public Class clsERPData
 
             tr.Commit()
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message + ", " + ex.Source, ex.InnerException)
         Finally
             Cmmnd.Dispose()

@@ -24,7 +24,7 @@ Partial Public Class clsERPData
       cmd.ExecuteNonQuery()
       tran.Commit()
     Catch ex As Exception
-      tran.Rollback()
+      If tran IsNot Nothing Then tran.Rollback()
       ' The original exception is replaced by a plain Exception whose message has the source
       ' appended. Its inner exception is passed on, but the original's type and stack trace are
       ' not, so callers cannot catch SqlException here.
@@ -56,7 +56,7 @@ Partial Public Class clsERPData
       cmd.ExecuteNonQuery()
       tran.Commit()
     Catch ex As Exception
-      tran.Rollback()
+      If tran IsNot Nothing Then tran.Rollback()
       Throw New Exception(ex.Message + ", " + ex.Source, ex.InnerException)
     Finally
       cmd.Dispose()
@@ -249,7 +249,7 @@ Partial Public Class clsERPData
       tran.Commit()
 
     Catch ex As Exception
-      tran.Rollback()
+      If tran IsNot Nothing Then tran.Rollback()
       Throw New Exception(ex.Message)
     Finally
       cmd.Dispose()
@@ -279,7 +279,7 @@ Partial Public Class clsERPData
       cmd.ExecuteNonQuery()
       tran.Commit()
     Catch ex As Exception
-      tran.Rollback()
+      If tran IsNot Nothing Then tran.Rollback()
       Throw New Exception(ex.Message)
     Finally
       con.Close()

@@ -389,8 +389,10 @@ Partial Public Class clsERPData
             mySQLCmd.CommandType = CommandType.StoredProcedure
             mySQLCmd.CommandText = "usp_SnimiSpecVozilaNalogSS"
 
-            ' Vehicle rows are inserted with their own BrojNaloga value, not the header's.
+            ' Vehicle rows are stamped with the header's order number before insert, as the
+            ' document rows are.
             For Each DSRow As DSNalogSSKomERP.SpecVozilaNalogSSRow In objDSNalog.SpecVozilaNalogSS.Rows
+                DSRow.BrojNaloga = objDSNalog.NalogSS(0).BrojNaloga
                 mySQLCmd.Parameters.Clear()
                 ' An empty vehicle table leaves the order with no vehicle specification, since the
                 ' delete above has already run.
@@ -416,8 +418,9 @@ Partial Public Class clsERPData
             mySQLCmd.CommandType = CommandType.StoredProcedure
             mySQLCmd.CommandText = "usp_SnimiSpecIspravaNalogSS"
 
-            ' Document specification rows are also inserted with their own BrojNaloga value.
+            ' Document specification rows are also stamped with the header's order number.
             For Each DSRow As DSNalogSSKomERP.SpecIspravaNalogSSRow In objDSNalog.SpecIspravaNalogSS
+                DSRow.BrojNaloga = objDSNalog.NalogSS(0).BrojNaloga
                 mySQLCmd.Parameters.Clear()
                 mySQLCmd.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = DSRow.BrojNaloga
                 mySQLCmd.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = DSRow.RedniBroj
@@ -439,7 +442,7 @@ Partial Public Class clsERPData
         Catch ex As Exception
             ' Rollback undoes the deletes as well, so a failed save keeps the previous documents
             ' and specifications.
-            sqlTrans.Rollback()
+            If sqlTrans IsNot Nothing Then sqlTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             mySQLCmd.Dispose()
@@ -475,7 +478,7 @@ Partial Public Class clsERPData
             ' A single procedure call is committed on its own, and a failure rolls it back.
             sqlTrans.Commit()
         Catch ex As Exception
-            sqlTrans.Rollback()
+            If sqlTrans IsNot Nothing Then sqlTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             mySQLCmd.Dispose()
@@ -511,7 +514,7 @@ Partial Public Class clsERPData
             ' otherwise.
             sqlTrans.Commit()
         Catch ex As Exception
-            sqlTrans.Rollback()
+            If sqlTrans IsNot Nothing Then sqlTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             mySQLCmd.Dispose()

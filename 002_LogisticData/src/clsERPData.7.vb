@@ -29,7 +29,7 @@ Partial Public Class clsERPData
 
             Transakcija.Commit()
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message)
         Finally
             Comm.Dispose()
@@ -63,7 +63,7 @@ Partial Public Class clsERPData
 
             Transakcija.Commit()
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message)
         Finally
             Comm.Dispose()
@@ -97,7 +97,7 @@ Partial Public Class clsERPData
 
             Transakcija.Commit()
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message)
         Finally
             Comm.Dispose()
@@ -130,7 +130,7 @@ Partial Public Class clsERPData
 
             Transakcija.Commit()
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message)
         Finally
             Comm.Dispose()
@@ -163,7 +163,7 @@ Partial Public Class clsERPData
 
             Transakcija.Commit()
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message)
         Finally
             Comm.Dispose()

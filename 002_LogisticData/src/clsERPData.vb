@@ -7,9 +7,9 @@ Partial Public Class clsERPData
         Try
             conn.Open()
             cmm.Connection = conn
-            cmm.CommandText = "SELECT max(VerID) FROM OrgJed"
-            ' An empty OrgJed table makes MAX return NULL, and CInt cannot convert that, so the
-            ' call throws.
+            cmm.CommandText = "SELECT ISNULL(max(VerID),0) FROM OrgJed"
+            ' An empty OrgJed table makes MAX return NULL, and ISNULL turns that into 0, the
+            ' starting version.
             Dim verID As Integer = CInt(cmm.ExecuteScalar)
             Return verID
         Catch ex As Exception
@@ -63,7 +63,7 @@ Partial Public Class clsERPData
             trans.Commit()
 
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             conn.Close()
@@ -124,7 +124,7 @@ Partial Public Class clsERPData
             trans.Commit()
 
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             conn.Close()
@@ -173,7 +173,7 @@ Partial Public Class clsERPData
             trans.Commit()
 
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             conn.Close()
@@ -232,7 +232,7 @@ Partial Public Class clsERPData
 
             trans.Commit()
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             ' The new exception wraps ex.InnerException, not ex itself. The caught exception's own
             ' type and stack are not attached.
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
@@ -278,7 +278,7 @@ Partial Public Class clsERPData
             Izmena = CType(Ver.Value, Byte())
             Return Izmena
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
         Finally
             cmm.Dispose()
@@ -313,7 +313,7 @@ Partial Public Class clsERPData
 
             trans.Commit()
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
         Finally
             cmm.Dispose()
@@ -344,7 +344,7 @@ Partial Public Class clsERPData
             cmm.ExecuteNonQuery()
             trans.Commit()
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
         Finally
             cmm.Dispose()
@@ -380,7 +380,7 @@ Partial Public Class clsERPData
             trans.Commit()
 
         Catch ex As Exception
-            trans.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             conn.Close()

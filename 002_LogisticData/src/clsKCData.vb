@@ -24,6 +24,7 @@ Public Class clsKCData
             End If
 
         Catch ex As Exception
+            Throw New Exception(ex.Message)
         Finally
             cmd.Dispose()
             conn.Close()
@@ -48,6 +49,7 @@ Public Class clsKCData
 
             cmd.ExecuteNonQuery()
         Catch ex As Exception
+            Throw New Exception(ex.Message)
         Finally
             cmd.Dispose()
             conn.Close()
@@ -71,6 +73,7 @@ Public Class clsKCData
 
             cmd.ExecuteNonQuery()
         Catch ex As Exception
+            Throw New Exception(ex.Message)
         Finally
             cmd.Dispose()
             conn.Close()

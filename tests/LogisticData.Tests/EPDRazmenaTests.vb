@@ -76,7 +76,7 @@ Public Class EPDRazmenaTests
         Assert.Equal("3/1", Stanje("R-9"))
         Assert.Equal("3/0", Stanje("R-10"))
         Assert.Equal({"R-9"}, razmena.GetCDForStatusUpdate().CGTDoc.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("DocNo"))))
-        Assert.Null(razmena.SetTStatusForCGTDoc("R-9"))
+        Assert.Equal(2, razmena.SetTStatusForCGTDoc("R-9").CGTDoc.FindByDocNo("R-9").TStatus)
         Assert.Equal("3/2", Stanje("R-9"))
         Assert.Equal(0, razmena.GetCDForStatusUpdate().CGTDoc.Count)
         razmena.ConfirmCustDoc("R-9")
@@ -93,6 +93,25 @@ Public Class EPDRazmenaTests
         Sql("INSERT INTO PosaoPostupak (PostupakID, PodvrstaID, Naziv) VALUES (9400, 940, N'Uvoz')")
         Assert.Equal(7, razmena.GetCustDocType(9400))
         Assert.Equal(0, razmena.GetCustDocType(9401))
+    End Sub
+
+    ' Baza nedostupna: upis stanja razmene i KC statusa ne sme da prodje kao uspeh.
+    <Fact>
+    Public Sub BazaNedostupna_GreskaUpisaStizeDoPozivaoca()
+        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        slusalac.Start()
+        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
+        slusalac.Stop()
+        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
+        Dim kc As New clsKCData
+        Try
+            For Each poziv In New Action() {Sub() razmena.SaveCustDocStatus("X", 5), Sub() razmena.SetTStatusForCGTDoc("X"), Sub() razmena.CancelCustDoc("X"),
+                    Sub() kc.ProveriDeklaracijuZaKC("X"), Sub() kc.KCDostavljen("X"), Sub() kc.KCNijeDostavljen("X")}
+                Assert.ThrowsAny(Of Exception)(poziv)
+            Next
+        Finally
+            GeneralFunctions.ConnString = Baza.ConnString
+        End Try
     End Sub
 
 End Class

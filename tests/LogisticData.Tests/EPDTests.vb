@@ -190,9 +190,10 @@ Public Class EPDTests
     <InlineData("PROS-OK", "K-3", "", 13, 1, 0, "K-3", "stara")>
     <InlineData("PROS-OK", "", "Ok", 13, 0, 0, "", "Ok")>
     <InlineData("PROS-POSLAT", "K-4", "", 11, 0, 0, "", "stara")>
+    <InlineData("PROS-OK", "K-5", Nothing, 13, 1, 0, "K-5", "stara")>
     Public Sub SnimiStatusDeklaracije_Prelazi(ByVal status As String, ByVal kontrolnik As String, ByVal poruka As String, ByVal epdStatus As Integer,
                                               ByVal erpStatus As Integer, ByVal verzija As Integer, ByVal upisaniKontrolnik As String, ByVal napPoruka As String)
-        Dim broj = "T-" & status.Substring(0, 4) & kontrolnik & poruka.Length
+        Dim broj = "T-" & status.Substring(0, 4) & kontrolnik & Len(poruka)
         NovaDeklaracija(broj, "epd", "EPDStatus, ERPStatus, NAPPoruka, NAPBrojKontrolnik=11, 0, 'stara', ''")
         nap.SnimiStatusDeklaracije(broj, status, kontrolnik, poruka)
         Assert.Equal(status, Kolona(broj, "NAPStatus"))
@@ -203,4 +204,22 @@ Public Class EPDTests
         Assert.Equal(napPoruka, Kolona(broj, "NAPPoruka"))
     End Sub
 
+    ' Baza nedostupna: greska veze stize do pozivaoca, ne NullReferenceException iz Rollback.
+    <Fact>
+    Public Sub BazaNedostupna_GreskaVezeStizeDoPozivaoca()
+        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        slusalac.Start()
+        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
+        slusalac.Stop()
+        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
+        Try
+            For Each poziv In New Action() {Sub() nap.ObeleziJCIAutorizovan("X"), Sub() nap.PotvridStatusPoruke("X"), Sub() nap.ObeleziUspesnoPoslat("X", "S"),
+                    Sub() nap.ObeleziNijePoslat("X", "S"), Sub() nap.SnimiStatusDeklaracije("X", "S", "", "P"),
+                    Sub() nap.SnimiNAPPorukuZaDeklaraciju("X", "P"), Sub() nap.OznaciPorukuNepotvrdjena("X")}
+                Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv))
+            Next
+        Finally
+            GeneralFunctions.ConnString = Baza.ConnString
+        End Try
+    End Sub
 End Class

@@ -35,6 +35,8 @@ Public Class ERPNaloziTests
         Assert.False(String.IsNullOrEmpty(broj))
         Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM NalogSSIsprave WHERE BrojNaloga = '" & broj & "'")))
         Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM NalogSSIsprave WHERE BrojNaloga = ''")))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM SpecVozilaNalogSS WHERE BrojNaloga = '" & broj & "'")))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM SpecIspravaNalogSS WHERE BrojNaloga = '" & broj & "'")))
         Dim xml = ERP.DajNalogSSKom(broj)
         Assert.Contains("<BrojIsprave>F-2</BrojIsprave>", xml)
         Assert.NotEqual(broj, NoviNalogSS("OJ-N").NalogSS(0).BrojNaloga)
@@ -174,5 +176,25 @@ Public Class ERPNaloziTests
         Dim red = ERP.UcitajOrgJedinice().OrgJed.FindByOrgJedID("OJ-U1")
         Assert.Equal("Prva", red.Naziv)
         Assert.Equal(4, red.VerID)
+    End Sub
+
+    ' Baza nedostupna: greska veze stize do pozivaoca, ne NullReferenceException iz Rollback.
+    <Fact>
+    Public Sub BazaNedostupna_GreskaVezeStizeDoPozivaoca()
+        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        slusalac.Start()
+        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
+        slusalac.Stop()
+        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
+        Try
+            For Each poziv In New Action() {Sub() ERP.StornirajNalogSS("X"), Sub() ERP.PotvrdiNalogSS("X"), Sub() ERP.OznaciPregledanNalogSS("X"),
+                    Sub() ERP.StornirajNalogSSERP("X"), Sub() ERP.PotvrdiNalogSSERP("X"), Sub() ERP.SnimiNalog(New DSNalogCarinjenjeERP),
+                    Sub() ERP.SnimiPrimaocaZaNalog("X", "OJ"), Sub() ERP.SnimiNalogKomercijala(New DSNalogSSKomERP),
+                    Sub() ERP.AzurirajNalogCarinski(New DSNalogSSCarERP), Sub() ERP.AzurirajNalogIzvrsilac(New DSNalogSSIzvrsERP)}
+                Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv))
+            Next
+        Finally
+            GeneralFunctions.ConnString = Baza.ConnString
+        End Try
     End Sub
 End Class

@@ -47,6 +47,9 @@ Public Class ERPTests
 
     <Fact>
     Public Sub SnimiOrgJed_VaziSnimaOstaleBrise_DajOrgJedMaxVerziju()
+        ' prazna tabela, kao na novoj instalaciji: pocetna verzija je 0
+        Sql("DELETE FROM OrgJed")
+        Assert.Equal(0, ERP.DajOrgJedMaxVerziju())
         Dim ds As New DSOrgJed
         ds.OrgJed.AddOrgJedRow("OJ-E1", "Prva", "Beograd", "", False, 7, True)
         ds.OrgJed.AddOrgJedRow("OJ-E2", "Druga", "Nis", "", False, 8, True)
@@ -210,5 +213,24 @@ Public Class ERPTests
         ds.AcceptChanges()
         ERP.SnimiDeklaraciju(ds)
         Assert.Equal({1, 1}, {redova("DCV-A"), redova("DCV-B")})
+    End Sub
+
+    ' Baza nedostupna: greska veze stize do pozivaoca, ne NullReferenceException iz Rollback.
+    <Fact>
+    Public Sub BazaNedostupna_GreskaVezeStizeDoPozivaoca()
+        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        slusalac.Start()
+        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
+        slusalac.Stop()
+        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
+        Try
+            For Each poziv In New Action() {Sub() ERP.SnimiKorisnike(New DSKorisnik), Sub() ERP.SnimiCrnuListu(New DSCrnaLista), Sub() ERP.PotvrdiSlanjeDokumenta("X", 1),
+                    Sub() ERP.ObeleziDokumentZaERP("X", 1, Nothing), Sub() ERP.ObeleziDokumentZaERP("X", 1), Sub() ERP.ObeleziNalogSSZaERP("X"),
+                    Sub() ERP.SnimiPrimaocaZaDokument("X", "OJ", 1), Sub() ERP.ObeleziDeklaracijuZaERP("X")}
+                Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv))
+            Next
+        Finally
+            GeneralFunctions.ConnString = Baza.ConnString
+        End Try
     End Sub
 End Class
