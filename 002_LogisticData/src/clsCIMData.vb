@@ -189,6 +189,7 @@ Public Class clsCIMData
             ' so leaving this out makes every save fail.
             cmd.Transaction = mrk
             cmd.ExecuteNonQuery()
+            mrk.Commit()
 
             ' Only a new note, one sent with an empty number, takes the number the procedure
             ' returns. In Visual Basic, Nothing compares equal to "", so a note with no number at
@@ -196,10 +197,8 @@ Public Class clsCIMData
             If objCIM.BrojDokumenta = "" Then objCIM.BrojDokumenta = cmd.Parameters("@BrojDokumenta").Value
             ' This is written back on every save, for new and existing notes alike.
             objCIM.Izmena = paramIzmena.Value
-
-            mrk.Commit()
         Catch ex As Exception
-            mrk.Rollback()
+            If mrk IsNot Nothing Then mrk.Rollback()
             Throw New Exception(ex.Message)
         Finally
             cmd.Dispose()

@@ -184,6 +184,7 @@ Public Class clsCMRData
             ' transaction, or ExecuteNonQuery throws.
             Komanda.Transaction = Transakcija
             Komanda.ExecuteNonQuery()
+            Transakcija.Commit()
 
             ' Only a note without a number takes the one returned by the procedure; an existing
             ' number is kept. In VB a Nothing string also equals "".
@@ -191,8 +192,6 @@ Public Class clsCMRData
 
             ' Output values are available only after ExecuteNonQuery has completed.
             objCMR.Izmena = Izmena.Value
-
-            Transakcija.Commit()
 
         Catch ex As Exception
             If Transakcija IsNot Nothing Then Transakcija.Rollback()

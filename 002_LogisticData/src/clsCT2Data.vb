@@ -187,7 +187,7 @@ Public Class clsCT2Data
             ' rolls all of them back.
             tran.Commit()
         Catch ex As System.Exception
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             ' Closing the connection without a commit would also discard the open transaction.

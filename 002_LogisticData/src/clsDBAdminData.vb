@@ -129,10 +129,10 @@ Public Class clsDBAdminData
             Komanda.Connection = Konekcija
 
             Komanda.CommandTimeout = 300
-            ' USE switches the batch to NazivBaze so the shrink commands act on it. The log file
-            ' name, though, is read from the ConnString database.
+            ' USE switches the batch to NazivBaze so the shrink commands act on it, and file 2 is
+            ' that database's log file.
             Komanda.CommandText = "USE " & SqlIme(NazivBaze) & " BACKUP LOG " & SqlIme(NazivBaze) & " WITH TRUNCATE_ONLY " & _
-                " DBCC SHRINKFILE ('" & SqlTekst(VratiNazivLogFajla()) & "',1) DBCC SHRINKDATABASE (" & SqlIme(NazivBaze) & ",25) " & _
+                " DBCC SHRINKFILE (2,1) DBCC SHRINKDATABASE (" & SqlIme(NazivBaze) & ",25) " & _
                 " EXEC sp_addumpdevice 'disk', 'Backup" & SqlTekst(NazivBaze) & "', '" & SqlTekst(NazivFajla) & "'" & _
                 " BACKUP DATABASE " & SqlIme(NazivBaze) & " TO " & SqlIme("Backup" & NazivBaze) & "" & _
                 " EXEC sp_dropdevice 'Backup" & SqlTekst(NazivBaze) & "'"
@@ -160,7 +160,7 @@ Public Class clsDBAdminData
             Komanda.Connection = Konekcija
 
             Komanda.CommandTimeout = 300
-            Komanda.CommandText = "USE " & SqlIme(NazivBaze) & " DBCC SHRINKFILE ('" & SqlTekst(VratiNazivLogFajla()) & "',1) " & _
+            Komanda.CommandText = "USE " & SqlIme(NazivBaze) & " DBCC SHRINKFILE (2,1) " & _
                                   "DBCC SHRINKDATABASE (" & SqlIme(NazivBaze) & ",25)  " & _
                                   "EXEC sp_addumpdevice 'disk', 'Backup" & SqlTekst(NazivBaze) & "', '" & SqlTekst(NazivFajla) & "'" & _
                                   " BACKUP DATABASE " & SqlIme(NazivBaze) & " TO " & SqlIme("Backup" & NazivBaze) & "" & _

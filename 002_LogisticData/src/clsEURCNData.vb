@@ -135,6 +135,7 @@ Public Class clsEURCNData
             ' ExecuteNonQuery throws InvalidOperationException.
             cmd.Transaction = tr
             cmd.ExecuteNonQuery()
+            tr.Commit()
 
             ' The generated number is copied back only for new documents. An existing number is
             ' kept as the caller set it.
@@ -142,9 +143,6 @@ Public Class clsEURCNData
                 objEURCN.BrojDokumenta = cmd.Parameters("@BrojDokumenta").Value
             End If
             objEURCN.Izmena = param.Value
-
-
-            tr.Commit()
 
         Catch ex As Exception
             ' tr is still Nothing when the failure happens before BeginTransaction, for example in

@@ -186,7 +186,7 @@ Public Class clsEURData
             ' The commit is reached only after the header, the DELETE and every row succeed.
             Transakcija.Commit()
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             ' Only the message is passed on; the original exception and its stack trace are
             ' not attached.
             Throw New Exception(Ex.Message)

@@ -167,18 +167,17 @@ Public Class clsFBLData
             ' transaction, or ExecuteNonQuery throws.
             cmd.Transaction = tr
             cmd.ExecuteNonQuery()
+            tr.Commit()
 
             ' Only a new document takes the returned number; an existing number is never replaced.
-            ' Both values are written before Commit, so if Commit fails the object already holds
-            ' them.
+            ' Both values are written only after Commit, so a failed save leaves the object as it
+            ' was.
             If objFBL.BrojDokumenta = "" Then objFBL.BrojDokumenta = cmd.Parameters.Item("@BrojDokumenta").Value
             ' The row version is copied back on every save, whether the document is new or
             ' existing.
             objFBL.Izmena = CType(parIzmena.Value, Byte())
-
-            tr.Commit()
         Catch Ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(Ex.Message)
         Finally
             cmd.Dispose()

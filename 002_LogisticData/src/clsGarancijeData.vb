@@ -37,6 +37,7 @@ Public Class clsGarancijeData
     Public Sub SnimiGaranciju(ByVal objDSGarancija As DSGarancije)
         Dim ConnTrans As SqlConnection = New SqlConnection(GeneralFunctions.ConnString)
         Dim sqlCom As SqlCommand = New SqlCommand
+        Dim noviKljucevi As New Dictionary(Of DSGarancije.GarancijaRow, Integer)
         ConnTrans.Open()
         Dim sqlTR As SqlTransaction = ConnTrans.BeginTransaction
         sqlCom.Connection = ConnTrans
@@ -64,12 +65,15 @@ Public Class clsGarancijeData
                     paramGarancijaID.Value = rowInd.GarancijaID
                     sqlCom.Parameters.Add(paramGarancijaID)
                     sqlCom.ExecuteNonQuery()
-                    ' The key is written into the row before Commit. If a later row fails and the
-                    ' batch rolls back, earlier new rows still hold keys that were never stored.
-                    If rowInd.GarancijaID = 0 Then rowInd.GarancijaID = paramGarancijaID.Value
+                    ' The key is written into the row only after Commit. If a later row fails and
+                    ' the batch rolls back, new rows keep 0 and are inserted again on the next save.
+                    If rowInd.GarancijaID = 0 Then noviKljucevi(rowInd) = paramGarancijaID.Value
                 End If
             Next
             sqlTR.Commit()
+            For Each novi In noviKljucevi
+                novi.Key.GarancijaID = novi.Value
+            Next
         Catch SQLex As Exception
             sqlTR.Rollback()
             Throw New Exception(SQLex.Message)

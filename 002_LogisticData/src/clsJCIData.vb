@@ -397,7 +397,7 @@ Public Class clsJCIData
             Transakcija.Commit()
 
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             ' Only the message survives. The caught exception is not attached as inner exception.
             Throw New Exception(Ex.Message)
         Finally
@@ -694,14 +694,14 @@ Public Class clsJCIData
                 Next
             Next
 
-            ' Assigned before Commit. If Commit throws, the object already holds the new Izmena
-            ' while the database keeps the old one.
-            Deklaracija.Izmena = CType(PIzmena.Value, Byte())
-
             Transakcija.Commit()
 
+            ' Assigned after Commit, so a failed save leaves the object with the Izmena the
+            ' database still holds.
+            Deklaracija.Izmena = CType(PIzmena.Value, Byte())
+
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             ' The message is joined with Source. The caught exception itself is not kept, only its
             ' InnerException.
             Throw New Exception(Ex.Message & ", " & Ex.Source, Ex.InnerException)
@@ -836,7 +836,7 @@ Public Class clsJCIData
             Transakcija.Commit()
 
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             ' Only Message, Source and the InnerException reach the caller.
             Throw New Exception(Ex.Message & ", " & Ex.Source, Ex.InnerException)
         Finally
@@ -879,7 +879,7 @@ Public Class clsJCIData
             Transakcija.Commit()
 
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message & ", " & Ex.Source, Ex.InnerException)
         Finally
             Komanda.Dispose()
@@ -917,7 +917,7 @@ Public Class clsJCIData
             Transakcija.Commit()
 
         Catch Ex As Exception
-            Transakcija.Rollback()
+            If Transakcija IsNot Nothing Then Transakcija.Rollback()
             Throw New Exception(Ex.Message & ", " & Ex.Source, Ex.InnerException)
         Finally
             Komanda.Dispose()

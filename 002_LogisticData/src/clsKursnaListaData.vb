@@ -44,7 +44,7 @@ Public Class clsKursnaListaData
         Dim cmd As New SqlCommand
 
         cmd.Connection = conn
-        cmd.CommandText = "SELECT ISNULL(Kurs/VaziZa,0) FROM vKursnaLista  WHERE KursnaListaID = (SELECT KursnaListaID FROM KursnaLista WHERE @Datum > DatumOD AND (@Datum<=DatumDO OR DatumDO IS NULL)) AND Valuta = @Valuta"
+        cmd.CommandText = "SELECT ISNULL(Kurs/VaziZa,0) FROM vKursnaLista  WHERE KursnaListaID = (SELECT KursnaListaID FROM KursnaLista WHERE @Datum >= DatumOD AND (@Datum<DatumDO OR DatumDO IS NULL)) AND Valuta = @Valuta"
         cmd.Parameters.Clear()
         cmd.Parameters.Add("@Valuta", SqlDbType.NVarChar).Value = Valuta
         cmd.Parameters.Add("@Datum", SqlDbType.DateTime).Value = Datum

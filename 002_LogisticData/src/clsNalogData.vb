@@ -151,7 +151,7 @@ Public Class clsNalogData
             tr.Commit()
 
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message)
         Finally
             cm.Dispose()
@@ -183,7 +183,7 @@ Public Class clsNalogData
             tr.Commit()
 
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
         Finally
             cm.Dispose()
@@ -223,7 +223,7 @@ Public Class clsNalogData
             tr.Commit()
 
         Catch ex As Exception
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message)
         Finally
             cm.Dispose()
@@ -292,7 +292,7 @@ Public Class clsNalogData
 
         Catch ex As Exception
 
-            tr.Rollback()
+            If tr IsNot Nothing Then tr.Rollback()
             Throw New Exception(ex.Message)
 
         Finally

@@ -177,6 +177,8 @@ Public Class clsNalogSSData
             myComm.CommandType = CommandType.StoredProcedure
             myComm.CommandText = "usp_SnimiNalogSSIsprava"
             For Each objaRed As DSNalogSS.NalogSSIspraveRow In objDSNalog.NalogSSIsprave
+                ' A row deleted in the dataset is not written back, so the delete above removes it.
+                If objaRed.RowState = DataRowState.Deleted Then Continue For
 
                 ' Each document row is stamped with the order number, which for a new order exists
                 ' only after the procedure call above.
@@ -197,7 +199,7 @@ Public Class clsNalogSSData
             ' failure before it rolls all of them back.
             myTranss.Commit()
         Catch ex As Exception
-            myTranss.Rollback()
+            If myTranss IsNot Nothing Then myTranss.Rollback()
             ' Callers receive a plain Exception carrying only the message.
             Throw New Exception(ex.Message)
         Finally
@@ -232,7 +234,7 @@ Public Class clsNalogSSData
             myTranss.Commit()
 
         Catch ex As Exception
-            myTranss.Rollback()
+            If myTranss IsNot Nothing Then myTranss.Rollback()
             Throw New Exception(ex.Message)
         Finally
             myComm.Dispose()
@@ -265,7 +267,7 @@ Public Class clsNalogSSData
             myTranss.Commit()
 
         Catch ex As Exception
-            myTranss.Rollback()
+            If myTranss IsNot Nothing Then myTranss.Rollback()
             Throw New Exception(ex.Message)
         Finally
             myComm.Dispose()
@@ -340,7 +342,7 @@ Public Class clsNalogSSData
             myComm.ExecuteNonQuery()
             myTrans.Commit()
         Catch ex As Exception
-            myTrans.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             ' The message carries the source of the failure as well as its text.
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
         Finally

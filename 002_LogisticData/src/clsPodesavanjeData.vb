@@ -213,22 +213,24 @@ Public Class clsPodesavanjeData
         objCommand.Connection = objConnection
         objConnection.Open()
 
-        objCommand.CommandText = "SELECT count(*) FROM RBClient WHERE RB=@RB"
-        objCommand.Parameters.Clear()
-        objCommand.Parameters.Add("@RB", SqlDbType.VarChar).Value = RB
-        ' The count and the later read are two separate statements outside any transaction.
-        brojKlijenata = CInt(objCommand.ExecuteScalar())
+        Try
+            objCommand.CommandText = "SELECT count(*) FROM RBClient WHERE RB=@RB"
+            objCommand.Parameters.Clear()
+            objCommand.Parameters.Add("@RB", SqlDbType.VarChar).Value = RB
+            ' The count and the later read are two separate statements outside any transaction.
+            brojKlijenata = CInt(objCommand.ExecuteScalar())
 
-        ' Zero rows keeps the one-byte default.
-        If brojKlijenata = 0 Then
-        ElseIf brojKlijenata = 1 Then
-            objCommand.CommandText = "SELECT DTS FROM RBClient WHERE RB=@RB"
-            dts = CType(objCommand.ExecuteScalar(), Byte())
-        Else
-            Throw New Exception("Grška pri proveri klijenta! > 1")
-        End If
-
-        objConnection.Close()
+            ' Zero rows keeps the one-byte default.
+            If brojKlijenata = 0 Then
+            ElseIf brojKlijenata = 1 Then
+                objCommand.CommandText = "SELECT DTS FROM RBClient WHERE RB=@RB"
+                dts = CType(objCommand.ExecuteScalar(), Byte())
+            Else
+                Throw New Exception("Grška pri proveri klijenta! > 1")
+            End If
+        Finally
+            objConnection.Close()
+        End Try
 
         Return dts
     End Function

@@ -57,7 +57,7 @@ Public Class clsPregledDokumenataData
 
             Comm.Parameters.Clear()
             Comm.Parameters.Add("@DatumOD", SqlDbType.DateTime).Value = DatumOD
-            Comm.Parameters.Add("@DatumDO", SqlDbType.DateTime).Value = DatumDO & " 23:59:59"
+            Comm.Parameters.Add("@DatumDO", SqlDbType.DateTime).Value = DatumDO.Date & " 23:59:59"
             Comm.Parameters.Add("@VrstaDatuma", SqlDbType.Int).Value = VrstaDatuma
 
             Adapter.SelectCommand = Comm
@@ -118,7 +118,7 @@ Public Class clsPregledDokumenataData
 
             Comm.Parameters.Clear()
             Comm.Parameters.Add("@DatumOD", SqlDbType.DateTime).Value = DatumOD
-            Comm.Parameters.Add("@DatumDO", SqlDbType.DateTime).Value = DatumDO & " 23:59:59"
+            Comm.Parameters.Add("@DatumDO", SqlDbType.DateTime).Value = DatumDO.Date & " 23:59:59"
             Comm.Parameters.Add("@VrstaDatuma", SqlDbType.Int).Value = VrstaDatuma
 
             Adapter.SelectCommand = Comm
@@ -359,7 +359,7 @@ Public Class clsPregledDokumenataData
             Tran.Commit()
 
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message)
         Finally
             Conn.Close()
@@ -391,7 +391,7 @@ Public Class clsPregledDokumenataData
             Tran.Commit()
 
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message)
         Finally
             Conn.Close()
@@ -422,7 +422,7 @@ Public Class clsPregledDokumenataData
             Tran.Commit()
 
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message)
         Finally
             Conn.Close()
@@ -450,7 +450,7 @@ Public Class clsPregledDokumenataData
             Tran.Commit()
 
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message)
         Finally
             Conn.Close()
@@ -474,7 +474,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -502,7 +502,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -530,7 +530,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -558,7 +558,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -586,7 +586,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -615,7 +615,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -643,7 +643,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -676,7 +676,7 @@ Public Class clsPregledDokumenataData
             Comm.ExecuteNonQuery()
             Tran.Commit()
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
 
         Finally
@@ -757,7 +757,7 @@ Public Class clsPregledDokumenataData
             Tran.Commit()
 
         Catch ex As Exception
-            Tran.Rollback()
+            If Tran IsNot Nothing Then Tran.Rollback()
             Throw New Exception(ex.Message)
         Finally
             Conn.Close()

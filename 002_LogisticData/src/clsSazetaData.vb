@@ -144,7 +144,7 @@ Public Class clsSazetaData
 
             SqlTrans.Commit()
         Catch ex As Exception
-            SqlTrans.Rollback()
+            If SqlTrans IsNot Nothing Then SqlTrans.Rollback()
             ' Callers receive a plain Exception that carries only the message. The original type,
             ' stack trace and inner exception are not kept.
             Throw New Exception(ex.Message)
@@ -221,7 +221,6 @@ Public Class clsSazetaData
             SqlTrans = Konekcija.BeginTransaction
             cmd.Transaction = SqlTrans
             cmd.ExecuteNonQuery()
-            Sazeta.Izmena = Izmena.Value
 
             ' Lines are matched by BrojDeklaracije and RedniBroj. This loop only calls
             ' usp_UpdateSazetaNaimenovanje and sends no Izmena. Single lines are added by
@@ -256,8 +255,9 @@ Public Class clsSazetaData
             Next
 
             SqlTrans.Commit()
+            Sazeta.Izmena = Izmena.Value
         Catch ex As Exception
-            SqlTrans.Rollback()
+            If SqlTrans IsNot Nothing Then SqlTrans.Rollback()
             ' The source is appended to the message. The original's inner exception, not the
             ' original itself, becomes the new inner exception.
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
@@ -310,7 +310,7 @@ Public Class clsSazetaData
             Transaction.Commit()
 
         Catch ex As Exception
-            Transaction.Rollback()
+            If Transaction IsNot Nothing Then Transaction.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source)
         Finally
             Connection.Close()
@@ -339,7 +339,7 @@ Public Class clsSazetaData
             cmd.ExecuteNonQuery()
             Transaction.Commit()
         Catch ex As Exception
-            Transaction.Rollback()
+            If Transaction IsNot Nothing Then Transaction.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
         Finally
             cmd.Dispose()

@@ -170,9 +170,11 @@ Public Class clsSifarnikRobeData
         objCmm.Transaction = myTrans
         Try
             objCmm.CommandType = CommandType.StoredProcedure
-            ' Every row in the table is sent, whatever its row state, inside one transaction. One
-            ' failing row rolls back the whole batch, and an empty table commits nothing.
+            ' Every row in the table that is not deleted is sent, whatever else its row state,
+            ' inside one transaction. One failing row rolls back the whole batch, and an empty
+            ' table commits nothing.
             For Each objNovaStavka As DSSifarnikRobeKomintent.SifarnikRobeRow In objDSSifarnik.SifarnikRobe
+                If objNovaStavka.RowState = DataRowState.Deleted Then Continue For
                 objCmm.CommandText = "usp_UpdateRobaKomintent"
 
                 objCmm.Parameters.Clear()

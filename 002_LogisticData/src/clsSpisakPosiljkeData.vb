@@ -118,7 +118,7 @@ Public Class clsSpisakPosiljkeData
             Next
             tran.Commit()
         Catch ex As System.Exception
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             conn.Close()
@@ -184,7 +184,7 @@ Public Class clsSpisakPosiljkeData
             Izmena = param.Value
             Return Izmena
         Catch ex As System.Exception
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
             conn.Close()

@@ -59,8 +59,7 @@ Public Class DBAdminTests
 
     <Fact>
     Public Sub RestoreBazePodataka_VracaSadrzajBekapa()
-        ' The backup reads its log file name from the ConnString database, so ConnString points at
-        ' the database being backed up, as a caller's would.
+        ' ConnString points at the database being backed up, as a caller's would.
         Podaci.KreirajBazuPodataka("Arhiva", Fajl("Arhiva.mdf"), Fajl("Arhiva_log.ldf"))
         Dim arhiva = Baza.ConnString.Replace("Logistika", "Arhiva")
         GeneralFunctions.ConnString = arhiva
@@ -72,6 +71,16 @@ Public Class DBAdminTests
         Assert.Equal("pre", Baza.Izvrsi(arhiva, "SELECT Naziv FROM Stavka"))
         Podaci.RestoreBazePodataka("Kopija", Fajl("Arhiva.bak"), Fajl("Kopija.mdf"), Fajl("Kopija_log.ldf"))
         Assert.Equal("pre", Baza.Izvrsi(arhiva.Replace("Arhiva", "Kopija"), "SELECT Naziv FROM Stavka"))
+    End Sub
+
+    ' Bekap baze koja nije ona iz ConnString ne zavisi od baze iz ConnString (ovde je jos nema).
+    <Fact>
+    Public Sub BackUp_DrugaBazaNegoConnString()
+        Podaci.KreirajBazuPodataka("Druga", Fajl("Druga.mdf"), Fajl("Druga_log.ldf"))
+        GeneralFunctions.ConnString = Baza.ConnString.Replace("Logistika", "JosNeKreirana")
+        Podaci.BackUpBazePodataka("Druga", Fajl("Druga1.bak"))
+        Podaci.BackUpBazePodataka2008("Druga", Fajl("Druga2.bak"))
+        Assert.True(File.Exists(Fajl("Druga1.bak")) AndAlso File.Exists(Fajl("Druga2.bak")))
     End Sub
 
     <Fact>

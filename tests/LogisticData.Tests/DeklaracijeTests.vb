@@ -307,4 +307,29 @@ Public Class DeklaracijeTests
         Assert.Equal(10, ds.NaimPrilozeneIsprave.Count)
     End Sub
 
+    ' Gornji datum pregleda sa vremenom (kao iz DateTimePicker-a) obuhvata ceo taj dan.
+    <Fact>
+    Public Sub PregledDokumenata_GornjiDatumSaVremenom()
+        Sql("INSERT INTO Deklaracija (BrojDokumenta, KorisnikID, TipDokumenta, Datum, NAP) VALUES ('PV-1', 'p', 1, '2032-07-01 18:00:00.000', 1)")
+        Dim pregled As New clsPregledDokumenataData
+        Dim dan As New Date(2032, 7, 1), [do] As New Date(2032, 7, 1, 10, 30, 0)
+        Assert.Equal("PV-1", CStr(pregled.UcitajDokumenta(New ArrayList({1}), 1, dan, [do], 1, "").Rows(0)("Broj")))
+        Assert.Equal("PV-1", CStr(pregled.UcitajDeklaracijeNAP(1000, dan, [do], 1, "").Rows(0)("Broj")))
+    End Sub
+
+    <Fact>
+    Public Sub Snimi_BezServeraJavljaGreskuVeze()
+        Dim sz As New clsSazetaData, sp As New clsSpisakPosiljkeData, pregled As New clsPregledDokumenataData
+        NalogPrevozneIspraveTests.BezServera(Baza,
+            Sub() jci.InsertNaimenovanje(New clsNaimenovanje, Nothing), Sub() jci.ObrisiNaimenovanje(New clsNaimenovanje, Nothing),
+            Sub() jci.ObrisiIspravu(1, "x", 1), Sub() sz.DodajSazetaNaimenovanje(New clsSazetaNaimenovanje, Nothing),
+            Sub() sz.ObrisiNaimenovanje(New clsSazetaNaimenovanje, Nothing),
+            Sub() sp.SnimiSpisakPosiljke(New SpisakPosiljkeCollection), Sub() sp.ObrisiSpisakPosiljke("x", Nothing),
+            Sub() pregled.SnimiNapomenuZaDokument("x", 1, ""), Sub() pregled.SnimiOpisZaDokument("x", 1, "", ""),
+            Sub() pregled.SnimiDatumZaKC("x", Date.Today), Sub() pregled.SnimiOpisZaNalogSS("x", "", ""),
+            Sub() pregled.ObrisiDeklaraciju("x"), Sub() pregled.ObrisiSazetuDeklaraciju("x"), Sub() pregled.ObrisiCIM("x"),
+            Sub() pregled.ObrisiCMR("x"), Sub() pregled.ObrisiEUR("x"), Sub() pregled.ObrisiAWB("x"), Sub() pregled.ObrisiFBL("x"),
+            Sub() pregled.ObrisiCT2("x"), Sub() pregled.UpisiCarinskuOznaku("x", "1", "", Date.Today))
+    End Sub
+
 End Class

@@ -125,4 +125,9 @@ Public Class NalogCarinjenjeTests
         Assert.Equal("JCI-3", Podaci.UcitajNalog(ds.NalogCarinjenje(0).NalogID, False).NalogCarinjenje(0).BrojJCI)
     End Sub
 
+    <Fact>
+    Public Sub Snimi_BezServeraJavljaGreskuVeze()
+        NalogPrevozneIspraveTests.BezServera(Baza, Sub() Podaci.ObrisiStavkuNaloga("x", 1), Sub() Podaci.SnimiBrojJCI("x", "y"))
+    End Sub
+
 End Class

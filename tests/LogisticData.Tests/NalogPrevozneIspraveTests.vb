@@ -1,3 +1,6 @@
+Imports System.Net
+Imports System.Net.Sockets
+
 <Collection("Baza")>
 Public Class NalogPrevozneIspraveTests
     Inherits BazaTest
@@ -99,6 +102,31 @@ Public Class NalogPrevozneIspraveTests
         Dim red = podaci.UcitajFBL(fbl.BrojDokumenta).FBL(0)
         Assert.Equal("Posiljalac", red.R1P1)
         Assert.Equal("kraj", red.R18P5)
+    End Sub
+
+    ''' <summary>
+    ''' Runs each call with ConnString at a port of 127.0.0.1 where nothing listens: each must fail
+    ''' with the connection error, not with a NullReferenceException from the rollback.
+    ''' </summary>
+    Friend Shared Sub BezServera(ByVal baza As StandIn, ParamArray pozivi() As Action)
+        Dim slusalac As New TcpListener(IPAddress.Loopback, 0)
+        slusalac.Start()
+        Dim port = CType(slusalac.LocalEndpoint, IPEndPoint).Port
+        slusalac.Stop()
+        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
+        Try
+            Assert.All(pozivi, Sub(poziv) Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv)))
+        Finally
+            GeneralFunctions.ConnString = baza.ConnString
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Snimi_BezServeraJavljaGreskuVeze()
+        BezServera(Baza, Sub() Call New clsCIMData().SnimiCIM(New Documents.clsCIM),
+                   Sub() Call New clsCT2Data().SnimiCT2(New Documents.clsCT2),
+                   Sub() Call New clsEURData().SnimiEUR(New Documents.clsEUR),
+                   Sub() Call New clsFBLData().SnimiFBL(New Documents.clsFBL))
     End Sub
 
 End Class

@@ -133,4 +133,22 @@ Public Class NalogSSTests
         Assert.Equal(9, isprave(0).BrojKoleta)
     End Sub
 
+    ' Isprava obrisana u datasetu (Delete, kao iz tabele na formi) nestaje iz naloga.
+    <Fact>
+    Public Sub SnimiNalogKomercijala_ObrisanaIspravaSeUklanja()
+        Dim broj = NoviNalog(1)
+        Dim ds = Podaci.UcitajNalog(broj)
+        ds.NalogSSIsprave(1).Delete()
+        Podaci.SnimiNalogKomercijala(ds)
+        Assert.Equal(1, Podaci.UcitajNalog(broj).NalogSSIsprave.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Snimi_BezServeraJavljaGreskuVeze()
+        NalogPrevozneIspraveTests.BezServera(Baza, Sub() Podaci.SnimiNalogKomercijala(New DSNalogSS),
+                                             Sub() Podaci.AzurirajNalogCarinski(New DSNalogSS),
+                                             Sub() Podaci.AzurirajNalogIzvrsilac(New DSNalogSS),
+                                             Sub() Podaci.ObrisiNalog("x"))
+    End Sub
+
 End Class

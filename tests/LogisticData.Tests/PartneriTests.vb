@@ -34,7 +34,7 @@ Public Class KursnaListaTests
 
     ''' <summary>
     ''' Nova lista zatvara prethodnu danom snimanja: kurs na dan unutar perioda stare liste je njen,
-    ''' pre svih lista nema kursa, posle dana snimanja vazi nova.
+    ''' pre svih lista nema kursa, od dana snimanja vazi nova, a na dan pocetka liste vazi ta lista.
     ''' </summary>
     <Fact>
     Public Sub KursNaDan_UnutarIVanPeriodaListe()
@@ -48,6 +48,8 @@ Public Class KursnaListaTests
         Assert.Equal(117D, kl.UcitajKursZaValutuNaDan("EUR", #6/1/2024#))
         Assert.Equal(0D, kl.UcitajKursZaValutuNaDan("EUR", #12/1/2023#))
         Assert.Equal(118D, kl.UcitajKursZaValutuNaDan("EUR", Date.Today.AddDays(1)))
+        Assert.Equal(117D, kl.UcitajKursZaValutuNaDan("EUR", #1/1/2024#))
+        Assert.Equal(118D, kl.UcitajKursZaValutuNaDan("EUR", Date.Today))
         Assert.Equal(118D, kl.UcitajKursZaValutu("EUR"))
         Assert.Equal(117D, CDec(kl.UcitajKursnuListu(#6/1/2024#).Rows(0)("Kurs")))
         Assert.Equal(118D, CDec(kl.UcitajKursnuListu(Date.Today.AddYears(1)).Rows(0)("Kurs")))
@@ -86,6 +88,20 @@ Public Class GarancijeTests
 
         gar.ObrisiGaranciju(a.GarancijaID)
         Assert.DoesNotContain(gar.UcitajGarancije().Garancija.Cast(Of DSGarancije.GarancijaRow), Function(r) r.GarancijaID = a.GarancijaID)
+    End Sub
+
+    ' Kad kasniji red ne prodje, raniji novi red ostaje bez kljuca, pa ga ponovljeno snimanje upisuje.
+    <Fact>
+    Public Sub SnimiGaranciju_NeuspelaSerijaNeDajeKljuceve()
+        Dim ds As New DSGarancije
+        ds.Garancija.Columns("Svrha").AllowDBNull = True
+        Dim a = ds.Garancija.AddGarancijaRow(0, 1, "301", "CO1", "G-3", "2024", "Opsta", "Tranzit")
+        Dim b = ds.Garancija.AddGarancijaRow(0, 1, "301", "CO1", "G-4", "2024", "Opsta", Nothing)
+        Assert.ThrowsAny(Of Exception)(Sub() gar.SnimiGaranciju(ds))
+        Assert.Equal(0, a.GarancijaID)
+        b.Svrha = "Uvoz"
+        gar.SnimiGaranciju(ds)
+        Assert.Equal({"G-3", "G-4"}, gar.UcitajGarancije().Garancija.Cast(Of DSGarancije.GarancijaRow).Where(Function(r) r.PIB = "301").Select(Function(r) r.BrojGarancije).OrderBy(Function(x) x))
     End Sub
 End Class
 

@@ -212,6 +212,19 @@ Public Class SifarnikRobeTests
         roba.ObrisiSifarnikRobe("203", "V2")
         Assert.Equal("V3", roba.UcitajSifarnik("203").SifarnikRobe.Cast(Of DSSifarnikRobeKomintent.SifarnikRobeRow).Single().SifraRobe)
     End Sub
+
+    ' Red obrisan u datasetu se preskace, a izmene ostalih redova se snimaju.
+    <Fact>
+    Public Sub UpdateRobaKomintent_ObrisanRedSePreskace()
+        Nova("204", "V1")
+        Nova("204", "V2")
+        Dim ds = roba.UcitajSifarnik("204")
+        Dim ostaje = ds.SifarnikRobe(1)
+        ds.SifarnikRobe(0).Delete()
+        ostaje.JM = "par"
+        roba.UpdateRobaKomintent(ds)
+        Assert.Equal("par", roba.UcitajSifarnik("204").SifarnikRobe.Cast(Of DSSifarnikRobeKomintent.SifarnikRobeRow).Single(Function(r) r.SifraRobe = ostaje.SifraRobe).JM)
+    End Sub
 End Class
 
 <Collection("Baza")>
