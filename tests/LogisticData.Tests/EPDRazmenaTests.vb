@@ -98,20 +98,9 @@ Public Class EPDRazmenaTests
     ' Baza nedostupna: upis stanja razmene i KC statusa ne sme da prodje kao uspeh.
     <Fact>
     Public Sub BazaNedostupna_GreskaUpisaStizeDoPozivaoca()
-        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        slusalac.Start()
-        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
-        slusalac.Stop()
-        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
         Dim kc As New clsKCData
-        Try
-            For Each poziv In New Action() {Sub() razmena.SaveCustDocStatus("X", 5), Sub() razmena.SetTStatusForCGTDoc("X"), Sub() razmena.CancelCustDoc("X"),
-                    Sub() kc.ProveriDeklaracijuZaKC("X"), Sub() kc.KCDostavljen("X"), Sub() kc.KCNijeDostavljen("X")}
-                Assert.ThrowsAny(Of Exception)(poziv)
-            Next
-        Finally
-            GeneralFunctions.ConnString = Baza.ConnString
-        End Try
+        NalogPrevozneIspraveTests.BezServera(Baza, Sub() razmena.SaveCustDocStatus("X", 5), Sub() razmena.SetTStatusForCGTDoc("X"), Sub() razmena.CancelCustDoc("X"),
+                    Sub() kc.ProveriDeklaracijuZaKC("X"), Sub() kc.KCDostavljen("X"), Sub() kc.KCNijeDostavljen("X"))
     End Sub
 
 End Class

@@ -207,19 +207,8 @@ Public Class EPDTests
     ' Baza nedostupna: greska veze stize do pozivaoca, ne NullReferenceException iz Rollback.
     <Fact>
     Public Sub BazaNedostupna_GreskaVezeStizeDoPozivaoca()
-        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        slusalac.Start()
-        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
-        slusalac.Stop()
-        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
-        Try
-            For Each poziv In New Action() {Sub() nap.ObeleziJCIAutorizovan("X"), Sub() nap.PotvridStatusPoruke("X"), Sub() nap.ObeleziUspesnoPoslat("X", "S"),
+        NalogPrevozneIspraveTests.BezServera(Baza, Sub() nap.ObeleziJCIAutorizovan("X"), Sub() nap.PotvridStatusPoruke("X"), Sub() nap.ObeleziUspesnoPoslat("X", "S"),
                     Sub() nap.ObeleziNijePoslat("X", "S"), Sub() nap.SnimiStatusDeklaracije("X", "S", "", "P"),
-                    Sub() nap.SnimiNAPPorukuZaDeklaraciju("X", "P"), Sub() nap.OznaciPorukuNepotvrdjena("X")}
-                Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv))
-            Next
-        Finally
-            GeneralFunctions.ConnString = Baza.ConnString
-        End Try
+                    Sub() nap.SnimiNAPPorukuZaDeklaraciju("X", "P"), Sub() nap.OznaciPorukuNepotvrdjena("X"))
     End Sub
 End Class

@@ -181,20 +181,9 @@ Public Class ERPNaloziTests
     ' Baza nedostupna: greska veze stize do pozivaoca, ne NullReferenceException iz Rollback.
     <Fact>
     Public Sub BazaNedostupna_GreskaVezeStizeDoPozivaoca()
-        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        slusalac.Start()
-        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
-        slusalac.Stop()
-        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
-        Try
-            For Each poziv In New Action() {Sub() ERP.StornirajNalogSS("X"), Sub() ERP.PotvrdiNalogSS("X"), Sub() ERP.OznaciPregledanNalogSS("X"),
+        NalogPrevozneIspraveTests.BezServera(Baza, Sub() ERP.StornirajNalogSS("X"), Sub() ERP.PotvrdiNalogSS("X"), Sub() ERP.OznaciPregledanNalogSS("X"),
                     Sub() ERP.StornirajNalogSSERP("X"), Sub() ERP.PotvrdiNalogSSERP("X"), Sub() ERP.SnimiNalog(New DSNalogCarinjenjeERP),
                     Sub() ERP.SnimiPrimaocaZaNalog("X", "OJ"), Sub() ERP.SnimiNalogKomercijala(New DSNalogSSKomERP),
-                    Sub() ERP.AzurirajNalogCarinski(New DSNalogSSCarERP), Sub() ERP.AzurirajNalogIzvrsilac(New DSNalogSSIzvrsERP)}
-                Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv))
-            Next
-        Finally
-            GeneralFunctions.ConnString = Baza.ConnString
-        End Try
+                    Sub() ERP.AzurirajNalogCarinski(New DSNalogSSCarERP), Sub() ERP.AzurirajNalogIzvrsilac(New DSNalogSSIzvrsERP))
     End Sub
 End Class

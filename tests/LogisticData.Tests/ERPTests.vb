@@ -218,19 +218,8 @@ Public Class ERPTests
     ' Baza nedostupna: greska veze stize do pozivaoca, ne NullReferenceException iz Rollback.
     <Fact>
     Public Sub BazaNedostupna_GreskaVezeStizeDoPozivaoca()
-        Dim slusalac As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        slusalac.Start()
-        Dim port = CType(slusalac.LocalEndpoint, Net.IPEndPoint).Port
-        slusalac.Stop()
-        GeneralFunctions.ConnString = "Data Source=127.0.0.1," & port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false;Connect Timeout=2"
-        Try
-            For Each poziv In New Action() {Sub() ERP.SnimiKorisnike(New DSKorisnik), Sub() ERP.SnimiCrnuListu(New DSCrnaLista), Sub() ERP.PotvrdiSlanjeDokumenta("X", 1),
+        NalogPrevozneIspraveTests.BezServera(Baza, Sub() ERP.SnimiKorisnike(New DSKorisnik), Sub() ERP.SnimiCrnuListu(New DSCrnaLista), Sub() ERP.PotvrdiSlanjeDokumenta("X", 1),
                     Sub() ERP.ObeleziDokumentZaERP("X", 1, Nothing), Sub() ERP.ObeleziDokumentZaERP("X", 1), Sub() ERP.ObeleziNalogSSZaERP("X"),
-                    Sub() ERP.SnimiPrimaocaZaDokument("X", "OJ", 1), Sub() ERP.ObeleziDeklaracijuZaERP("X")}
-                Assert.IsNotType(Of NullReferenceException)(Assert.ThrowsAny(Of Exception)(poziv))
-            Next
-        Finally
-            GeneralFunctions.ConnString = Baza.ConnString
-        End Try
+                    Sub() ERP.SnimiPrimaocaZaDokument("X", "OJ", 1), Sub() ERP.ObeleziDeklaracijuZaERP("X"))
     End Sub
 End Class
