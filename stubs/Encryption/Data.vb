@@ -1,5 +1,5 @@
 ' Stands in for the outside Encryption library: its Data class, only the members that
-' 003_LogisticUpdate/src/SharedModule/_Shared.vb calls.
+' LogisticUpdate/src/SharedModule/_Shared.vb calls.
 
 ''' <summary>
 ''' Niz bajtova koji se šifruje ili dešifruje: tekst se čuva kao UTF-8, a zapis kao heksadecimalni.

@@ -1,5 +1,5 @@
 ' Stands in for the outside Encryption library: its Symmetric class, only the members that
-' 003_LogisticUpdate/src/SharedModule/_Shared.vb calls. The work is handed on to the framework's
+' LogisticUpdate/src/SharedModule/_Shared.vb calls. The work is handed on to the framework's
 ' RC2 (System.Security.Cryptography).
 Imports System.Security.Cryptography
 

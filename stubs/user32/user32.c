@@ -1,7 +1,7 @@
 /*
  * Stands in for Windows' user32.dll GetKeyState, which Mono on Linux lacks.
  *
- * StatusBarPanelEx (001_LogisticControls/src/Logistic.vb) asks GetKeyState for Caps Lock (20),
+ * StatusBarPanelEx (LogisticControls/src/Logistic.vb) asks GetKeyState for Caps Lock (20),
  * Num Lock (144) and Insert (45) on every Application.Idle and counts any non-zero answer as on.
  * LogisticControls.dll.config maps user32.dll to this library for Mono.
  *

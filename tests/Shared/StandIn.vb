@@ -6,7 +6,7 @@ Imports System.Net.Sockets
 ''' <summary>
 ''' Test fixture: starts the SQL Server stand-in (stubs/SqlServer) on a free port of 127.0.0.1 with
 ''' a temporary data folder, creates the database Logistika and applies the schema in
-''' 002_LogisticData/sql (files in name order, each cut at '|' as the updater cuts its scripts).
+''' LogisticData/sql (files in name order, each cut at '|' as the updater cuts its scripts).
 ''' </summary>
 Public Class StandIn
     Implements IDisposable
@@ -53,7 +53,7 @@ Public Class StandIn
         ConnString = "Data Source=127.0.0.1," & Port & ";Initial Catalog=Logistika;User ID=sa;Password=sa;Pooling=false"
 
         Izvrsi(ConnStringMaster, "CREATE DATABASE Logistika")
-        Dim fajlovi() As String = Directory.GetFiles(Path.Combine(Koren, "002_LogisticData", "sql"), "*.sql")
+        Dim fajlovi() As String = Directory.GetFiles(Path.Combine(Koren, "LogisticData", "sql"), "*.sql")
         Array.Sort(fajlovi, StringComparer.Ordinal)
         For Each fajl As String In fajlovi
             For Each deo As String In File.ReadAllText(fajl).Split("|"c)

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' A console run of the user and org unit jobs against the SQL Server stand-in: it creates the
-''' database (once) with the schema from 002_LogisticData/sql, saves an org unit and two users,
+''' database (once) with the schema from LogisticData/sql, saves an org unit and two users,
 ''' logs one user in and shows a wrong password failing.
 ''' Port: first argument, else the environment variable LOGISTIKA_PORT, else 1433.
 ''' </summary>
@@ -74,7 +74,7 @@ Module Program
     End Sub
 
     ''' <summary>
-    ''' The batches of every file of 002_LogisticData/sql in name order, cut at '|' as the updater
+    ''' The batches of every file of LogisticData/sql in name order, cut at '|' as the updater
     ''' cuts its scripts.
     ''' </summary>
     Private Function DeloviSeme() As List(Of String)
@@ -82,7 +82,7 @@ Module Program
         Do Until File.Exists(Path.Combine(koren, "Logistic.sln"))
             koren = Path.GetDirectoryName(koren.TrimEnd(Path.DirectorySeparatorChar))
         Loop
-        Dim fajlovi() As String = Directory.GetFiles(Path.Combine(koren, "002_LogisticData", "sql"), "*.sql")
+        Dim fajlovi() As String = Directory.GetFiles(Path.Combine(koren, "LogisticData", "sql"), "*.sql")
         Array.Sort(fajlovi, StringComparer.Ordinal)
         Dim delovi As New List(Of String)
         For Each fajl As String In fajlovi
