@@ -146,15 +146,13 @@ Public Class DataGridTextBoxEx : Inherits TextBox
         Return MyBase.ProcessKeyEventArgs(m)
       Else
         Try
-          Dim dync As System.Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+          Dim culture As System.Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
           ' In number-only mode a typed '.' (46) becomes the first character of the culture's
           ' decimal separator. Any failure passes the message on unchanged.
           If (m.WParam.Equals(New System.IntPtr(46)) And m.Msg = &H102) Then
-            Dim dn As Char() = dync.NumberFormat.NumberDecimalSeparator.ToCharArray
-            Dim Cupys As Char = dn(0)
-            Dim [Cint] As Integer = Asc(Cupys)
+            Dim separator As Char() = culture.NumberFormat.NumberDecimalSeparator.ToCharArray
 
-            m.WParam = New System.IntPtr([Cint])
+            m.WParam = New System.IntPtr(Asc(separator(0)))
           End If
           Return MyBase.ProcessKeyEventArgs(m)
 

@@ -327,17 +327,14 @@ Public Class TextBoxEx
         Else
             Try
                 'Test for Decimal Places
-                Dim aCultureInfo As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture()
+                Dim culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture()
                 ' In NumberOnly mode a character message 258 carrying 46 is rewritten to the
                 ' first character of the current culture's decimal separator. For example,
                 ' under a culture whose separator is "," OnKeyPress receives 44. The thread
                 ' culture is read on each keystroke, not _LocalFormat.
                 If m.WParam.Equals(New IntPtr(46)) And m.Msg = 258 Then
-                    Dim s1(1) As Char
-                    s1 = aCultureInfo.NumberFormat.NumberDecimalSeparator.ToCharArray()
-                    Dim S As Char = s1(0)
-                    Dim asci As Integer = Microsoft.VisualBasic.Strings.Asc(S)
-                    m.WParam = New IntPtr(asci)
+                    Dim separator As Char() = culture.NumberFormat.NumberDecimalSeparator.ToCharArray()
+                    m.WParam = New IntPtr(Asc(separator(0)))
                 End If
 
                 Return MyBase.ProcessKeyEventArgs(m)

@@ -129,15 +129,13 @@ Public Class NumericTextBoxEditingControl
             End If
         Else
             Try
-                Dim numCul As CultureInfo = Thread.CurrentThread.CurrentCulture
+                Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
                 ' Under a culture whose separator is ",", the period character 46 becomes 44. The
                 ' base then raises KeyPress with the new character, so OnKeyPress filters the
                 ' translated separator. A separator other than "." or "," is refused there.
                 If m.WParam.Equals(New System.IntPtr(46)) And m.Msg = 258 Then
-                    Dim cToAscii As Char() = numCul.NumberFormat.NumberDecimalSeparator.ToCharArray
-                    Dim c As Char = cToAscii(0)
-                    Dim i As Integer = Asc(c)
-                    m.WParam = New System.IntPtr(i)
+                    Dim separator As Char() = culture.NumberFormat.NumberDecimalSeparator.ToCharArray
+                    m.WParam = New System.IntPtr(Asc(separator(0)))
                 End If
                 Return MyBase.ProcessKeyEventArgs(m)
             Catch ex As Exception
