@@ -165,7 +165,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
 
   Protected Overrides Sub OnEnter(ByVal e As EventArgs)
     MyBase.OnEnter(e)
-    If Me.DesignMode <> True Then
+    If Not Me.DesignMode Then
       If Me._UseFocusColor Then
         Me._tempBackColor = Me.BackColor
         MyBase.BackColor = Me._FocusColor
@@ -176,7 +176,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
 
   Protected Overrides Sub OnLeave(ByVal e As EventArgs)
     MyBase.OnLeave(e)
-    If Me.DesignMode <> True Then
+    If Not Me.DesignMode Then
       If Me._UseFocusColor Then MyBase.BackColor = Me._tempBackColor
     End If
     ' Text is reformatted only when decimals are set. For example, "3" with 2 decimals becomes
@@ -209,7 +209,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
     MyBase.OnKeyPress(e)
   End Sub
 
-  Private Sub TextBoxEx_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+  Private Sub DataGridTextBoxEx_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
     Select Case e.KeyCode
 
       Case Keys.Left
