@@ -82,9 +82,7 @@ Public Class DataGridIconColumnStyle
 		Return FontHeight + 2
 	End Function
 	Protected Overrides Function GetPreferredSize(ByVal g As System.Drawing.Graphics, ByVal value As Object) As System.Drawing.Size
-		Dim pref As System.Drawing.Size
-		pref = New System.Drawing.Size(50, FontHeight + 2)
-		Return pref
+		Return New System.Drawing.Size(50, FontHeight + 2)
 	End Function
 
 	Protected Overrides Sub Paint(ByVal g As System.Drawing.Graphics, ByVal bounds As System.Drawing.Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer)

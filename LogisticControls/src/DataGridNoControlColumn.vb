@@ -218,10 +218,8 @@ Public Class DataGridNoControlColumn
 			If dsource Is Nothing Or dsource.Count = 0 Then Return MyBase.GetMinimumHeight
 
 			Dim visina As Integer
-			Dim st As String
 			currentIteration += 1
 			visina = MyBase.GetMinimumHeight
-			st = MyBase.GetColumnValueAtRow(dsource, currentIteration - 1).ToString
 			' Adds one pixel to CalcStringHeight, so 45 becomes 46.
 			visina = CalcStringHeight(MyBase.GetColumnValueAtRow(dsource, currentIteration - 1).ToString) + 1
 			If currentIteration = dsource.Count Then currentIteration = 0
@@ -248,9 +246,7 @@ Public Class DataGridNoControlColumn
 		Return MyBase.FontHeight + 6
 	End Function
 	Protected Overrides Function GetPreferredSize(ByVal g As System.Drawing.Graphics, ByVal value As Object) As System.Drawing.Size
-		Dim pref As System.Drawing.Size
-		pref = New System.Drawing.Size(50, MyBase.FontHeight + 2)
-		Return pref
+		Return New System.Drawing.Size(50, MyBase.FontHeight + 2)
 	End Function
 	Protected Overrides Sub Edit(ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal bounds As System.Drawing.Rectangle, ByVal [readOnly] As Boolean, ByVal instantText As String, ByVal cellIsVisible As Boolean)
 	End Sub
@@ -291,7 +287,7 @@ Public Class DataGridNoControlColumn
 		Try
 			Dim moveDownFloat As Single
 			Dim moveDown As Integer
-			Dim br As System.Drawing.Font = New System.Drawing.Font(MyBase.DataGridTableStyle.DataGrid.Font, e.FontStyle)
+			Dim cellFont As System.Drawing.Font = New System.Drawing.Font(MyBase.DataGridTableStyle.DataGrid.Font, e.FontStyle)
 			' Centres the text using PreferredRowHeight rather than the actual row height.
 			' Values of 22 and 13 give 4.5, which rounds to 4, so the text band starts 4 px
 			' down and is 8 px shorter. Taller auto-sized rows still get only this top offset.
@@ -307,7 +303,7 @@ Public Class DataGridNoControlColumn
 				g.FillRectangle(selectionBrush, bounds)
 				' The fill brush is recoloured and reused for the text, then disposed.
 				selectionBrush.Color = MyBase.DataGridTableStyle.SelectionForeColor
-				g.DrawString(val, br, selectionBrush, rowRect, frm)
+				g.DrawString(val, cellFont, selectionBrush, rowRect, frm)
 				selectionBrush.Dispose()
 			Else
 				If e.PaintAlternateColor Then
@@ -315,7 +311,7 @@ Public Class DataGridNoControlColumn
 				Else
 					g.FillRectangle(backBrush, bounds)
 				End If
-				g.DrawString(val, br, foreBrush, rowRect, frm)
+				g.DrawString(val, cellFont, foreBrush, rowRect, frm)
 			End If
 		Catch
 		Finally

@@ -70,9 +70,7 @@ Public Class DataGridTextBoxExColumn : Inherits DataGridColumnStyle
     Try
       ' Save the user-modified text to the column value at the current row, and
       ' invalidate the control.
-      Dim str As String
-      str = Me.TekstBox.Text
-      SetColumnValueAtRow(dataSource, rowNum, str)
+      SetColumnValueAtRow(dataSource, rowNum, Me.TekstBox.Text)
 
     Catch
     End Try
@@ -133,8 +131,7 @@ Public Class DataGridTextBoxExColumn : Inherits DataGridColumnStyle
   End Function
 
   Protected Overrides Function GetPreferredSize(ByVal g As System.Drawing.Graphics, ByVal value As Object) As System.Drawing.Size
-    Dim Rezult As New Size(100, Me.TekstBox.PreferredHeight + 2)
-    Return Rezult
+    Return New Size(100, Me.TekstBox.PreferredHeight + 2)
   End Function
 
   Protected Overrides Sub Paint(ByVal g As System.Drawing.Graphics, ByVal bounds As System.Drawing.Rectangle, ByVal source As System.Windows.Forms.CurrencyManager, ByVal rowNum As Integer)
