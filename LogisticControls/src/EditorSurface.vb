@@ -171,8 +171,8 @@ Public Class EditorSurface
     Public Sub ClearSelection()
         If _SelectedFields IsNot Nothing Then
 
-            For Each fieldc As PrintField In _SelectedFields
-                fieldc.SelectedMode = False
+            For Each field As PrintField In _SelectedFields
+                field.SelectedMode = False
             Next
 
             _SelectedFields.Clear()
@@ -298,9 +298,6 @@ Public Class EditorSurface
         ' Only a drag that drew a frame erases it and hit-tests. A plain click leaves the
         ' selection that OnMouseDown cleared.
         If ptLast.X <> -1 Then
-            Dim ptEnd As Point
-            ptEnd.X = e.X
-            ptEnd.Y = e.Y
             ' Erase with ptLast, the rectangle actually drawn, not the release point.
             MyDrawReversibleRectangle(ptOriginal, ptLast)
             CheckSelectedObjects()

@@ -209,7 +209,6 @@ Public Class PrintField
                     sf.Alignment = StringAlignment.Center
             End Select
             If _selectedMode Then
-                Dim sR As Rectangle = MyBase.RectangleToScreen(ClientRectangle)
                 Dim rf As Rectangle = ClientRectangle
                 ' The frame size is reduced by 1 because DrawRectangle covers its right and bottom
                 ' edges. The inner rectangle sits 7 pixels in, just inside the 6-pixel handle
@@ -298,7 +297,7 @@ Public Class PrintField
             pn.Dispose()
             brush.Dispose()
         End Sub
-        Private Sub ChekIfBarIsBellow(ByVal pt As Point)
+        Private Sub CheckIfBarIsBelow(ByVal pt As Point)
             If _resizeMode Then Exit Sub
             Me.Cursor = DetectSizeBar(pt)
         End Sub
@@ -352,7 +351,7 @@ Public Class PrintField
         Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
             MyBase.OnMouseMove(e)
             If SelectedMode And _fieldMoved = False And _resizeMode = False Then
-                ChekIfBarIsBellow(New Point(e.X, e.Y))
+                CheckIfBarIsBelow(New Point(e.X, e.Y))
             End If
             If e.Button = MouseButtons.Left Then
                 If _resizeMode Then
@@ -615,7 +614,7 @@ Public Class PrintField
                 _lastRect = New Rectangle
                 Me.Invalidate()
             End If
-            If isOut = False And _fieldMoved = True And CType(Me.Parent, EditorSurface).SuspendTrace = False Then
+            If isOut = False And _fieldMoved And CType(Me.Parent, EditorSurface).SuspendTrace = False Then
                 ' Converts the traced screen rectangle to parent client coordinates, then
                 ' subtracts 6 to go from the inner field area to the control's outer edge. For
                 ' example, a trace at screen (506, 306) with the parent client origin at screen
@@ -795,8 +794,8 @@ Public Class PrintField
         ''' Returns True if any selected field's last drag ended outside the parent.
         ''' </summary>
         Friend Function IsOutOfParent() As Boolean
-            For Each print As PrintField In List
-                If print.OutOfParent Then Return True
+            For Each field As PrintField In List
+                If field.OutOfParent Then Return True
             Next
             Return False
         End Function
