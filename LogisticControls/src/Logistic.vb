@@ -20,9 +20,9 @@ Public Class SplitterEx
     End Sub
 
     Private Function ExtractBitmap(ByVal bitmapName As String) As Bitmap
-        Dim entryAssembly As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
+        Dim executingAssembly As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
         ' The manifest name is case-sensitive and must carry the "Logistic.Controls." prefix.
-        Dim Stream As System.IO.Stream = entryAssembly.GetManifestResourceStream("Logistic.Controls." & bitmapName)
+        Dim Stream As System.IO.Stream = executingAssembly.GetManifestResourceStream("Logistic.Controls." & bitmapName)
         ExtractBitmap = New Bitmap(Stream)
         Stream.Close()
     End Function
@@ -40,17 +40,17 @@ Public Class SplitterEx
 
                 Dim tbmp As New Bitmap(Width, Height)
                 Dim g As Graphics = Graphics.FromImage(tbmp)
-                Dim Splitter As Bitmap
+                Dim Grip As Bitmap
                 If Me.Dock = DockStyle.Top Or Me.Dock = DockStyle.Bottom Then
-                    Splitter = ExtractBitmap("Grid.png")
+                    Grip = ExtractBitmap("Grid.png")
                     ' Double to Integer rounds to even. For example, Width 101 and an image 20
                     ' wide give 50.5 - 10 = 40.5, which becomes 40.
-                    AdjustX = (Me.Width / 2) - (Splitter.Width / 2)
+                    AdjustX = (Me.Width / 2) - (Grip.Width / 2)
                     BigAdjustY = Me.Height
                 Else
-                    Splitter = ExtractBitmap("longGrid.png")
-                    AdjustY = (Me.Height / 2) - (Splitter.Height / 2)
-                    AdjustX = (Me.Width / 2) - (Splitter.Width / 2)
+                    Grip = ExtractBitmap("longGrid.png")
+                    AdjustY = (Me.Height / 2) - (Grip.Height / 2)
+                    AdjustX = (Me.Width / 2) - (Grip.Width / 2)
                     ' Only this branch clamps, so a grip image wider than the splitter stays
                     ' at the left edge.
                     If AdjustX < 0 Then AdjustX = 0
@@ -63,8 +63,8 @@ Public Class SplitterEx
                     g.FillRectangle(Gradijent, New Rectangle(0, 0, Width, Height))
                 End Using
 
-                g.DrawImage(Splitter, New Rectangle(AdjustX, AdjustY, Splitter.Width, Splitter.Height))
-                Splitter.Dispose()
+                g.DrawImage(Grip, New Rectangle(AdjustX, AdjustY, Grip.Width, Grip.Height))
+                Grip.Dispose()
                 g.Dispose()
                 BackgroundImage = tbmp
                 If _Pozadina IsNot Nothing Then _Pozadina.Dispose()
@@ -76,7 +76,7 @@ Public Class SplitterEx
         End Try
     End Sub
 
-    Private Sub FancySplitter_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub SplitterEx_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' The background is built only here, so the splitter has none until its first resize.
         DrawSplitter()
     End Sub
@@ -119,13 +119,13 @@ Public Class StatusBarPanelEx
                 Exit Sub
             Case TipDugmeta.CAPSLOCK
                 ' Any non-zero key state counts as on.
-                onOff = GetKeyState(20) <> 0
+                onOff = GetKeyState(Keys.CapsLock) <> 0
                 Text = IIf(onOff, "CAP", "")
             Case TipDugmeta.INSERT
-                onOff = GetKeyState(45) <> 0
+                onOff = GetKeyState(Keys.Insert) <> 0
                 Text = IIf(onOff, "INS", "OVR")
             Case TipDugmeta.NUMLOCK
-                onOff = GetKeyState(144) <> 0
+                onOff = GetKeyState(Keys.NumLock) <> 0
                 Text = IIf(onOff, "NUM", "")
             Case Else
                 Exit Sub
