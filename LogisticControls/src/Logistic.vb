@@ -720,16 +720,16 @@ Public Class ToolbarButtonEx
                 ' For example, Width 8 gives 4, so the two lines fall at x 3 and 4, from y 5
                 ' to Height - 5. They are drawn only when the Parent is exactly ToolBarEx, and
                 ' a missing Parent throws.
-                Dim width As Integer = DoubleToInt(Me.Width / 2)
+                Dim middle As Integer = DoubleToInt(Me.Width / 2)
 
                 e.Graphics.FillRectangle(parentBrush, ClientRectangle)
 
                 If Parent.[GetType]().Equals(GetType(ToolBarEx)) Then
                     pen.Color = DirectCast(Parent, ToolBarEx).LineColor
-                    e.Graphics.DrawLine(pen, width - 1, 5, width - 1, Height - 5)
+                    e.Graphics.DrawLine(pen, middle - 1, 5, middle - 1, Height - 5)
 
                     pen.Color = DirectCast(Parent, ToolBarEx).LineColor2
-                    e.Graphics.DrawLine(pen, width, 5, width, Height - 5)
+                    e.Graphics.DrawLine(pen, middle, 5, middle, Height - 5)
                 End If
                 pen.Dispose()
                 ' Separators paint no text or image.
@@ -891,18 +891,18 @@ Public Class ToolbarButtonEx
                 Exit Sub
             End If
 
-            Dim height As Integer = 4
-            Dim width As Integer = CInt((Me.Width - _IconSize.Width) / 2)
+            Dim top As Integer = 4
+            Dim left As Integer = CInt((Me.Width - _IconSize.Width) / 2)
 
             If _buttonClicked Then
-                width += 1
-                height += 1
+                left += 1
+                top += 1
             End If
 
             g.SmoothingMode = SmoothingMode.AntiAlias
-            Dim rectangle As Rectangle = New Rectangle(width, height, _IconSize.Width, _IconSize.Height)
+            Dim rectangle As Rectangle = New Rectangle(left, top, _IconSize.Width, _IconSize.Height)
             If Me.Enabled = False Then
-                ControlPaint.DrawImageDisabled(g, _Image, width, height, Color.Transparent)
+                ControlPaint.DrawImageDisabled(g, _Image, left, top, Color.Transparent)
             Else
                 g.DrawImage(_Image, rectangle)
             End If
