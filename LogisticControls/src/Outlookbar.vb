@@ -252,26 +252,24 @@ Public Class OutlookBar
 
     Private Sub OutlookBar_ControlAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles MyBase.ControlAdded
         If TypeOf e.Control Is OutlookbarButton Then
-            Dim l As OutlookbarButton = DirectCast(e.Control, OutlookbarButton)
+            Dim bar As OutlookbarButton = DirectCast(e.Control, OutlookbarButton)
             ' Buttons stack at the bottom, each 32 high, which matches the splitter drag
             ' threshold.
-            l.Dock = DockStyle.Bottom
-            l.Height = 32
-            AddHandler l.ButtonClick, AddressOf ButtonHandler
+            bar.Dock = DockStyle.Bottom
+            bar.Height = 32
+            AddHandler bar.ButtonClick, AddressOf ButtonHandler
         End If
     End Sub
 
     Public Sub PrepMenu()
-        Dim myColor As Color = Color.FromArgb(255, 238, 194)
         If Not ContextMenu1 Is Nothing Then ContextMenu1.MenuItems.Clear()
         For Each c As Control In Me.Controls
             ' Only visible, clickable buttons get a menu item. Buttons moved to the toolbar are
             ' left out.
-            If TypeOf (c) Is OutlookbarButton And c.Visible = True Then
+            If TypeOf (c) Is OutlookbarButton And c.Visible Then
                 Dim outbutton As OutlookbarButton = DirectCast(c, OutlookbarButton)
                 If outbutton.AllowClick Then
-                    Dim w As MenuItem = ContextMenu1.MenuItems.Add(outbutton.ButtonText)
-                    outbutton.MenuItem = w
+                    outbutton.MenuItem = ContextMenu1.MenuItems.Add(outbutton.ButtonText)
                 End If
             End If
         Next
@@ -325,8 +323,8 @@ Public Class OutlookBar
         For Each c As Control In Me.Controls
             If TypeOf (c) Is OutlookbarButton Then
                 Dim outb As OutlookbarButton = DirectCast(c, OutlookbarButton)
-                If outb.AllowClick And outb.Visible = True Then
-                    bt = DirectCast(c, OutlookbarButton)
+                If outb.AllowClick And outb.Visible Then
+                    bt = outb
                 End If
             End If
         Next
@@ -339,34 +337,33 @@ Public Class OutlookBar
         OutlookToolbar.Controls.Clear()
         PlacePopup()
 
-        Dim o() As OutlookbarButton = Nothing
+        Dim hiddenButtons() As OutlookbarButton = Nothing
         For Each c As Control In Me.Controls
             If TypeOf (c) Is OutlookbarButton Then
                 Dim outbutton As OutlookbarButton = DirectCast(c, OutlookbarButton)
                 If outbutton.Visible = False Then
                     Dim UBound As Integer
-                    If o Is Nothing Then
+                    If hiddenButtons Is Nothing Then
                         UBound = 0
                     Else
-                        UBound = o.Length
+                        UBound = hiddenButtons.Length
                     End If
 
                     ' The array grows by one slot per hidden button. It stays Nothing when no
                     ' button is hidden, and the layout below is then skipped.
-                    ReDim Preserve o(UBound)
-                    o(UBound) = outbutton
+                    ReDim Preserve hiddenButtons(UBound)
+                    hiddenButtons(UBound) = outbutton
                 End If
             End If
         Next
 
-        If Not o Is Nothing Then
-            Dim FB As FancyButton
+        If Not hiddenButtons Is Nothing Then
             ' Hidden buttons are laid out from right to left, starting one popup width left of the
             ' popup button. For example, 246 - 24 - 24 + 2 = 200.
             Dim sx As Integer = OutlookToolbar.Width - btnPopUp.Width - btnPopUp.Width + 2
             ' Reversing puts the last hidden button nearest the popup button.
-            Array.Reverse(o)
-            For Each btn As OutlookbarButton In o
+            Array.Reverse(hiddenButtons)
+            For Each btn As OutlookbarButton In hiddenButtons
                 OutlookToolbar.Controls.Add(btn.FancyButton)
                 btn.FancyButton.Left = sx
                 btn.FancyButton.Top = 1
