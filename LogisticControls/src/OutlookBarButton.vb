@@ -268,16 +268,16 @@ Public Class OutlookbarButton
         Dim cEnd As Color = New Color
 
         'Get Both colors needed for gradient
-        If _Selected = True And _Hover = True Then
+        If _Selected And _Hover Then
             cStart = Color.FromArgb(239, 130, 8)
             cEnd = Color.FromArgb(255, 223, 132)
-        ElseIf _Selected = True And _Hover = False Then
+        ElseIf _Selected And Not _Hover Then
             cStart = Color.FromArgb(255, 235, 156)
             cEnd = Color.FromArgb(247, 154, 25)
-        ElseIf _Selected = False And _Hover = True Then
+        ElseIf Not _Selected And _Hover Then
             cStart = Color.FromArgb(255, 255, 231)
             cEnd = Color.FromArgb(255, 195, 90)
-        ElseIf _Selected = False And _Hover = False Then
+        ElseIf Not _Selected And Not _Hover Then
             cStart = Color.FromArgb(200, 220, 250)
             cEnd = Color.FromArgb(130, 170, 225)
         End If
@@ -292,9 +292,9 @@ Public Class OutlookbarButton
         'Get size of the string
         Dim sz As SizeF = g.MeasureString(ButtonText, Font)
         ' With Height 32 and text height 13 this gives 16 - 6.5 = 9.5, which CInt rounds to 10.
-        Dim iHeight As Integer = CInt(Me.Height / 2 - sz.Height / 2)
+        Dim top As Integer = CInt(Me.Height / 2 - sz.Height / 2)
         ' X = 36 leaves room for the 24 pixel image that starts at x = 4.
-        g.DrawString(ButtonText, Font, Brushes.Black, 36, CSng(iHeight))
+        g.DrawString(ButtonText, Font, Brushes.Black, 36, top)
     End Sub
 
 #End Region
