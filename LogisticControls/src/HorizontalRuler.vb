@@ -19,36 +19,33 @@ Public Class HorizontalRuler
         ' Resetting the clip makes ClipBounds the full ruler, even on a partial repaint.
         g.SetClip(Me.ClientRectangle)
 
-        Dim rectY As RectangleF = g.ClipBounds
-        Dim Height As Double = rectY.Height / g.DpiY * 25.4
+        Dim okvir As RectangleF = g.ClipBounds
         ' 960 px at 96 dpi is 254 mm.
-        Dim Width As Double = rectY.Width / g.DpiX * 25.4
+        Dim SirinaMilimetara As Double = okvir.Width / g.DpiX * 25.4
 
         ' Counts half-millimetres: 254 mm at scale 1.0 gives 508.
-        Dim UkupnoMilimetra As Integer = CInt(Width / _Razmera * 2.0)
+        Dim UkupnoPolumilimetara As Integer = CInt(SirinaMilimetara / _Razmera * 2.0)
 
-        Dim j As Integer
+        Dim x As Integer
         Dim olovka As New Pen(ForeColor, 1)
         Dim cetka As New SolidBrush(ForeColor)
 
         ' Step 5 puts a tick every 2.5 mm.
-        For i As Integer = 0 To UkupnoMilimetra Step 5
+        For i As Integer = 0 To UkupnoPolumilimetara Step 5
 
             ' Računanje vrijednosti koordinate x
-            j = CInt(MilimeterToPixelWidth(i / 2.0, g) * _Razmera)
+            x = CInt(MilimeterToPixelWidth(i / 2.0, g) * _Razmera)
 
             ' Long, labelled ticks fall every centimetre and medium ticks every 5 mm.
             If i Mod 2 = 0 Then
                 If i Mod 4 = 0 Then
-                    Dim t As Graphics = CreateGraphics()
-                    t.Dispose()
-                    g.DrawLine(olovka, j, 1, j, 18)
-                    g.DrawString(CStr(i / 20.0), Font, cetka, j, 0)
+                    g.DrawLine(olovka, x, 1, x, 18)
+                    g.DrawString(CStr(i / 20.0), Font, cetka, x, 0)
                 Else
-                    g.DrawLine(olovka, j, 15, j, 18)
+                    g.DrawLine(olovka, x, 15, x, 18)
                 End If
             Else
-                g.DrawLine(olovka, j, 17, j, 18)
+                g.DrawLine(olovka, x, 17, x, 18)
             End If
         Next
         olovka.Dispose()
