@@ -14,7 +14,6 @@ Public Class clsPanelBIS
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
 
         ' Accéder à votre image Metafile 
-        Dim hbr As New System.Drawing.SolidBrush(Color.PaleTurquoise)
         Dim thisExe As System.Reflection.Assembly
         thisExe = System.Reflection.Assembly.GetAssembly(Me.GetType())
         ' The name must match the manifest resource exactly. If no resource matches, the stream is
@@ -27,7 +26,6 @@ Public Class clsPanelBIS
         e.Graphics.DrawImage(mf, 1, 2, 755, 1240)
         mf.Dispose()
         file.Close()
-        hbr.Dispose()
 
     End Sub
 

@@ -15,7 +15,6 @@ Public Class clsPanelJCI
 
 
         ' Accéder à votre image Metafile 
-        Dim hbr As New System.Drawing.SolidBrush(Color.PaleTurquoise)
         Dim thisExe As System.Reflection.Assembly
         thisExe = System.Reflection.Assembly.GetAssembly(Me.GetType())
         ' The name must match the manifest resource exactly. If no resource matches, the stream is
@@ -28,7 +27,6 @@ Public Class clsPanelJCI
         e.Graphics.DrawImage(mf, 0, 2, 755, 1240)
         mf.Dispose()
         file.Close()
-        hbr.Dispose()
 
     End Sub
 
