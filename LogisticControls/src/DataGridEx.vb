@@ -50,8 +50,7 @@ Public Class DataGridEx
 					' is.
 					If prethodnaKolona = hti.Column And prethodniRed = hti.Row Then Exit Sub
 				End If
-				Dim str As String = Me(hti.Row, hti.Column).ToString
-				ttip.SetToolTip(Me, str)
+				ttip.SetToolTip(Me, Me(hti.Row, hti.Column).ToString)
 				' 30000 ms keeps the tooltip up for 30 seconds.
 				ttip.AutoPopDelay = 30000
 				ttip.Active = True
