@@ -824,16 +824,12 @@ Public Class ToolbarButtonEx
                     Dim maxY As Int32 = rect.Height - 1 - pad
                     Dim roundDiameter As Int32 = 1
 
-                    Dim roundCorner As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(maxX - roundDiameter, pad, roundDiameter, roundDiameter, 270, 90)
-                    Dim roundLowerRight As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(maxX - roundDiameter, maxY - roundDiameter, roundDiameter, roundDiameter, 0, 90)
-                    Dim roundLowerLeft As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(pad, maxY - roundDiameter, roundDiameter, roundDiameter, 90, 90)
-                    Dim roundUpperLeft As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(pad, pad, roundDiameter, roundDiameter, 180, 90)
 

@@ -227,13 +227,11 @@ Friend Class AlignButtons
             Exit Sub
         End If
 
-        Dim lAmount As Integer = aObjects.Count
 
 
         ' The first button's parent supplies the container size.
         Dim oParent As Control = aObjects.Item(0).Parent
         Dim lParentWidth As Integer = oParent.Width
-        Dim lParentHeight As Integer = oParent.Height
 
 
         Dim iWidth As Integer = 0
