@@ -146,15 +146,13 @@ Public Class DataGridTextBoxEx : Inherits TextBox
         Return MyBase.ProcessKeyEventArgs(m)
       Else
         Try
-          Dim dync As System.Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+          Dim culture As System.Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
           ' In number-only mode a typed '.' (46) becomes the first character of the culture's
           ' decimal separator. Any failure passes the message on unchanged.
           If (m.WParam.Equals(New System.IntPtr(46)) And m.Msg = &H102) Then
-            Dim dn As Char() = dync.NumberFormat.NumberDecimalSeparator.ToCharArray
-            Dim Cupys As Char = dn(0)
-            Dim [Cint] As Integer = Asc(Cupys)
+            Dim separator As Char() = culture.NumberFormat.NumberDecimalSeparator.ToCharArray
 
-            m.WParam = New System.IntPtr([Cint])
+            m.WParam = New System.IntPtr(Asc(separator(0)))
           End If
           Return MyBase.ProcessKeyEventArgs(m)
 
@@ -167,7 +165,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
 
   Protected Overrides Sub OnEnter(ByVal e As EventArgs)
     MyBase.OnEnter(e)
-    If Me.DesignMode <> True Then
+    If Not Me.DesignMode Then
       If Me._UseFocusColor Then
         Me._tempBackColor = Me.BackColor
         MyBase.BackColor = Me._FocusColor
@@ -178,7 +176,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
 
   Protected Overrides Sub OnLeave(ByVal e As EventArgs)
     MyBase.OnLeave(e)
-    If Me.DesignMode <> True Then
+    If Not Me.DesignMode Then
       If Me._UseFocusColor Then MyBase.BackColor = Me._tempBackColor
     End If
     ' Text is reformatted only when decimals are set. For example, "3" with 2 decimals becomes
@@ -211,7 +209,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
     MyBase.OnKeyPress(e)
   End Sub
 
-  Private Sub TextBoxEx_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+  Private Sub DataGridTextBoxEx_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
     Select Case e.KeyCode
 
       Case Keys.Left

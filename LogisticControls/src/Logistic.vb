@@ -20,9 +20,9 @@ Public Class SplitterEx
     End Sub
 
     Private Function ExtractBitmap(ByVal bitmapName As String) As Bitmap
-        Dim entryAssembly As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
+        Dim executingAssembly As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
         ' The manifest name is case-sensitive and must carry the "Logistic.Controls." prefix.
-        Dim Stream As System.IO.Stream = entryAssembly.GetManifestResourceStream("Logistic.Controls." & bitmapName)
+        Dim Stream As System.IO.Stream = executingAssembly.GetManifestResourceStream("Logistic.Controls." & bitmapName)
         ExtractBitmap = New Bitmap(Stream)
         Stream.Close()
     End Function
@@ -40,17 +40,17 @@ Public Class SplitterEx
 
                 Dim tbmp As New Bitmap(Width, Height)
                 Dim g As Graphics = Graphics.FromImage(tbmp)
-                Dim Splitter As Bitmap
+                Dim Grip As Bitmap
                 If Me.Dock = DockStyle.Top Or Me.Dock = DockStyle.Bottom Then
-                    Splitter = ExtractBitmap("Grid.png")
+                    Grip = ExtractBitmap("Grid.png")
                     ' Double to Integer rounds to even. For example, Width 101 and an image 20
                     ' wide give 50.5 - 10 = 40.5, which becomes 40.
-                    AdjustX = (Me.Width / 2) - (Splitter.Width / 2)
+                    AdjustX = (Me.Width / 2) - (Grip.Width / 2)
                     BigAdjustY = Me.Height
                 Else
-                    Splitter = ExtractBitmap("longGrid.png")
-                    AdjustY = (Me.Height / 2) - (Splitter.Height / 2)
-                    AdjustX = (Me.Width / 2) - (Splitter.Width / 2)
+                    Grip = ExtractBitmap("longGrid.png")
+                    AdjustY = (Me.Height / 2) - (Grip.Height / 2)
+                    AdjustX = (Me.Width / 2) - (Grip.Width / 2)
                     ' Only this branch clamps, so a grip image wider than the splitter stays
                     ' at the left edge.
                     If AdjustX < 0 Then AdjustX = 0
@@ -63,8 +63,8 @@ Public Class SplitterEx
                     g.FillRectangle(Gradijent, New Rectangle(0, 0, Width, Height))
                 End Using
 
-                g.DrawImage(Splitter, New Rectangle(AdjustX, AdjustY, Splitter.Width, Splitter.Height))
-                Splitter.Dispose()
+                g.DrawImage(Grip, New Rectangle(AdjustX, AdjustY, Grip.Width, Grip.Height))
+                Grip.Dispose()
                 g.Dispose()
                 BackgroundImage = tbmp
                 If _Pozadina IsNot Nothing Then _Pozadina.Dispose()
@@ -76,7 +76,7 @@ Public Class SplitterEx
         End Try
     End Sub
 
-    Private Sub FancySplitter_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub SplitterEx_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' The background is built only here, so the splitter has none until its first resize.
         DrawSplitter()
     End Sub
@@ -119,13 +119,13 @@ Public Class StatusBarPanelEx
                 Exit Sub
             Case TipDugmeta.CAPSLOCK
                 ' Any non-zero key state counts as on.
-                onOff = GetKeyState(20) <> 0
+                onOff = GetKeyState(Keys.CapsLock) <> 0
                 Text = IIf(onOff, "CAP", "")
             Case TipDugmeta.INSERT
-                onOff = GetKeyState(45) <> 0
+                onOff = GetKeyState(Keys.Insert) <> 0
                 Text = IIf(onOff, "INS", "OVR")
             Case TipDugmeta.NUMLOCK
-                onOff = GetKeyState(144) <> 0
+                onOff = GetKeyState(Keys.NumLock) <> 0
                 Text = IIf(onOff, "NUM", "")
             Case Else
                 Exit Sub
@@ -327,17 +327,14 @@ Public Class TextBoxEx
         Else
             Try
                 'Test for Decimal Places
-                Dim aCultureInfo As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture()
+                Dim culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture()
                 ' In NumberOnly mode a character message 258 carrying 46 is rewritten to the
                 ' first character of the current culture's decimal separator. For example,
                 ' under a culture whose separator is "," OnKeyPress receives 44. The thread
                 ' culture is read on each keystroke, not _LocalFormat.
                 If m.WParam.Equals(New IntPtr(46)) And m.Msg = 258 Then
-                    Dim s1(1) As Char
-                    s1 = aCultureInfo.NumberFormat.NumberDecimalSeparator.ToCharArray()
-                    Dim S As Char = s1(0)
-                    Dim asci As Integer = Microsoft.VisualBasic.Strings.Asc(S)
-                    m.WParam = New IntPtr(asci)
+                    Dim separator As Char() = culture.NumberFormat.NumberDecimalSeparator.ToCharArray()
+                    m.WParam = New IntPtr(Asc(separator(0)))
                 End If
 
                 Return MyBase.ProcessKeyEventArgs(m)
@@ -723,16 +720,16 @@ Public Class ToolbarButtonEx
                 ' For example, Width 8 gives 4, so the two lines fall at x 3 and 4, from y 5
                 ' to Height - 5. They are drawn only when the Parent is exactly ToolBarEx, and
                 ' a missing Parent throws.
-                Dim width As Integer = DoubleToInt(Me.Width / 2)
+                Dim middle As Integer = DoubleToInt(Me.Width / 2)
 
                 e.Graphics.FillRectangle(parentBrush, ClientRectangle)
 
                 If Parent.[GetType]().Equals(GetType(ToolBarEx)) Then
                     pen.Color = DirectCast(Parent, ToolBarEx).LineColor
-                    e.Graphics.DrawLine(pen, width - 1, 5, width - 1, Height - 5)
+                    e.Graphics.DrawLine(pen, middle - 1, 5, middle - 1, Height - 5)
 
                     pen.Color = DirectCast(Parent, ToolBarEx).LineColor2
-                    e.Graphics.DrawLine(pen, width, 5, width, Height - 5)
+                    e.Graphics.DrawLine(pen, middle, 5, middle, Height - 5)
                 End If
                 pen.Dispose()
                 ' Separators paint no text or image.
@@ -827,16 +824,12 @@ Public Class ToolbarButtonEx
                     Dim maxY As Int32 = rect.Height - 1 - pad
                     Dim roundDiameter As Int32 = 1
 
-                    Dim roundCorner As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(maxX - roundDiameter, pad, roundDiameter, roundDiameter, 270, 90)
-                    Dim roundLowerRight As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(maxX - roundDiameter, maxY - roundDiameter, roundDiameter, roundDiameter, 0, 90)
-                    Dim roundLowerLeft As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(pad, maxY - roundDiameter, roundDiameter, roundDiameter, 90, 90)
-                    Dim roundUpperLeft As Boolean = True
                     roundDiameter = roundSize * 2
                     path.AddArc(pad, pad, roundDiameter, roundDiameter, 180, 90)
 
@@ -894,18 +887,18 @@ Public Class ToolbarButtonEx
                 Exit Sub
             End If
 
-            Dim height As Integer = 4
-            Dim width As Integer = CInt((Me.Width - _IconSize.Width) / 2)
+            Dim top As Integer = 4
+            Dim left As Integer = CInt((Me.Width - _IconSize.Width) / 2)
 
             If _buttonClicked Then
-                width += 1
-                height += 1
+                left += 1
+                top += 1
             End If
 
             g.SmoothingMode = SmoothingMode.AntiAlias
-            Dim rectangle As Rectangle = New Rectangle(width, height, _IconSize.Width, _IconSize.Height)
+            Dim rectangle As Rectangle = New Rectangle(left, top, _IconSize.Width, _IconSize.Height)
             If Me.Enabled = False Then
-                ControlPaint.DrawImageDisabled(g, _Image, width, height, Color.Transparent)
+                ControlPaint.DrawImageDisabled(g, _Image, left, top, Color.Transparent)
             Else
                 g.DrawImage(_Image, rectangle)
             End If
