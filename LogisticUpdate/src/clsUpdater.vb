@@ -747,17 +747,17 @@ Public Class clsUpdater
     ''' <remarks></remarks>
     Private Function AzurirajTarifu(ByVal Tarifa As DSTarifa.CarinskaTarifaDataTable) As String
 
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
         Dim Ds As New DataSet
 
         _backgroundWorker.ReportProgress(Tarifa.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje carinske tarife..." & vbCrLf))
 
-        Bloker.Open()
+        Konekcija.Open()
 
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
         Dim CurrItem As Integer = 1
         Try
@@ -1104,21 +1104,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message & vbCrLf & "Stavka " & CurrItem.ToString())
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajAkcize(ByVal Akcize As DSAkcize.AkcizaDataTable) As String
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(Akcize.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje akciza..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1158,22 +1158,22 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
 
     End Function
 
     Private Function AzurirajSifarnik(ByVal Sifarnik As DSSifarnik.SifarnikDataTable) As String
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(Sifarnik.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje šifarnika..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1216,21 +1216,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajPPDazbine(ByVal PPDazbine As DSPPDazbine.PPDazbineDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(PPDazbine.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje pp dažbina..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1265,22 +1265,22 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajSezonskeStope(ByVal SezonskeStope As DSSezonskeStope.SezonskeStopeDataTable)
 
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(SezonskeStope.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje sezonskih stopa..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1314,21 +1314,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajPovlastice(ByVal Povlastice As DSPovlastice.PovlasticeDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(Povlastice.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje povlastica..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1364,21 +1364,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajKvote(ByVal Kvote As DSKvote.KvotaDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(Kvote.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje kvota..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1416,21 +1416,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajKoletarnuTaksu(ByVal KoletarnaTaksa As DSKoletarnaTaksa.KoletarnaTaksaDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(KoletarnaTaksa.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje koletarne takse..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1467,23 +1467,23 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajPosebneOznake(ByVal DSPosebneOznake As DSCTPosebneOznake) As String
 
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
         Dim Ds As New DataSet
 
         _backgroundWorker.ReportProgress(DSPosebneOznake.TipPosebneOznake.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje posebnih oznaka..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
         Dim oznake As Integer = 1
 
@@ -1540,22 +1540,22 @@ Public Class clsUpdater
             ' item row, the message says "Stavka 13".
             Throw New System.Exception(ex.Message & vbCrLf & "Stavka " & oznake.ToString())
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
 
         End Try
     End Function
 
     Private Function AzurirajNaknaduRezerve(ByVal NaknadaRezerve As DSNaknadaRezerve.NaknadaRezerveDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(NaknadaRezerve.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje naknade za rezerve..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1589,21 +1589,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajNaknaduEE(ByVal NaknadaEE As DSNaknadaEE.NaknadaEEDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(NaknadaEE.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje naknade za energ. efikasnost..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1637,21 +1637,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajNaknaduEkoTaksa(ByVal NaknadaEkoTaksa As DSNaknadaEkoTaksa.NaknadaEkoTaksaDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(NaknadaEkoTaksa.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje naknade za eko taksu..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1685,21 +1685,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajOtrove(ByVal Otrovi As DSOtrovi.OtroviDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(Otrovi.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje liste otrova..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1735,21 +1735,21 @@ Public Class clsUpdater
             tran.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Bloker.Close()
-            Bloker.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Function
 
     Private Function AzurirajZemljeEU(ByVal ZemljeEU As DSZemljeEU.ZemljeEUDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(ZemljeEU.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje zemalja EU..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1784,15 +1784,15 @@ Public Class clsUpdater
     End Function
 
     Private Function AzurirajZemljeEAEU(ByVal ZemljeEAEU As DSZemljeEAEU.ZemljeEAEUDataTable)
-        Dim Bloker As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
         _backgroundWorker.ReportProgress(ZemljeEAEU.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje zemalja EAEU..." & vbCrLf))
 
-        Bloker.Open()
-        Dim tran As SqlTransaction = Bloker.BeginTransaction()
+        Konekcija.Open()
+        Dim tran As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Bloker
+        Motor.Connection = Konekcija
         Motor.Transaction = tran
 
         Try
@@ -1927,7 +1927,7 @@ Public Class clsUpdater
     End Function
 
     Private Sub SnimiPoglavljeTarife(ByVal strPutanjaFajla As String, ByVal GlavaID As Integer)
-        Dim Blokc As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
         Dim fsFajlpropisa As IO.FileStream
         Dim NapomenaData() As Byte = New Byte() {0}
@@ -1935,11 +1935,11 @@ Public Class clsUpdater
         ' GlavaID is passed in the number slot of this reset event.
         RaiseEvent ResetujBrojac(Me, New UpdateEventArgs(vbCrLf & "Ažuriranje poglavlja..." & vbCrLf, GlavaID))
 
-        Blokc.Open()
+        Konekcija.Open()
 
-        Dim transakcija As SqlTransaction = Blokc.BeginTransaction()
+        Dim transakcija As SqlTransaction = Konekcija.BeginTransaction()
         Motor.CommandType = CommandType.Text
-        Motor.Connection = Blokc
+        Motor.Connection = Konekcija
         Motor.Transaction = transakcija
 
         Try
@@ -1974,8 +1974,8 @@ Public Class clsUpdater
             Throw New System.Exception(ex.Message)
         Finally
             fsFajlpropisa.Close()
-            Blokc.Close()
-            Blokc.Dispose()
+            Konekcija.Close()
+            Konekcija.Dispose()
         End Try
     End Sub
 
@@ -2025,15 +2025,15 @@ Public Class clsUpdater
 
 
     Public Sub SnimiPropis(ByVal PropisID As String, ByVal Naziv As String, ByVal VrstaPropisaID As Integer, ByVal PropisDATA() As Byte, ByVal Datum As Date)
-        Dim Blokc As New SqlConnection(_Shared.ConnString)
+        Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
 
-        Blokc.Open()
+        Konekcija.Open()
 
         ' One transaction per regulation. A failure in the procedure rolls back only this
         ' regulation.
-        Dim transakcija As SqlTransaction = Blokc.BeginTransaction()
-        Motor.Connection = Blokc
+        Dim transakcija As SqlTransaction = Konekcija.BeginTransaction()
+        Motor.Connection = Konekcija
         Motor.Transaction = transakcija
 
         Try
@@ -2059,7 +2059,7 @@ Public Class clsUpdater
             transakcija.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            Blokc.Close()
+            Konekcija.Close()
         End Try
     End Sub
 
