@@ -1835,9 +1835,9 @@ Public Class clsUpdater
         ' The target is the Pomocni folder beside bin. For "C:\App\bin\" this gives
         ' "C:\App\Pomocni\RUBToCusDec.xsl". Replace removes every "bin\" in the path, not just the
         ' last one.
-        Dim UpdateDirektorijum As String = _AppPath.Replace("bin\", "") & "Pomocni\RUBToCusDec.xsl"
-        ' Despite the name, this is the source folder the new files are copied from.
-        Dim BackupUpdateDirektorijum As String = Application.StartupPath & "\POMOCNI"
+        Dim OdredisniFajl As String = _AppPath.Replace("bin\", "") & "Pomocni\RUBToCusDec.xsl"
+        ' The source folder the new files are copied from.
+        Dim PomocniDirektorijum As String = Application.StartupPath & "\POMOCNI"
         Dim Update As String = ""
 
         Try
@@ -1846,8 +1846,8 @@ Public Class clsUpdater
             _backgroundWorker.ReportProgress(1, New ProgressState("resetcount", vbCrLf & "Kopiranje RUBToCusDec.XSL fajla..." & vbCrLf))
             ' These files are not backed up and are not restored on rollback. A missing source
             ' file still counts as a processed item.
-            If System.IO.File.Exists(BackupUpdateDirektorijum & "\RUBToCusDec.xsl") Then
-                System.IO.File.Copy(BackupUpdateDirektorijum & "\RUBToCusDec.xsl", UpdateDirektorijum, True)
+            If System.IO.File.Exists(PomocniDirektorijum & "\RUBToCusDec.xsl") Then
+                System.IO.File.Copy(PomocniDirektorijum & "\RUBToCusDec.xsl", OdredisniFajl, True)
                 _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Uspešno iskopiran RUBToCusDec.XSL fajl!" & vbCrLf))
                 _backgroundWorker.ReportProgress(1, New ProgressState("increasecount", ""))
             Else
@@ -1857,9 +1857,9 @@ Public Class clsUpdater
 
             _backgroundWorker.ReportProgress(1, New ProgressState("resetcount", vbCrLf & "Kopiranje DeclarationToNAPCusDec.XSL fajla..." & vbCrLf))
             'Sledeći fajl za update
-            UpdateDirektorijum = _AppPath.Replace("bin\", "") & "Pomocni\DeclarationToNAPCusDec.xsl"
-            If System.IO.File.Exists(BackupUpdateDirektorijum & "\DeclarationToNAPCusDec.xsl") Then
-                System.IO.File.Copy(BackupUpdateDirektorijum & "\DeclarationToNAPCusDec.xsl", UpdateDirektorijum, True)
+            OdredisniFajl = _AppPath.Replace("bin\", "") & "Pomocni\DeclarationToNAPCusDec.xsl"
+            If System.IO.File.Exists(PomocniDirektorijum & "\DeclarationToNAPCusDec.xsl") Then
+                System.IO.File.Copy(PomocniDirektorijum & "\DeclarationToNAPCusDec.xsl", OdredisniFajl, True)
                 _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Uspešno iskopiran DeclarationToNAPCusDec.xsl fajl!" & vbCrLf))
                 _backgroundWorker.ReportProgress(1, New ProgressState("increasecount", ""))
             Else
@@ -1869,9 +1869,9 @@ Public Class clsUpdater
 
             _backgroundWorker.ReportProgress(1, New ProgressState("resetcount", vbCrLf & "Kopiranje CusDec.xsd fajla..." & vbCrLf))
             'Sledeći fajl za update
-            UpdateDirektorijum = _AppPath.Replace("bin\", "") & "Pomocni\CusDec.xsd"
-            If System.IO.File.Exists(BackupUpdateDirektorijum & "\CusDec.xsd") Then
-                System.IO.File.Copy(BackupUpdateDirektorijum & "\CusDec.xsd", UpdateDirektorijum, True)
+            OdredisniFajl = _AppPath.Replace("bin\", "") & "Pomocni\CusDec.xsd"
+            If System.IO.File.Exists(PomocniDirektorijum & "\CusDec.xsd") Then
+                System.IO.File.Copy(PomocniDirektorijum & "\CusDec.xsd", OdredisniFajl, True)
                 _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Uspešno iskopiran CusDec.xsd fajl!" & vbCrLf))
                 _backgroundWorker.ReportProgress(1, New ProgressState("increasecount", ""))
             Else
@@ -1881,9 +1881,9 @@ Public Class clsUpdater
 
             _backgroundWorker.ReportProgress(1, New ProgressState("resetcount", vbCrLf & "Kopiranje Signature.xsd fajla..." & vbCrLf))
             'Sledeći fajl za update
-            UpdateDirektorijum = _AppPath.Replace("bin\", "") & "Pomocni\Signature.xsd"
-            If System.IO.File.Exists(BackupUpdateDirektorijum & "\Signature.xsd") Then
-                System.IO.File.Copy(BackupUpdateDirektorijum & "\Signature.xsd", UpdateDirektorijum, True)
+            OdredisniFajl = _AppPath.Replace("bin\", "") & "Pomocni\Signature.xsd"
+            If System.IO.File.Exists(PomocniDirektorijum & "\Signature.xsd") Then
+                System.IO.File.Copy(PomocniDirektorijum & "\Signature.xsd", OdredisniFajl, True)
                 _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Uspešno iskopiran Signature.xsd fajl!" & vbCrLf))
                 _backgroundWorker.ReportProgress(1, New ProgressState("increasecount", ""))
             Else
