@@ -179,8 +179,6 @@ Public Class clsUpdater
 
         Dim ProgFajlovi As XmlNodeList
 
-        Dim Errors As String = ""
-
         Try
             'Ažuriranje programa
             If _Program = True Then
@@ -749,7 +747,6 @@ Public Class clsUpdater
 
         Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
-        Dim Ds As New DataSet
 
         _backgroundWorker.ReportProgress(Tarifa.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje carinske tarife..." & vbCrLf))
 
@@ -1476,7 +1473,6 @@ Public Class clsUpdater
 
         Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
-        Dim Ds As New DataSet
 
         _backgroundWorker.ReportProgress(DSPosebneOznake.TipPosebneOznake.Rows.Count, New ProgressState("resetcount", vbCrLf & "Ažuriranje posebnih oznaka..." & vbCrLf))
 
@@ -1838,7 +1834,6 @@ Public Class clsUpdater
         Dim OdredisniFajl As String = _AppPath.Replace("bin\", "") & "Pomocni\RUBToCusDec.xsl"
         ' The source folder the new files are copied from.
         Dim PomocniDirektorijum As String = Application.StartupPath & "\POMOCNI"
-        Dim Update As String = ""
 
         Try
             _backgroundWorker.ReportProgress(0, New ProgressState("status", "Ažuriranje XSL fajlova..."))
@@ -1890,8 +1885,6 @@ Public Class clsUpdater
                 _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", "Nije bilo fajla za kopiranje!" & vbCrLf))
                 _backgroundWorker.ReportProgress(1, New ProgressState("increasecount", ""))
             End If
-
-            Dim Dt As New DataTable
 
         Catch ex As Exception
             Throw New System.Exception("Greška pri ažuriranju XSL fajla!" & vbCrLf & ex.Message)
