@@ -181,7 +181,7 @@ Public Class clsUpdater
 
         Try
             'Ažuriranje programa
-            If _Program = True Then
+            If _Program Then
                 _backgroundWorker.ReportProgress(0, New ProgressState("status", "Ažuriranje programskih fajlova..."))
                 ' Every Fajl element anywhere in the change list counts. Its inner text is a file
                 ' name relative to the program folder.
@@ -193,13 +193,13 @@ Public Class clsUpdater
             End If
 
             'Izmena baze podataka
-            If _Baza = True Then
+            If _Baza Then
                 ' Scripts run before the code tables are reloaded, so a script may prepare tables
                 ' that the reload fills.
                 AzurirajBazuPodataka()
             End If
 
-            If _Sifarnici = True Then
+            If _Sifarnici Then
                 '*************************************************************
                 ' Ažuriranje carinske tarife, akciza, šifarnika itd
                 '*************************************************************
@@ -208,7 +208,7 @@ Public Class clsUpdater
 
 
             'Izmena propisa
-            If _Propisi = True Then
+            If _Propisi Then
                 AzurirajPropise()
             End If
 
