@@ -448,7 +448,7 @@ Public Class clsUpdater
                 skriptCmd.ExecuteNonQuery()
                 ' Reported only after the piece succeeded.
                 _backgroundWorker.ReportProgress(0, New ProgressState("itemcopleted", " - OK -" & vbCrLf))
-                _backgroundWorker.ReportProgress(CInt(nQuery.ToString()), New ProgressState("increasecount", ""))
+                _backgroundWorker.ReportProgress(nQuery, New ProgressState("increasecount", ""))
 
                 nQuery += 1
             Next
