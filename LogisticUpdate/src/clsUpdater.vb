@@ -1184,9 +1184,9 @@ Public Class clsUpdater
 
             Dim si As Integer = 1
 
-            For Each Siforder As DSSifarnik.SifarnikRow In Sifarnik
+            For Each StavkaSifarnika As DSSifarnik.SifarnikRow In Sifarnik
 
-                With Siforder
+                With StavkaSifarnika
                     Motor.Parameters.Clear()
                     Motor.Parameters.Add("@SifarnikTip", SqlDbType.Int).Value = .SifarnikTip
                     Motor.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = .RedniBroj
