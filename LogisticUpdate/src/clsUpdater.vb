@@ -1922,7 +1922,7 @@ Public Class clsUpdater
     Private Sub SnimiPoglavljeTarife(ByVal strPutanjaFajla As String, ByVal GlavaID As Integer)
         Dim Konekcija As New SqlConnection(_Shared.ConnString)
         Dim Motor As New SqlCommand
-        Dim fsFajlpropisa As IO.FileStream
+        Dim fsFajlPoglavlja As IO.FileStream
         Dim NapomenaData() As Byte = New Byte() {0}
 
         ' GlavaID is passed in the number slot of this reset event.
@@ -1937,12 +1937,12 @@ Public Class clsUpdater
 
         Try
 
-            fsFajlpropisa = New System.IO.FileStream(strPutanjaFajla, System.IO.FileMode.Open)
+            fsFajlPoglavlja = New System.IO.FileStream(strPutanjaFajla, System.IO.FileMode.Open)
 
             ' The buffer is sized from the file length before reading.
-            ReDim NapomenaData(CInt(fsFajlpropisa.Length) - 1)
+            ReDim NapomenaData(CInt(fsFajlPoglavlja.Length) - 1)
 
-            fsFajlpropisa.Read(NapomenaData, 0, CInt(fsFajlpropisa.Length))
+            fsFajlPoglavlja.Read(NapomenaData, 0, CInt(fsFajlPoglavlja.Length))
 
             ' Only the row with the given GlavaID changes. If no such row exists, the update
             ' affects nothing and no error is raised.
@@ -1966,7 +1966,7 @@ Public Class clsUpdater
             transakcija.Rollback()
             Throw New System.Exception(ex.Message)
         Finally
-            fsFajlpropisa.Close()
+            fsFajlPoglavlja.Close()
             Konekcija.Close()
             Konekcija.Dispose()
         End Try
