@@ -68,8 +68,7 @@ Public Class CryptoClass
             Dim cs As New CryptoStream(ms, des.CreateDecryptor(key, IV), CryptoStreamMode.Write)
             cs.Write(inputByteArray, 0, inputByteArray.Length)
             cs.FlushFinalBlock()
-            Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
-            Return encoding.GetString(ms.ToArray())
+            Return System.Text.Encoding.UTF8.GetString(ms.ToArray())
         Catch ex As System.Exception
             Throw
         End Try
