@@ -1126,7 +1126,7 @@ Public Class clsUpdater
 
             Motor.CommandText = "INSERT INTO Akciza(Sifra,Naziv,Iznos,Procenat,JM) VALUES (@Sifra,@Naziv,@Iznos,@Procenat,@JM)"
 
-            Dim ati As Integer = 1
+            Dim ak As Integer = 1
 
             For Each Akciza As DSAkcize.AkcizaRow In Akcize
 
@@ -1141,14 +1141,14 @@ Public Class clsUpdater
 
                     Motor.ExecuteNonQuery()
 
-                    _backgroundWorker.ReportProgress(ati, New ProgressState("increasecount", ""))
+                    _backgroundWorker.ReportProgress(ak, New ProgressState("increasecount", ""))
 
-                    ati += 1
+                    ak += 1
                 End With
 
             Next
 
-            _backgroundWorker.ReportProgress(ati, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            _backgroundWorker.ReportProgress(ak, New ProgressState("itemcopleted", "OK!" & vbCrLf))
             tran.Commit()
 
         Catch ex As Exception
@@ -1799,7 +1799,7 @@ Public Class clsUpdater
             Motor.CommandText = "INSERT INTO ZemljeEAEU(Zemlja, Sifra) " & _
                 "VALUES (@Zemlja, @Sifra)"
 
-            Dim zeu As Integer = 1
+            Dim zeaeu As Integer = 1
 
             For Each Zemlja As DSZemljeEAEU.ZemljeEAEURow In ZemljeEAEU
 
@@ -1808,12 +1808,12 @@ Public Class clsUpdater
                 Motor.Parameters.Add("@Sifra", SqlDbType.VarChar).Value = Zemlja.Sifra
                 Motor.ExecuteNonQuery()
 
-                _backgroundWorker.ReportProgress(zeu, New ProgressState("increasecount", ""))
+                _backgroundWorker.ReportProgress(zeaeu, New ProgressState("increasecount", ""))
 
-                zeu += 1
+                zeaeu += 1
             Next
 
-            _backgroundWorker.ReportProgress(zeu, New ProgressState("itemcopleted", "OK!" & vbCrLf))
+            _backgroundWorker.ReportProgress(zeaeu, New ProgressState("itemcopleted", "OK!" & vbCrLf))
             tran.Commit()
 
         Catch ex As Exception
