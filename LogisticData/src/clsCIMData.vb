@@ -43,12 +43,12 @@ Public Class clsCIMData
         cmd.CommandText = "usp_SnimiCIM"
 
         Dim objParam As SqlParameter
-        Dim mrk As SqlTransaction
+        Dim trans As SqlTransaction
         Try
             con.Open()
             cmd.Connection = con
             ' BeginTransaction needs an open connection, so it must come after con.Open.
-            mrk = con.BeginTransaction()
+            trans = con.BeginTransaction()
 
             cmd.Parameters.Clear()
             ' The size of 14 also limits the returned value, so a number the procedure assigns
@@ -187,9 +187,9 @@ Public Class clsCIMData
             ' The transaction must be attached before ExecuteNonQuery. SqlClient rejects a command
             ' whose connection has an open local transaction unless the command is enlisted in it,
             ' so leaving this out makes every save fail.
-            cmd.Transaction = mrk
+            cmd.Transaction = trans
             cmd.ExecuteNonQuery()
-            mrk.Commit()
+            trans.Commit()
 
             ' Only a new note, one sent with an empty number, takes the number the procedure
             ' returns. In Visual Basic, Nothing compares equal to "", so a note with no number at
@@ -198,7 +198,7 @@ Public Class clsCIMData
             ' This is written back on every save, for new and existing notes alike.
             objCIM.Izmena = paramIzmena.Value
         Catch ex As Exception
-            If mrk IsNot Nothing Then mrk.Rollback()
+            If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             cmd.Dispose()
@@ -212,7 +212,7 @@ Public Class clsCIMData
     Public Function UcitajBrojCIMZaDeklaraciju(ByVal BrojDeklaracije As String) As String
         Dim con As New SqlConnection(General.GeneralFunctions.ConnString)
         Dim cmd As New SqlCommand
-        Dim RBR As String = ""
+        Dim BrojCIM As String = ""
 
         cmd.Connection = con
         Try
@@ -226,9 +226,9 @@ Public Class clsCIMData
             ' When no note matches, ExecuteScalar returns Nothing and so does this function. When
             ' several notes match, the first row wins, and with no ORDER BY which row that is has
             ' no set order.
-            RBR = cmd.ExecuteScalar()
+            BrojCIM = cmd.ExecuteScalar()
 
-            Return RBR
+            Return BrojCIM
         Catch ex As Exception
             Throw New Exception(ex.Message, ex.InnerException)
         Finally
