@@ -69,15 +69,15 @@ Public Class clsPodesavanjeStampeData
             Komanda.Parameters.Add("@Stampac", SqlDbType.NVarChar).Value = Stampac
             Komanda.Parameters.Add("@Korisnik", SqlDbType.VarChar).Value = Korisnik
             ' usp_InsertPodesavanjeStampa returns the new ID through this output parameter.
-            Dim ins As New SqlParameter("@PodesavanjeID", SqlDbType.Int)
-            ins.Direction = ParameterDirection.Output
-            Komanda.Parameters.Add(ins)
+            Dim ParametarPodesavanjeID As New SqlParameter("@PodesavanjeID", SqlDbType.Int)
+            ParametarPodesavanjeID.Direction = ParameterDirection.Output
+            Komanda.Parameters.Add(ParametarPodesavanjeID)
 
             Komanda.ExecuteNonQuery()
 
             ' If the procedure leaves the output NULL, CInt throws and the whole insert rolls
             ' back.
-            PodesavanjeID = CInt(ins.Value)
+            PodesavanjeID = CInt(ParametarPodesavanjeID.Value)
 
             Komanda.CommandText = "usp_InsertRubrikeStampa"
 
