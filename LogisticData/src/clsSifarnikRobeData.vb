@@ -173,18 +173,18 @@ Public Class clsSifarnikRobeData
             ' Every row in the table that is not deleted is sent, whatever else its row state,
             ' inside one transaction. One failing row rolls back the whole batch, and an empty
             ' table commits nothing.
-            For Each objNovaStavka As DSSifarnikRobeKomintent.SifarnikRobeRow In objDSSifarnik.SifarnikRobe
-                If objNovaStavka.RowState = DataRowState.Deleted Then Continue For
+            For Each objStavka As DSSifarnikRobeKomintent.SifarnikRobeRow In objDSSifarnik.SifarnikRobe
+                If objStavka.RowState = DataRowState.Deleted Then Continue For
                 objCmm.CommandText = "usp_UpdateRobaKomintent"
 
                 objCmm.Parameters.Clear()
-                objCmm.Parameters.Add("@RobaID", SqlDbType.BigInt).Value = objNovaStavka.RobaID
-                objCmm.Parameters.Add("@PIB", SqlDbType.VarChar).Value = objNovaStavka.PIB
-                objCmm.Parameters.Add("@SifraRobe", SqlDbType.NVarChar).Value = objNovaStavka.SifraRobe
-                objCmm.Parameters.Add("@NazivRobe", SqlDbType.NVarChar).Value = objNovaStavka.NazivRobe
-                objCmm.Parameters.Add("@TarifnaOznaka", SqlDbType.NVarChar).Value = objNovaStavka.TarifnaOznaka
-                objCmm.Parameters.Add("@JM", SqlDbType.NVarChar).Value = objNovaStavka.JM
-                objCmm.Parameters.Add("@ZemljaPorekla", SqlDbType.NVarChar).Value = objNovaStavka.ZemljaPorekla
+                objCmm.Parameters.Add("@RobaID", SqlDbType.BigInt).Value = objStavka.RobaID
+                objCmm.Parameters.Add("@PIB", SqlDbType.VarChar).Value = objStavka.PIB
+                objCmm.Parameters.Add("@SifraRobe", SqlDbType.NVarChar).Value = objStavka.SifraRobe
+                objCmm.Parameters.Add("@NazivRobe", SqlDbType.NVarChar).Value = objStavka.NazivRobe
+                objCmm.Parameters.Add("@TarifnaOznaka", SqlDbType.NVarChar).Value = objStavka.TarifnaOznaka
+                objCmm.Parameters.Add("@JM", SqlDbType.NVarChar).Value = objStavka.JM
+                objCmm.Parameters.Add("@ZemljaPorekla", SqlDbType.NVarChar).Value = objStavka.ZemljaPorekla
                 objCmm.ExecuteNonQuery()
             Next
             myTrans.Commit()
