@@ -45,29 +45,29 @@ Public Class clsGarancijeData
         Try
             sqlCom.CommandType = CommandType.StoredProcedure
             sqlCom.CommandText = "usp_SnimiGaranciju"
-            For Each rowInd As DSGarancije.GarancijaRow In objDSGarancija.Garancija
-                If rowInd.RowState = DataRowState.Modified Or rowInd.RowState = DataRowState.Added Then
+            For Each rowGarancija As DSGarancije.GarancijaRow In objDSGarancija.Garancija
+                If rowGarancija.RowState = DataRowState.Modified Or rowGarancija.RowState = DataRowState.Added Then
                     ' The same command is reused for every row, so the previous row's parameters
                     ' have to be removed first.
                     sqlCom.Parameters.Clear()
 
-                    sqlCom.Parameters.Add("@TipGarancije", SqlDbType.Int).Value = rowInd.TipGarancije
-                    sqlCom.Parameters.Add("@PIB", SqlDbType.NVarChar).Value = rowInd.PIB
-                    sqlCom.Parameters.Add("@SifraCO", SqlDbType.NVarChar).Value = rowInd.SifraCO
-                    sqlCom.Parameters.Add("@BrojGarancije", SqlDbType.NVarChar).Value = rowInd.BrojGarancije
-                    sqlCom.Parameters.Add("@Godina", SqlDbType.NVarChar).Value = rowInd.Godina
-                    sqlCom.Parameters.Add("@Opis", SqlDbType.NVarChar).Value = rowInd.Opis
-                    sqlCom.Parameters.Add("@Svrha", SqlDbType.NVarChar).Value = rowInd.Svrha
+                    sqlCom.Parameters.Add("@TipGarancije", SqlDbType.Int).Value = rowGarancija.TipGarancije
+                    sqlCom.Parameters.Add("@PIB", SqlDbType.NVarChar).Value = rowGarancija.PIB
+                    sqlCom.Parameters.Add("@SifraCO", SqlDbType.NVarChar).Value = rowGarancija.SifraCO
+                    sqlCom.Parameters.Add("@BrojGarancije", SqlDbType.NVarChar).Value = rowGarancija.BrojGarancije
+                    sqlCom.Parameters.Add("@Godina", SqlDbType.NVarChar).Value = rowGarancija.Godina
+                    sqlCom.Parameters.Add("@Opis", SqlDbType.NVarChar).Value = rowGarancija.Opis
+                    sqlCom.Parameters.Add("@Svrha", SqlDbType.NVarChar).Value = rowGarancija.Svrha
                     ' Zero marks a new guarantee. The procedure hands the generated key back
                     ' through this parameter.
                     Dim paramGarancijaID As SqlParameter = New SqlParameter("@GarancijaID", SqlDbType.Int)
                     paramGarancijaID.Direction = ParameterDirection.InputOutput
-                    paramGarancijaID.Value = rowInd.GarancijaID
+                    paramGarancijaID.Value = rowGarancija.GarancijaID
                     sqlCom.Parameters.Add(paramGarancijaID)
                     sqlCom.ExecuteNonQuery()
                     ' The key is written into the row only after Commit. If a later row fails and
                     ' the batch rolls back, new rows keep 0 and are inserted again on the next save.
-                    If rowInd.GarancijaID = 0 Then noviKljucevi(rowInd) = paramGarancijaID.Value
+                    If rowGarancija.GarancijaID = 0 Then noviKljucevi(rowGarancija) = paramGarancijaID.Value
                 End If
             Next
             sqlTR.Commit()
