@@ -18,7 +18,7 @@ Public Class clsJCIData
     Public Sub SnimiDeklaraciju(ByVal Deklaracija As Logistic.Documents.clsDeklaracija)
         ' The check and the save run on separate connections and transactions.
         If ProveriDeklaraciju(Deklaracija.BrojDokumenta) Then
-            AzurirarajDeklaraciju(Deklaracija)
+            AzurirajDeklaraciju(Deklaracija)
         Else
             SnimiNovuDeklaraciju(Deklaracija)
         End If
@@ -416,7 +416,7 @@ Public Class clsJCIData
     ''' each item and its calculations and sends each document through the insert procedure. One
     ''' command object is reused for every step, all inside one transaction.
     ''' </summary>
-    Private Sub AzurirarajDeklaraciju(ByVal Deklaracija As Logistic.Documents.clsDeklaracija)
+    Private Sub AzurirajDeklaraciju(ByVal Deklaracija As Logistic.Documents.clsDeklaracija)
         Dim Konekcija As New SqlConnection(ConnString)
         Dim Komanda As New SqlCommand
 

@@ -13,7 +13,7 @@ Public Class clsSazetaData
         ' transaction. A number that already exists leads to an update. Otherwise the insert runs
         ' and assigns a new number.
         If ProveriDeklaraciju(Sazeta.BrojDokumenta) = True Then
-            AzurirajDeklraciju(Sazeta)
+            AzurirajDeklaraciju(Sazeta)
         Else
             SnimiNovuDeklaraciju(Sazeta)
         End If
@@ -158,7 +158,7 @@ Public Class clsSazetaData
         End Try
     End Sub
 
-    Private Sub AzurirajDeklraciju(ByVal Sazeta As clsSazetaDeklaracija)
+    Private Sub AzurirajDeklaraciju(ByVal Sazeta As clsSazetaDeklaracija)
         Dim Konekcija As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
         Dim cmd2 As New SqlClient.SqlCommand
