@@ -1359,7 +1359,6 @@ Public Class clsJCIData
     Public Function VratiBrojDeklaracija() As Integer
         Dim Konekcija As New SqlConnection(ConnString)
         Dim Komanda As New SqlCommand
-        Dim PParametri As SqlParameter
 
         Komanda.CommandText = "SELECT ISNULL(COUNT(*),0) FROM Deklaracija"
 

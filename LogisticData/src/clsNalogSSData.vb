@@ -211,7 +211,6 @@ Public Class clsNalogSSData
     Public Sub AzurirajNalogCarinski(objDSNalog As Logistic.General.DSNalogSS)
         Dim myConn As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim myComm As New SqlClient.SqlCommand
-        Dim prmBroj As SqlClient.SqlParameter
         myComm.CommandType = CommandType.StoredProcedure
         myComm.CommandText = "usp_SnimiNalogSSPrimedbaCR"
 
@@ -244,7 +243,6 @@ Public Class clsNalogSSData
     Public Sub AzurirajNalogIzvrsilac(objDSNalog As Logistic.General.DSNalogSS)
         Dim myConn As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim myComm As New SqlClient.SqlCommand
-        Dim prmBroj As SqlClient.SqlParameter
         myComm.CommandType = CommandType.StoredProcedure
         myComm.CommandText = "usp_SnimiNalogSSPrimedbaIzvrs"
 

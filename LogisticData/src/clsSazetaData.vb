@@ -24,11 +24,7 @@ Public Class clsSazetaData
         Dim Konekcija As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
         Dim cmd2 As New SqlClient.SqlCommand
-        Dim cmdObracun As New SqlClient.SqlCommand
-        Dim cmdGarancije As New SqlClient.SqlCommand
         Dim Item As clsSazetaNaimenovanje
-        Dim ObracunDazbina As clsObracunDazbina
-        Dim PrilozeneIsprave As clsPrilozeneIsprave
         Dim ArgBroj As SqlClient.SqlParameter
         Dim BRDek As String = ""
 
@@ -151,8 +147,6 @@ Public Class clsSazetaData
         Finally
             cmd.Dispose()
             cmd2.Dispose()
-            cmdObracun.Dispose()
-            cmdGarancije.Dispose()
             Konekcija.Close()
             Konekcija.Dispose()
         End Try
@@ -276,8 +270,6 @@ Public Class clsSazetaData
     Public Sub DodajSazetaNaimenovanje(ByVal Naimenovanje As clsSazetaNaimenovanje, ByVal Izmena As Byte())
         Dim Connection As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
-        Dim ObracunDazbina As clsObracunDazbina
-        Dim PrilozeneIsprave As clsPrilozeneIsprave
         Dim Transaction As SqlClient.SqlTransaction
 
         Try
@@ -398,7 +390,6 @@ Public Class clsSazetaData
 
         ' The connection is opened before the Try, so a failed Open reaches the caller unwrapped.
         cn.Open()
-        Dim Parametar As SqlClient.SqlParameter
 
         Try
             ' ExecuteScalar returns an Object, which is converted implicitly to Integer.
