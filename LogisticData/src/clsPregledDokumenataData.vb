@@ -151,9 +151,6 @@ Public Class clsPregledDokumenataData
             Comm.CommandText = strUpit
 
 
-            Dim Datum As Date = CStr(DatumDO.Date) & " 23:59:59"
-
-
             Comm.Parameters.Clear()
 
             Comm.Parameters.Add("@DatumOD", SqlDbType.DateTime).Value = DatumOD
@@ -226,9 +223,6 @@ Public Class clsPregledDokumenataData
 
             Comm.CommandText = strUpit
 
-
-
-            Dim Datum As Date = CStr(DatumDO.Date) & " 23:59:59"
 
 
             Comm.Parameters.Clear()
