@@ -1367,8 +1367,7 @@ Public Class clsJCIData
         Konekcija.Open()
 
         Try
-            Dim broj As Integer = CInt(Komanda.ExecuteScalar())
-            Return broj
+            Return CInt(Komanda.ExecuteScalar())
         Catch Ex As Exception
             Throw New Exception(Ex.Message)
         Finally

@@ -250,9 +250,7 @@ Public Class clsNalogData
         cn.Open()
 
         Try
-            Dim BrojNaloga As String = CType(cm.ExecuteScalar, String)
-
-            Return BrojNaloga
+            Return CType(cm.ExecuteScalar, String)
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally

@@ -12,7 +12,7 @@ Public Class clsSazetaData
         ' The existence check runs on its own connection and finishes before either save opens its
         ' transaction. A number that already exists leads to an update. Otherwise the insert runs
         ' and assigns a new number.
-        If ProveriDeklaraciju(Sazeta.BrojDokumenta) = True Then
+        If ProveriDeklaraciju(Sazeta.BrojDokumenta) Then
             AzurirajDeklaraciju(Sazeta)
         Else
             SnimiNovuDeklaraciju(Sazeta)
