@@ -55,11 +55,11 @@ Public Class clsNalogSSData
         myComm.CommandText = "usp_SnimiNalogSS"
 
 
-        Dim myTranss As SqlClient.SqlTransaction
+        Dim myTrans As SqlClient.SqlTransaction
         Try
             myConn.Open()
             myComm.Connection = myConn
-            myTranss = myConn.BeginTransaction
+            myTrans = myConn.BeginTransaction
 
             myComm.Parameters.Clear()
             ' Size 14 applies both ways: a longer number is cut to 14 characters on send, and the
@@ -149,7 +149,7 @@ Public Class clsNalogSSData
             ' Every later statement reuses this command, so all of them run inside this one
             ' transaction. A command on a connection with an open transaction fails unless its
             ' Transaction is set.
-            myComm.Transaction = myTranss
+            myComm.Transaction = myTrans
             myComm.ExecuteNonQuery()
 
             'prihvatanje broja naloga, ako u sp nema definisan i broj naloga u ame je unet nov broj
@@ -176,20 +176,20 @@ Public Class clsNalogSSData
             ' procedure calls.
             myComm.CommandType = CommandType.StoredProcedure
             myComm.CommandText = "usp_SnimiNalogSSIsprava"
-            For Each objaRed As DSNalogSS.NalogSSIspraveRow In objDSNalog.NalogSSIsprave
+            For Each objRed As DSNalogSS.NalogSSIspraveRow In objDSNalog.NalogSSIsprave
                 ' A row deleted in the dataset is not written back, so the delete above removes it.
-                If objaRed.RowState = DataRowState.Deleted Then Continue For
+                If objRed.RowState = DataRowState.Deleted Then Continue For
 
                 ' Each document row is stamped with the order number, which for a new order exists
                 ' only after the procedure call above.
-                objaRed.BrojNaloga = objDSNalog.NalogSS(0).BrojNaloga
+                objRed.BrojNaloga = objDSNalog.NalogSS(0).BrojNaloga
 
                 myComm.Parameters.Clear()
-                myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objaRed.BrojNaloga
-                myComm.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = objaRed.RedniBroj
-                myComm.Parameters.Add("@SifraIsprave", SqlDbType.NVarChar).Value = objaRed.SifraIsprave
-                myComm.Parameters.Add("@BrojIsprave", SqlDbType.NVarChar).Value = objaRed.BrojIsprave
-                myComm.Parameters.Add("@Napomena", SqlDbType.NVarChar).Value = objaRed.Napomena
+                myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objRed.BrojNaloga
+                myComm.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = objRed.RedniBroj
+                myComm.Parameters.Add("@SifraIsprave", SqlDbType.NVarChar).Value = objRed.SifraIsprave
+                myComm.Parameters.Add("@BrojIsprave", SqlDbType.NVarChar).Value = objRed.BrojIsprave
+                myComm.Parameters.Add("@Napomena", SqlDbType.NVarChar).Value = objRed.Napomena
 
                 myComm.ExecuteNonQuery()
             Next
@@ -197,9 +197,9 @@ Public Class clsNalogSSData
 
             ' Commit happens only after the header and every document row were written; any
             ' failure before it rolls all of them back.
-            myTranss.Commit()
+            myTrans.Commit()
         Catch ex As Exception
-            If myTranss IsNot Nothing Then myTranss.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             ' Callers receive a plain Exception carrying only the message.
             Throw New Exception(ex.Message)
         Finally
@@ -214,11 +214,11 @@ Public Class clsNalogSSData
         myComm.CommandType = CommandType.StoredProcedure
         myComm.CommandText = "usp_SnimiNalogSSPrimedbaCR"
 
-        Dim myTranss As SqlClient.SqlTransaction
+        Dim myTrans As SqlClient.SqlTransaction
         Try
             myConn.Open()
             myComm.Connection = myConn
-            myTranss = myConn.BeginTransaction
+            myTrans = myConn.BeginTransaction
 
             myComm.Parameters.Clear()
             ' Only the order number and the customs remark are sent; the rest of the dataset is
@@ -226,14 +226,14 @@ Public Class clsNalogSSData
             myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objDSNalog.NalogSS(0).BrojNaloga
             myComm.Parameters.Add("@PrimedbaCR", SqlDbType.NVarChar).Value = objDSNalog.NalogSS(0).PrimedbaCR
 
-            myComm.Transaction = myTranss
+            myComm.Transaction = myTrans
 
             myComm.ExecuteNonQuery()
 
-            myTranss.Commit()
+            myTrans.Commit()
 
         Catch ex As Exception
-            If myTranss IsNot Nothing Then myTranss.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             myComm.Dispose()
@@ -246,11 +246,11 @@ Public Class clsNalogSSData
         myComm.CommandType = CommandType.StoredProcedure
         myComm.CommandText = "usp_SnimiNalogSSPrimedbaIzvrs"
 
-        Dim myTranss As SqlClient.SqlTransaction
+        Dim myTrans As SqlClient.SqlTransaction
         Try
             myConn.Open()
             myComm.Connection = myConn
-            myTranss = myConn.BeginTransaction
+            myTrans = myConn.BeginTransaction
 
             myComm.Parameters.Clear()
             ' Only the order number and the executor remark are sent; the rest of the dataset is
@@ -258,14 +258,14 @@ Public Class clsNalogSSData
             myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objDSNalog.NalogSS(0).BrojNaloga
             myComm.Parameters.Add("@PrimedbaIzvrsilac", SqlDbType.NVarChar).Value = objDSNalog.NalogSS(0).PrimedbaIzvrsilac
 
-            myComm.Transaction = myTranss
+            myComm.Transaction = myTrans
 
             myComm.ExecuteNonQuery()
 
-            myTranss.Commit()
+            myTrans.Commit()
 
         Catch ex As Exception
-            If myTranss IsNot Nothing Then myTranss.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             myComm.Dispose()
