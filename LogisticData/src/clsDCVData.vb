@@ -55,31 +55,31 @@ Public Class clsDCVData
         Dim cmdOBRISI As New SqlCommand
         cmd.CommandType = CommandType.StoredProcedure
         cmd.CommandText = "usp_SnimiDCV"
-        Dim T As SqlTransaction
+        Dim tran As SqlTransaction
 
-        Dim sd As SqlParameter
+        Dim prmBrojDokumenta As SqlParameter
         Try
             cn.Open()
             cmd.Connection = cn
-            ' Every command on this connection must be enlisted in T before it runs. SqlClient
+            ' Every command on this connection must be enlisted in tran before it runs. SqlClient
             ' refuses commands without the pending transaction.
-            T = cn.BeginTransaction
+            tran = cn.BeginTransaction
 
             'Brisanje stavki kojih ima više
             cmdOBRISI.CommandText = "DELETE DCVBIS WHERE BrojDokumenta=@BrojDokumenta AND RedniBroj>@RedniBroj"
             cmdOBRISI.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = DCV.DCVBIS.Count
             cmdOBRISI.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = DCV.BrojDokumenta
             cmdOBRISI.Connection = cn
-            cmdOBRISI.Transaction = T
+            cmdOBRISI.Transaction = tran
             cmdOBRISI.ExecuteNonQuery()
 
             'Snimanje Glave DCV-a
             cmd.Parameters.Clear()
             ' InputOutput with size 14 lets usp_SnimiDCV hand back a number. Any returned value
             ' longer than 14 characters is cut to 14.
-            sd = cmd.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar, 14)
-            sd.Direction = ParameterDirection.InputOutput
-            sd.Value = DCV.BrojDokumenta
+            prmBrojDokumenta = cmd.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar, 14)
+            prmBrojDokumenta.Direction = ParameterDirection.InputOutput
+            prmBrojDokumenta.Value = DCV.BrojDokumenta
             cmd.Parameters.Add("@BrojOriginalDokumenta", SqlDbType.NVarChar).Value = DCV.BrojOriginalDokumenta
             cmd.Parameters.Add("@OrgJedID", SqlDbType.NVarChar).Value = DCV.OrgJedID
             cmd.Parameters.Add("@KorisnikID", SqlDbType.NVarChar).Value = DCV.KorisnikID
@@ -129,7 +129,7 @@ Public Class clsDCVData
             cmd.Parameters.Add("@RUB10P2", SqlDbType.NVarChar).Value = DCV.RUB10P2
             cmd.Parameters.Add("@RUB10P3", SqlDbType.NVarChar).Value = DCV.RUB10P3
             cmd.Parameters.Add("@RUB10P4", SqlDbType.NVarChar).Value = DCV.RUB10P4
-            cmd.Transaction = T
+            cmd.Transaction = tran
             cmd.ExecuteNonQuery()
             ' The returned number is taken only when the header had none. An existing number is
             ' kept as given.
@@ -226,16 +226,16 @@ Public Class clsDCVData
                 cmdBIS.Parameters.Add("@RUBIznosValuta", SqlDbType.NVarChar).Value = DCVBIS.RUBIznosValuta
                 cmdBIS.Parameters.Add("@RUBKursValuta", SqlDbType.NVarChar).Value = DCVBIS.RUBKursValuta
                 cmdBIS.Connection = cn
-                cmdBIS.Transaction = T
+                cmdBIS.Transaction = tran
                 cmdBIS.ExecuteNonQuery()
             Next
             ' Nothing is visible to other connections until here. The delete, the header and all
             ' lines commit together.
-            T.Commit()
+            tran.Commit()
         Catch ex As Exception
-            ' T is still Nothing if opening the connection or starting the transaction failed.
+            ' tran is still Nothing if opening the connection or starting the transaction failed.
             ' Rolling back also undoes the delete of surplus lines.
-            If T IsNot Nothing Then T.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             Throw New Exception(ex.Message)
         Finally
             cmd.Dispose()
