@@ -39,7 +39,7 @@ Public Class clsPregledNalogaSSData
         Dim ds As New DSNaloziSS
 
         Dim OznakeVrste As String = ""
-        Dim Status_DatumPostavljanja As String = ""
+        Dim UslovDatuma As String = ""
 
         cmd.Connection = conn
         For Each oznaka As Integer In VrstaNalogaID
@@ -47,15 +47,15 @@ Public Class clsPregledNalogaSSData
         Next
         If OznakeVrste.EndsWith(",") Then OznakeVrste = OznakeVrste.Substring(0, OznakeVrste.Length - 1)
 
-        Status_DatumPostavljanja = "DatumKreiranja BETWEEN @DatumOD AND @DatumDO"
+        UslovDatuma = "DatumKreiranja BETWEEN @DatumOD AND @DatumDO"
 
         Try
             cmd.CommandText = "SELECT * FROM vNalogSS "
             Select Case TipGrupe
                 Case 1 'VrstaNaloga
-                    cmd.CommandText &= "WHERE VrstaNalogaID IN (" & OznakeVrste & ") And " & Status_DatumPostavljanja
+                    cmd.CommandText &= "WHERE VrstaNalogaID IN (" & OznakeVrste & ") And " & UslovDatuma
                 Case 2 'Zaduzen
-                    cmd.CommandText &= "WHERE ERPStatus IN (" & OznakeVrste & ") And " & Status_DatumPostavljanja
+                    cmd.CommandText &= "WHERE ERPStatus IN (" & OznakeVrste & ") And " & UslovDatuma
             End Select
             If Filter.Trim <> "" Then cmd.CommandText &= " AND " & Filter
             cmd.CommandText &= " ORDER BY Broj"
