@@ -344,7 +344,7 @@ Public Class clsSazetaData
         Dim Conn As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
-        Dim DSDeklaracija As New DSSazetaDeklaracija
+        Dim dsSazeta As New DSSazetaDeklaracija
 
         cmd.Connection = Conn
 
@@ -357,15 +357,15 @@ Public Class clsSazetaData
             cmd.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = BrojDeklaracije
 
             da.SelectCommand = cmd
-            da.Fill(DSDeklaracija.SazetaDeklaracija)
+            da.Fill(dsSazeta.SazetaDeklaracija)
 
             ' The same command and its @BrojDokumenta parameter are reused and only the text
             ' changes, so this query must keep the parameter name @BrojDokumenta.
             cmd.CommandText = "SELECT * FROM SazetaDeklaracijaNaimenovanje WHERE BrojDeklaracije = @BrojDokumenta"
             da.SelectCommand = cmd
-            da.Fill(DSDeklaracija.SazetaDeklaracijaNaimenovanje)
+            da.Fill(dsSazeta.SazetaDeklaracijaNaimenovanje)
 
-            Return DSDeklaracija
+            Return dsSazeta
 
 
         Catch ex As Exception
