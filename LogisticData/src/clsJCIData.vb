@@ -1125,13 +1125,13 @@ Public Class clsJCIData
             Komanda.CommandText = "usp_SnimiSpecifikacijaVozila"
             ' Reading a column of a row in the Deleted state throws, so the table must hold no
             ' deleted rows when it is passed here.
-            For Each s As DSSpecifikacijaVozila.SpecifikacijaVozilaRow In objDS.SpecifikacijaVozila.Rows
+            For Each Stavka As DSSpecifikacijaVozila.SpecifikacijaVozilaRow In objDS.SpecifikacijaVozila.Rows
                 Komanda.Parameters.Clear()
                 Komanda.Parameters.Add("@BrojDeklaracije", SqlDbType.VarChar).Value = BrojDeklaracije
-                Komanda.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = s.RedniBroj
-                Komanda.Parameters.Add("@RegBroj", SqlDbType.NVarChar).Value = s.RegBroj
-                Komanda.Parameters.Add("@RegBrojPrikolice", SqlDbType.NVarChar).Value = s.RegBrojPrikolice
-                Komanda.Parameters.Add("@Zemlja", SqlDbType.NVarChar).Value = s.Zemlja
+                Komanda.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = Stavka.RedniBroj
+                Komanda.Parameters.Add("@RegBroj", SqlDbType.NVarChar).Value = Stavka.RegBroj
+                Komanda.Parameters.Add("@RegBrojPrikolice", SqlDbType.NVarChar).Value = Stavka.RegBrojPrikolice
+                Komanda.Parameters.Add("@Zemlja", SqlDbType.NVarChar).Value = Stavka.Zemlja
 
                 Komanda.ExecuteNonQuery()
             Next
@@ -1257,19 +1257,19 @@ Public Class clsJCIData
             Komanda.CommandText = "usp_SnimiSpecifikacijuIsprava"
 
             ' Rows in the Deleted state cannot be read, so the table must not contain any.
-            For Each s In objDS.SpecifikacijaIsprava
+            For Each Stavka In objDS.SpecifikacijaIsprava
                 Komanda.Parameters.Clear()
-                Komanda.Parameters.Add("@BrojDeklaracije", SqlDbType.VarChar).Value = s.BrojDeklaracije
-                Komanda.Parameters.Add("@RBNaimenovanje", SqlDbType.Int).Value = s.RBNaimenovanje
-                Komanda.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = s.RedniBroj
-                Komanda.Parameters.Add("@CarinskaIspostava", SqlDbType.VarChar).Value = s.CarinskaIspostava
-                Komanda.Parameters.Add("@VrstaIsprave", SqlDbType.VarChar).Value = s.VrstaIsprave
-                Komanda.Parameters.Add("@BrojIsprave", SqlDbType.VarChar).Value = s.BrojIsprave
-                Komanda.Parameters.Add("@Godina", SqlDbType.VarChar).Value = s.Godina
-                Komanda.Parameters.Add("@Naimenovanje", SqlDbType.Int).Value = s.Naimenovanje
-                Komanda.Parameters.Add("@BrutoMasa", SqlDbType.Decimal).Value = s.BrutoMasa
-                Komanda.Parameters.Add("@BrojKoleta", SqlDbType.Int).Value = s.BrojKoleta
-                Komanda.Parameters.Add("@MRN", SqlDbType.VarChar).Value = s.MRN
+                Komanda.Parameters.Add("@BrojDeklaracije", SqlDbType.VarChar).Value = Stavka.BrojDeklaracije
+                Komanda.Parameters.Add("@RBNaimenovanje", SqlDbType.Int).Value = Stavka.RBNaimenovanje
+                Komanda.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = Stavka.RedniBroj
+                Komanda.Parameters.Add("@CarinskaIspostava", SqlDbType.VarChar).Value = Stavka.CarinskaIspostava
+                Komanda.Parameters.Add("@VrstaIsprave", SqlDbType.VarChar).Value = Stavka.VrstaIsprave
+                Komanda.Parameters.Add("@BrojIsprave", SqlDbType.VarChar).Value = Stavka.BrojIsprave
+                Komanda.Parameters.Add("@Godina", SqlDbType.VarChar).Value = Stavka.Godina
+                Komanda.Parameters.Add("@Naimenovanje", SqlDbType.Int).Value = Stavka.Naimenovanje
+                Komanda.Parameters.Add("@BrutoMasa", SqlDbType.Decimal).Value = Stavka.BrutoMasa
+                Komanda.Parameters.Add("@BrojKoleta", SqlDbType.Int).Value = Stavka.BrojKoleta
+                Komanda.Parameters.Add("@MRN", SqlDbType.VarChar).Value = Stavka.MRN
 
                 Komanda.ExecuteNonQuery()
             Next
