@@ -13,7 +13,7 @@ Public Class clsNalogSSData
         Dim myConn As New SqlConnection(GeneralFunctions.ConnString)
         Dim myComm As New SqlCommand
         Dim myDA As New SqlDataAdapter
-        Dim tbNalog As New DSNalogSS
+        Dim dsNalog As New DSNalogSS
 
         myComm.Connection = myConn
         Try
@@ -23,15 +23,15 @@ Public Class clsNalogSSData
             myDA.SelectCommand = myComm
             ' Fill opens the closed connection itself and closes it afterwards. An unknown order
             ' number leaves both tables empty rather than failing.
-            myDA.Fill(tbNalog.NalogSS)
+            myDA.Fill(dsNalog.NalogSS)
 
             ' The same command and its @BrojNaloga parameter are reused, so the document rows
             ' always belong to the order loaded above. ORDER BY RedniBroj keeps them in sequence.
             myComm.CommandText = "SELECT * FROM NalogSSIsprave WHERE BrojNaloga = @BrojNaloga ORDER BY RedniBroj"
             myDA.SelectCommand = myComm
-            myDA.Fill(tbNalog.NalogSSIsprave)
+            myDA.Fill(dsNalog.NalogSSIsprave)
 
-            Return tbNalog
+            Return dsNalog
 
         Catch ex As Exception
             ' The rethrown exception keeps the message and the original inner exception, but not
