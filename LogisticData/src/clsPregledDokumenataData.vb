@@ -80,7 +80,7 @@ Public Class clsPregledDokumenataData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Adapter As New SqlDataAdapter
-        Dim Dokumentacija As New DSDeklaracijaNAP
+        Dim DeklaracijeNAP As New DSDeklaracijaNAP
         Comm.Connection = Conn
 
 
@@ -122,9 +122,9 @@ Public Class clsPregledDokumenataData
             Comm.Parameters.Add("@VrstaDatuma", SqlDbType.Int).Value = VrstaDatuma
 
             Adapter.SelectCommand = Comm
-            Adapter.Fill(Dokumentacija.vDeklaracijaNAP)
+            Adapter.Fill(DeklaracijeNAP.vDeklaracijaNAP)
 
-            Return Dokumentacija.vDeklaracijaNAP
+            Return DeklaracijeNAP.vDeklaracijaNAP
 
         Catch ex As Exception
             Throw New Exception(ex.Message, ex.InnerException)
