@@ -13,7 +13,7 @@ Public Class clsNalogSSData
         Dim myConn As New SqlConnection(GeneralFunctions.ConnString)
         Dim myComm As New SqlCommand
         Dim myDA As New SqlDataAdapter
-        Dim tbNalog As New DSNalogSS
+        Dim dsNalog As New DSNalogSS
 
         myComm.Connection = myConn
         Try
@@ -23,15 +23,15 @@ Public Class clsNalogSSData
             myDA.SelectCommand = myComm
             ' Fill opens the closed connection itself and closes it afterwards. An unknown order
             ' number leaves both tables empty rather than failing.
-            myDA.Fill(tbNalog.NalogSS)
+            myDA.Fill(dsNalog.NalogSS)
 
             ' The same command and its @BrojNaloga parameter are reused, so the document rows
             ' always belong to the order loaded above. ORDER BY RedniBroj keeps them in sequence.
             myComm.CommandText = "SELECT * FROM NalogSSIsprave WHERE BrojNaloga = @BrojNaloga ORDER BY RedniBroj"
             myDA.SelectCommand = myComm
-            myDA.Fill(tbNalog.NalogSSIsprave)
+            myDA.Fill(dsNalog.NalogSSIsprave)
 
-            Return tbNalog
+            Return dsNalog
 
         Catch ex As Exception
             ' The rethrown exception keeps the message and the original inner exception, but not
@@ -55,11 +55,11 @@ Public Class clsNalogSSData
         myComm.CommandText = "usp_SnimiNalogSS"
 
 
-        Dim myTranss As SqlClient.SqlTransaction
+        Dim myTrans As SqlClient.SqlTransaction
         Try
             myConn.Open()
             myComm.Connection = myConn
-            myTranss = myConn.BeginTransaction
+            myTrans = myConn.BeginTransaction
 
             myComm.Parameters.Clear()
             ' Size 14 applies both ways: a longer number is cut to 14 characters on send, and the
@@ -149,7 +149,7 @@ Public Class clsNalogSSData
             ' Every later statement reuses this command, so all of them run inside this one
             ' transaction. A command on a connection with an open transaction fails unless its
             ' Transaction is set.
-            myComm.Transaction = myTranss
+            myComm.Transaction = myTrans
             myComm.ExecuteNonQuery()
 
             'prihvatanje broja naloga, ako u sp nema definisan i broj naloga u ame je unet nov broj
@@ -176,20 +176,20 @@ Public Class clsNalogSSData
             ' procedure calls.
             myComm.CommandType = CommandType.StoredProcedure
             myComm.CommandText = "usp_SnimiNalogSSIsprava"
-            For Each objaRed As DSNalogSS.NalogSSIspraveRow In objDSNalog.NalogSSIsprave
+            For Each objRed As DSNalogSS.NalogSSIspraveRow In objDSNalog.NalogSSIsprave
                 ' A row deleted in the dataset is not written back, so the delete above removes it.
-                If objaRed.RowState = DataRowState.Deleted Then Continue For
+                If objRed.RowState = DataRowState.Deleted Then Continue For
 
                 ' Each document row is stamped with the order number, which for a new order exists
                 ' only after the procedure call above.
-                objaRed.BrojNaloga = objDSNalog.NalogSS(0).BrojNaloga
+                objRed.BrojNaloga = objDSNalog.NalogSS(0).BrojNaloga
 
                 myComm.Parameters.Clear()
-                myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objaRed.BrojNaloga
-                myComm.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = objaRed.RedniBroj
-                myComm.Parameters.Add("@SifraIsprave", SqlDbType.NVarChar).Value = objaRed.SifraIsprave
-                myComm.Parameters.Add("@BrojIsprave", SqlDbType.NVarChar).Value = objaRed.BrojIsprave
-                myComm.Parameters.Add("@Napomena", SqlDbType.NVarChar).Value = objaRed.Napomena
+                myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objRed.BrojNaloga
+                myComm.Parameters.Add("@RedniBroj", SqlDbType.Int).Value = objRed.RedniBroj
+                myComm.Parameters.Add("@SifraIsprave", SqlDbType.NVarChar).Value = objRed.SifraIsprave
+                myComm.Parameters.Add("@BrojIsprave", SqlDbType.NVarChar).Value = objRed.BrojIsprave
+                myComm.Parameters.Add("@Napomena", SqlDbType.NVarChar).Value = objRed.Napomena
 
                 myComm.ExecuteNonQuery()
             Next
@@ -197,9 +197,9 @@ Public Class clsNalogSSData
 
             ' Commit happens only after the header and every document row were written; any
             ' failure before it rolls all of them back.
-            myTranss.Commit()
+            myTrans.Commit()
         Catch ex As Exception
-            If myTranss IsNot Nothing Then myTranss.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             ' Callers receive a plain Exception carrying only the message.
             Throw New Exception(ex.Message)
         Finally
@@ -211,15 +211,14 @@ Public Class clsNalogSSData
     Public Sub AzurirajNalogCarinski(objDSNalog As Logistic.General.DSNalogSS)
         Dim myConn As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim myComm As New SqlClient.SqlCommand
-        Dim prmBroj As SqlClient.SqlParameter
         myComm.CommandType = CommandType.StoredProcedure
         myComm.CommandText = "usp_SnimiNalogSSPrimedbaCR"
 
-        Dim myTranss As SqlClient.SqlTransaction
+        Dim myTrans As SqlClient.SqlTransaction
         Try
             myConn.Open()
             myComm.Connection = myConn
-            myTranss = myConn.BeginTransaction
+            myTrans = myConn.BeginTransaction
 
             myComm.Parameters.Clear()
             ' Only the order number and the customs remark are sent; the rest of the dataset is
@@ -227,14 +226,14 @@ Public Class clsNalogSSData
             myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objDSNalog.NalogSS(0).BrojNaloga
             myComm.Parameters.Add("@PrimedbaCR", SqlDbType.NVarChar).Value = objDSNalog.NalogSS(0).PrimedbaCR
 
-            myComm.Transaction = myTranss
+            myComm.Transaction = myTrans
 
             myComm.ExecuteNonQuery()
 
-            myTranss.Commit()
+            myTrans.Commit()
 
         Catch ex As Exception
-            If myTranss IsNot Nothing Then myTranss.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             myComm.Dispose()
@@ -244,15 +243,14 @@ Public Class clsNalogSSData
     Public Sub AzurirajNalogIzvrsilac(objDSNalog As Logistic.General.DSNalogSS)
         Dim myConn As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim myComm As New SqlClient.SqlCommand
-        Dim prmBroj As SqlClient.SqlParameter
         myComm.CommandType = CommandType.StoredProcedure
         myComm.CommandText = "usp_SnimiNalogSSPrimedbaIzvrs"
 
-        Dim myTranss As SqlClient.SqlTransaction
+        Dim myTrans As SqlClient.SqlTransaction
         Try
             myConn.Open()
             myComm.Connection = myConn
-            myTranss = myConn.BeginTransaction
+            myTrans = myConn.BeginTransaction
 
             myComm.Parameters.Clear()
             ' Only the order number and the executor remark are sent; the rest of the dataset is
@@ -260,14 +258,14 @@ Public Class clsNalogSSData
             myComm.Parameters.Add("@BrojNaloga", SqlDbType.VarChar).Value = objDSNalog.NalogSS(0).BrojNaloga
             myComm.Parameters.Add("@PrimedbaIzvrsilac", SqlDbType.NVarChar).Value = objDSNalog.NalogSS(0).PrimedbaIzvrsilac
 
-            myComm.Transaction = myTranss
+            myComm.Transaction = myTrans
 
             myComm.ExecuteNonQuery()
 
-            myTranss.Commit()
+            myTrans.Commit()
 
         Catch ex As Exception
-            If myTranss IsNot Nothing Then myTranss.Rollback()
+            If myTrans IsNot Nothing Then myTrans.Rollback()
             Throw New Exception(ex.Message)
         Finally
             myComm.Dispose()

@@ -80,7 +80,7 @@ Public Class clsPregledDokumenataData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Adapter As New SqlDataAdapter
-        Dim Dokumentacija As New DSDeklaracijaNAP
+        Dim DeklaracijeNAP As New DSDeklaracijaNAP
         Comm.Connection = Conn
 
 
@@ -122,9 +122,9 @@ Public Class clsPregledDokumenataData
             Comm.Parameters.Add("@VrstaDatuma", SqlDbType.Int).Value = VrstaDatuma
 
             Adapter.SelectCommand = Comm
-            Adapter.Fill(Dokumentacija.vDeklaracijaNAP)
+            Adapter.Fill(DeklaracijeNAP.vDeklaracijaNAP)
 
-            Return Dokumentacija.vDeklaracijaNAP
+            Return DeklaracijeNAP.vDeklaracijaNAP
 
         Catch ex As Exception
             Throw New Exception(ex.Message, ex.InnerException)
@@ -149,9 +149,6 @@ Public Class clsPregledDokumenataData
         Try
 
             Comm.CommandText = strUpit
-
-
-            Dim Datum As Date = CStr(DatumDO.Date) & " 23:59:59"
 
 
             Comm.Parameters.Clear()
@@ -226,9 +223,6 @@ Public Class clsPregledDokumenataData
 
             Comm.CommandText = strUpit
 
-
-
-            Dim Datum As Date = CStr(DatumDO.Date) & " 23:59:59"
 
 
             Comm.Parameters.Clear()

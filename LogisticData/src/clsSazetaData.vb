@@ -12,8 +12,8 @@ Public Class clsSazetaData
         ' The existence check runs on its own connection and finishes before either save opens its
         ' transaction. A number that already exists leads to an update. Otherwise the insert runs
         ' and assigns a new number.
-        If ProveriDeklaraciju(Sazeta.BrojDokumenta) = True Then
-            AzurirajDeklraciju(Sazeta)
+        If ProveriDeklaraciju(Sazeta.BrojDokumenta) Then
+            AzurirajDeklaraciju(Sazeta)
         Else
             SnimiNovuDeklaraciju(Sazeta)
         End If
@@ -24,11 +24,7 @@ Public Class clsSazetaData
         Dim Konekcija As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
         Dim cmd2 As New SqlClient.SqlCommand
-        Dim cmdObracun As New SqlClient.SqlCommand
-        Dim cmdGarancije As New SqlClient.SqlCommand
         Dim Item As clsSazetaNaimenovanje
-        Dim ObracunDazbina As clsObracunDazbina
-        Dim PrilozeneIsprave As clsPrilozeneIsprave
         Dim ArgBroj As SqlClient.SqlParameter
         Dim BRDek As String = ""
 
@@ -151,14 +147,12 @@ Public Class clsSazetaData
         Finally
             cmd.Dispose()
             cmd2.Dispose()
-            cmdObracun.Dispose()
-            cmdGarancije.Dispose()
             Konekcija.Close()
             Konekcija.Dispose()
         End Try
     End Sub
 
-    Private Sub AzurirajDeklraciju(ByVal Sazeta As clsSazetaDeklaracija)
+    Private Sub AzurirajDeklaraciju(ByVal Sazeta As clsSazetaDeklaracija)
         Dim Konekcija As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
         Dim cmd2 As New SqlClient.SqlCommand
@@ -276,8 +270,6 @@ Public Class clsSazetaData
     Public Sub DodajSazetaNaimenovanje(ByVal Naimenovanje As clsSazetaNaimenovanje, ByVal Izmena As Byte())
         Dim Connection As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
-        Dim ObracunDazbina As clsObracunDazbina
-        Dim PrilozeneIsprave As clsPrilozeneIsprave
         Dim Transaction As SqlClient.SqlTransaction
 
         Try
@@ -352,7 +344,7 @@ Public Class clsSazetaData
         Dim Conn As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim cmd As New SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
-        Dim DSDeklaracija As New DSSazetaDeklaracija
+        Dim dsSazeta As New DSSazetaDeklaracija
 
         cmd.Connection = Conn
 
@@ -365,15 +357,15 @@ Public Class clsSazetaData
             cmd.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = BrojDeklaracije
 
             da.SelectCommand = cmd
-            da.Fill(DSDeklaracija.SazetaDeklaracija)
+            da.Fill(dsSazeta.SazetaDeklaracija)
 
             ' The same command and its @BrojDokumenta parameter are reused and only the text
             ' changes, so this query must keep the parameter name @BrojDokumenta.
             cmd.CommandText = "SELECT * FROM SazetaDeklaracijaNaimenovanje WHERE BrojDeklaracije = @BrojDokumenta"
             da.SelectCommand = cmd
-            da.Fill(DSDeklaracija.SazetaDeklaracijaNaimenovanje)
+            da.Fill(dsSazeta.SazetaDeklaracijaNaimenovanje)
 
-            Return DSDeklaracija
+            Return dsSazeta
 
 
         Catch ex As Exception
@@ -398,7 +390,6 @@ Public Class clsSazetaData
 
         ' The connection is opened before the Try, so a failed Open reaches the caller unwrapped.
         cn.Open()
-        Dim Parametar As SqlClient.SqlParameter
 
         Try
             ' ExecuteScalar returns an Object, which is converted implicitly to Integer.
