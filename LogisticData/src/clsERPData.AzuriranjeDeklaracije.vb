@@ -12,7 +12,7 @@ Partial Public Class clsERPData
     ''' of the Deklaracija table is read as the header, and further rows are ignored. An empty
     ''' header table throws before any connection is opened, and nothing is written.
     ''' </summary>
-    Private Sub AzurirarajDeklaraciju(ByVal Deklaracija As DSDeklaracijaERP)
+    Private Sub AzurirajDeklaraciju(ByVal Deklaracija As DSDeklaracijaERP)
 
         Dim _Connection As New SqlClient.SqlConnection(GeneralFunctions.ConnString)
         Dim _Command As New SqlClient.SqlCommand

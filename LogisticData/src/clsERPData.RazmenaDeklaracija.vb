@@ -203,7 +203,7 @@ Partial Public Class clsERPData
         ' BrojDokumenta decides between updating an existing summary declaration and inserting a
         ' new one.
         If ProveriSazetuDeklaraciju(Sazeta.SazetaDeklaracija(0).BrojDokumenta) Then
-            AzurirajSazetuDeklraciju(Sazeta)
+            AzurirajSazetuDeklaraciju(Sazeta)
         Else
             SnimiNovuSazetuDeklaraciju(Sazeta)
         End If
@@ -348,7 +348,7 @@ Partial Public Class clsERPData
     ''' Updates the header through usp_UpdateSazetaDeklaracija, then each line item through
     ''' usp_UpdateSazetaNaimenovanje, all in one transaction.
     ''' </summary>
-    Private Sub AzurirajSazetuDeklraciju(ByVal Sazeta As DSSazetaERP)
+    Private Sub AzurirajSazetuDeklaraciju(ByVal Sazeta As DSSazetaERP)
         Dim Conn As New SqlConnection(General.GeneralFunctions.ConnString)
         Dim Cmmnd As New SqlCommand
         Cmmnd.CommandType = CommandType.StoredProcedure

@@ -421,7 +421,7 @@ Partial Public Class clsERPData
         'na ovaj nacin se moze sacuvati novca
         '****************************************************************************
         If ProveriDeklaraciju(Deklaracija.Deklaracija(0).BrojDokumenta) Then
-            AzurirarajDeklaraciju(Deklaracija)
+            AzurirajDeklaraciju(Deklaracija)
         Else
             SnimiNovuDeklaraciju(Deklaracija)
         End If
