@@ -68,12 +68,9 @@ Partial Public Class clsERPData
             Cmmnd.CommandText = Upit
             DA.Fill(Dekl.DCVBIS)
 
-            Dim xml As String
             ' Every table is filled even when nothing matches, so an unknown number gives XML
             ' without declaration rows rather than an exception.
-            xml = Dekl.GetXml
-
-            Return xml
+            Return Dekl.GetXml
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
@@ -161,8 +158,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(General.GeneralFunctions.ConnString)
         Dim Cmmnd As New SqlCommand
 
-        Dim Jeste As Boolean = False
-
 
         Cmmnd.CommandType = CommandType.StoredProcedure
         Cmmnd.CommandText = "usp_ProveriSazetuDeklaraciju"
@@ -180,8 +175,7 @@ Partial Public Class clsERPData
         Try
             Cmmnd.ExecuteNonQuery()
 
-            Jeste = CBool(Cmmnd.Parameters("@Odgovor").Value)
-            Return Jeste
+            Return CBool(Cmmnd.Parameters("@Odgovor").Value)
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
@@ -488,10 +482,7 @@ Partial Public Class clsERPData
             ' ERPPrimalac is keyed by BrojDokumenta, the other child tables by BrojDeklaracije.
             da.Fill(Deklaracija.ERPPrimalac)
 
-            Dim xml As String
-            xml = Deklaracija.GetXml
-
-            Return xml
+            Return Deklaracija.GetXml
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try

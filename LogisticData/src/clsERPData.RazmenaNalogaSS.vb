@@ -228,12 +228,9 @@ Partial Public Class clsERPData
             mySQLCmd.Parameters.Clear()
 
             mySQLConn.Open()
-            Dim Rezultat As Int32
             ' The query returns a bigint, and CInt throws an OverflowException for values above
             ' 2,147,483,647.
-            Rezultat = CInt(mySQLCmd.ExecuteScalar)
-
-            Return Rezultat
+            Return CInt(mySQLCmd.ExecuteScalar)
         Catch ex As Exception
             Throw New Exception(ex.Message, ex.InnerException)
         Finally

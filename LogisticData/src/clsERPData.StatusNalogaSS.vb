@@ -11,7 +11,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Transakcija As SqlTransaction
-        Dim Param As SqlParameter
 
         Comm.CommandType = CommandType.StoredProcedure
         Comm.CommandText = "usp_StornirajNalogSS"
@@ -45,7 +44,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Transakcija As SqlTransaction
-        Dim Param As SqlParameter
 
         Comm.CommandType = CommandType.StoredProcedure
         Comm.CommandText = "usp_PotvrdiNalogSS"
@@ -79,7 +77,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Transakcija As SqlTransaction
-        Dim Param As SqlParameter
 
         ' There is no CommandType line, so this runs as the default Text command.
         Comm.CommandText = "UPDATE NalogSS SET AzuriranERP=0 WHERE BrojNaloga=@BrojNaloga"
@@ -113,7 +110,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Transakcija As SqlTransaction
-        Dim Param As SqlParameter
 
         Comm.CommandText = "UPDATE NalogSS SET StatusNaloga = 2 WHERE BrojNaloga=@BrojNaloga"
 
@@ -146,7 +142,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(GeneralFunctions.ConnString)
         Dim Comm As New SqlCommand
         Dim Transakcija As SqlTransaction
-        Dim Param As SqlParameter
 
         Comm.CommandText = "UPDATE NalogSS SET StatusNaloga = 1 WHERE BrojNaloga=@BrojNaloga"
 

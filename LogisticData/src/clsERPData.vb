@@ -10,8 +10,7 @@ Partial Public Class clsERPData
             cmm.CommandText = "SELECT ISNULL(max(VerID),0) FROM OrgJed"
             ' An empty OrgJed table makes MAX return NULL, and ISNULL turns that into 0, the
             ' starting version.
-            Dim verID As Integer = CInt(cmm.ExecuteScalar)
-            Return verID
+            Return CInt(cmm.ExecuteScalar)
         Catch ex As Exception
             ' Callers get a plain Exception with only the message. The original exception type and
             ' stack trace are not kept.
@@ -40,7 +39,7 @@ Partial Public Class clsERPData
             ' Rows with Vazi set are saved and all others are deleted, all in one transaction. One
             ' failing row undoes every change from this call.
             For Each OrgJed As DSOrgJed.OrgJedRow In objDSOrgJed.OrgJed
-                If OrgJed.Vazi = True Then
+                If OrgJed.Vazi Then
                     cmm.CommandText = "usp_SnimiOrgJed"
                     ' Parameters are cleared on each pass because CommandText switches between two
                     ' procedures with different parameter sets.
@@ -138,7 +137,6 @@ Partial Public Class clsERPData
         Dim conn As New SqlConnection(ConnString)
         Dim cmm As New SqlCommand
         Dim trans As SqlTransaction
-        Dim KorLista As String = ""
 
         Try
             conn.Open()
@@ -160,7 +158,6 @@ Partial Public Class clsERPData
                 cmm.CommandText = "usp_SnimiCrnuListu"
                 cmm.Parameters.Clear()
 
-                cmm.Parameters.Clear()
                 cmm.Parameters.Add("@PIB", SqlDbType.VarChar).Value = lice.PIB
                 cmm.Parameters.Add("@Naziv", SqlDbType.NVarChar).Value = lice.Naziv
                 cmm.Parameters.Add("@Napomena", SqlDbType.NVarChar).Value = lice.Napomena
@@ -275,8 +272,7 @@ Partial Public Class clsERPData
             trans.Commit()
             ' The output value is read after ExecuteNonQuery has filled it. Commit does not change
             ' it.
-            Izmena = CType(Ver.Value, Byte())
-            Return Izmena
+            Return CType(Ver.Value, Byte())
         Catch ex As Exception
             If trans IsNot Nothing Then trans.Rollback()
             Throw New Exception(ex.Message & ", " & ex.Source, ex.InnerException)
@@ -360,7 +356,6 @@ Partial Public Class clsERPData
         Dim conn As New SqlConnection(ConnString)
         Dim cmm As New SqlCommand
         Dim trans As SqlTransaction
-        Dim OrgJeds As String = ""
 
         Try
             conn.Open()
@@ -432,7 +427,6 @@ Partial Public Class clsERPData
         Dim conn As New SqlConnection(ConnString)
         Dim cmm As New SqlCommand
         Dim param As SqlParameter
-        Dim vrati As Boolean = False
         cmm.CommandType = CommandType.StoredProcedure
         cmm.CommandText = "usp_ProveriDeklaraciju"
         cmm.Connection = conn
@@ -447,9 +441,7 @@ Partial Public Class clsERPData
         Try
             cmm.ExecuteNonQuery()
             ' If the procedure leaves @Odgovor NULL, this conversion throws.
-            vrati = CType(cmm.Parameters("@Odgovor").Value, Boolean)
-
-            Return vrati
+            Return CType(cmm.Parameters("@Odgovor").Value, Boolean)
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
