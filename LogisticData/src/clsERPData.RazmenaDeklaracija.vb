@@ -260,7 +260,7 @@ Partial Public Class clsERPData
             Cmmnd.Parameters.Add("@RUBAP2", SqlDbType.NVarChar).Value = Sazeta.SazetaDeklaracija(0).RUBAP2
             Cmmnd.Parameters.Add("@RUBCP1", SqlDbType.NVarChar).Value = Sazeta.SazetaDeklaracija(0).RUBCP1
 
-            Dim sb(0) As Byte
+            Dim Izmena(0) As Byte
             ' InputOutput lets the same parameter object carry the dataset's Izmena in and the
             ' procedure's value back out.
             Dim tsParam As New SqlParameter("@Izmena", SqlDbType.Timestamp)
@@ -282,7 +282,7 @@ Partial Public Class clsERPData
             ' The stored procedure hands back the header's new row version through @Izmena. It can
             ' only be read after ExecuteNonQuery, and every line item below is inserted with this
             ' value.
-            sb = CType(tsParam.Value, Byte())
+            Izmena = CType(tsParam.Value, Byte())
 
             ' Each line item is written under the header's transaction, so one failing row also
             ' undoes the header insert.
@@ -310,7 +310,7 @@ Partial Public Class clsERPData
                 Cmmnd.Parameters.Add("@RUBBP1", SqlDbType.NVarChar).Value = rowSazNaim.RUBBP1
                 ' All line items receive the header's row version returned above, not a value from
                 ' their own dataset rows.
-                Cmmnd.Parameters.Add("@Izmena", SqlDbType.Timestamp).Value = sb
+                Cmmnd.Parameters.Add("@Izmena", SqlDbType.Timestamp).Value = Izmena
                 Cmmnd.Connection = Conn
                 Cmmnd.Transaction = tr
                 Cmmnd.ExecuteNonQuery()
