@@ -96,7 +96,6 @@ Public Class clsCDExchangeData
     Public Function GetCustDocType(custProc As Integer) As Integer
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
-        Dim docType As Integer = Nothing
 
         Try
             cmCommand.Connection = cnLogistic
@@ -106,8 +105,7 @@ Public Class clsCDExchangeData
             cnLogistic.Open()
             ' If no row matches, CInt of Nothing returns 0. A NULL PosaoVrstaID would make the
             ' cast throw.
-            docType = CInt(cmCommand.ExecuteScalar)
-            Return docType
+            Return CInt(cmCommand.ExecuteScalar)
         Catch exc As Exception
             Throw New Exception(exc.Message)
         Finally

@@ -65,7 +65,7 @@ Public Class clsEPDNAPData
             command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = BrojDokumenta
 
             connection.Open()
-            Dim retVal As String = command.ExecuteNonQuery()
+            command.ExecuteNonQuery()
 
         Catch Exception As Exception
 
@@ -94,8 +94,7 @@ Public Class clsEPDNAPData
 
             connection.Open()
 
-            Dim retVal As String = command.ExecuteScalar
-            Return retVal
+            Return command.ExecuteScalar
 
         Catch Exception As Exception
 
@@ -123,8 +122,7 @@ Public Class clsEPDNAPData
 
             connection.Open()
 
-            Dim retVal As String = command.ExecuteScalar
-            Return retVal
+            Return command.ExecuteScalar
 
         Catch Exception As Exception
 
@@ -580,7 +578,6 @@ Public Class clsEPDNAPData
         Dim connection As SqlConnection = New SqlConnection(GeneralFunctions.ConnString)
         Dim command As SqlCommand = New SqlCommand
 
-        Dim messageID As String = ""
         command.Connection = connection
 
         Try
@@ -592,9 +589,7 @@ Public Class clsEPDNAPData
             command.Parameters.Clear()
             command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = brojDokumenta
             connection.Open()
-            messageID = command.ExecuteScalar
-
-            Return messageID
+            Return command.ExecuteScalar
         Catch Exception As Exception
 
             Throw New Exception(Exception.Message, Exception.InnerException)
@@ -612,7 +607,6 @@ Public Class clsEPDNAPData
         Dim connection As SqlConnection = New SqlConnection(GeneralFunctions.ConnString)
         Dim command As SqlCommand = New SqlCommand
 
-        Dim retVal As String = ""
         command.Connection = connection
 
         Try
@@ -623,9 +617,7 @@ Public Class clsEPDNAPData
             command.Parameters.Clear()
             command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = brojDokumenta
             connection.Open()
-            retVal = command.ExecuteScalar
-
-            Return retVal
+            Return command.ExecuteScalar
         Catch Exception As Exception
 
             Throw New Exception(Exception.Message, Exception.InnerException)
@@ -654,9 +646,7 @@ Public Class clsEPDNAPData
             ' ExecuteScalar returns Nothing when no declaration matches, and that converts to 0
             ' here. A missing declaration therefore looks the same to the caller as an EPDStatus
             ' of 0.
-            Dim retVal As Integer = command.ExecuteScalar
-
-            Return retVal
+            Return command.ExecuteScalar
         Catch Exception As Exception
 
             Throw New Exception(Exception.Message, Exception.InnerException)
@@ -674,7 +664,6 @@ Public Class clsEPDNAPData
         Dim connection As SqlConnection = New SqlConnection(GeneralFunctions.ConnString)
         Dim command As SqlCommand = New SqlCommand
 
-        Dim brojDeklaracije As String = ""
         command.Connection = connection
 
         Try
@@ -686,10 +675,7 @@ Public Class clsEPDNAPData
             command.Parameters.Add("@ScenarioID", SqlDbType.VarChar).Value = scenarioID
 
             connection.Open()
-            brojDeklaracije = command.ExecuteScalar
-
-
-            Return brojDeklaracije
+            Return command.ExecuteScalar
         Catch Exception As Exception
 
             Throw New Exception(Exception.Message, Exception.InnerException)
@@ -842,7 +828,6 @@ Public Class clsEPDNAPData
         Dim connection As SqlConnection = New SqlConnection(GeneralFunctions.ConnString)
         Dim command As SqlCommand = New SqlCommand
 
-        Dim retVal As String = ""
         command.Connection = connection
 
         Try
@@ -853,9 +838,7 @@ Public Class clsEPDNAPData
             command.Parameters.Clear()
             command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = BrojDokumenta
             connection.Open()
-            retVal = command.ExecuteScalar
-
-            Return retVal
+            Return command.ExecuteScalar
         Catch Exception As Exception
 
             Throw New Exception(Exception.Message, Exception.InnerException)
@@ -872,7 +855,6 @@ Public Class clsEPDNAPData
         Dim connection As SqlConnection = New SqlConnection(GeneralFunctions.ConnString)
         Dim command As SqlCommand = New SqlCommand
 
-        Dim retVal As String = ""
         command.Connection = connection
 
         Try
@@ -883,9 +865,7 @@ Public Class clsEPDNAPData
             command.Parameters.Clear()
             command.Parameters.Add("@BrojDokumenta", SqlDbType.VarChar).Value = BrojDokumenta
             connection.Open()
-            retVal = command.ExecuteScalar
-
-            Return retVal
+            Return command.ExecuteScalar
         Catch Exception As Exception
 
             Throw New Exception(Exception.Message, Exception.InnerException)
