@@ -16,8 +16,8 @@ Public Class clsKCData
             cmd.Parameters.Clear()
             cmd.Parameters.Add("@DocNo", SqlDbType.VarChar).Value = brojDokumenta
 
-            Dim Linija = CType(cmd.ExecuteScalar, Integer)
-            If Linija = 0 Then
+            Dim BrojDeklaracija = CType(cmd.ExecuteScalar, Integer)
+            If BrojDeklaracija = 0 Then
                 Return False
             Else
                 Return True
