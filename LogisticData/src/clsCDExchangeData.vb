@@ -144,14 +144,14 @@ Public Class clsCDExchangeData
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
         Dim daAdapter As New SqlDataAdapter
-        Dim dtCGTDoc As New DSCGTDoc
+        Dim statusData As New DSCGTDoc
         Try
             cmCommand.Connection = cnLogistic
             ' TStatus 1 rows are the ones CancelCustDoc updated on an existing record.
             cmCommand.CommandText = "SELECT * FROM CGTDoc WHERE TStatus = 1"
             daAdapter.SelectCommand = cmCommand
-            daAdapter.Fill(dtCGTDoc.CGTDoc)
-            Return dtCGTDoc
+            daAdapter.Fill(statusData.CGTDoc)
+            Return statusData
         Catch exc As Exception
             Throw New Exception(exc.Message)
         End Try
@@ -161,7 +161,7 @@ Public Class clsCDExchangeData
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
         Dim daAdapter As New SqlDataAdapter
-        Dim dtCGTDoc As New DSCGTDoc
+        Dim statusData As New DSCGTDoc
         Try
             cmCommand.Connection = cnLogistic
             cnLogistic.Open()
@@ -176,8 +176,8 @@ Public Class clsCDExchangeData
             ' The document's CGTDoc row as it now stands is returned.
             cmCommand.CommandText = "SELECT * FROM CGTDoc WHERE DocNo = @DocNo"
             daAdapter.SelectCommand = cmCommand
-            daAdapter.Fill(dtCGTDoc.CGTDoc)
-            Return dtCGTDoc
+            daAdapter.Fill(statusData.CGTDoc)
+            Return statusData
         Catch exc As Exception
             Throw New Exception(exc.Message)
         Finally
