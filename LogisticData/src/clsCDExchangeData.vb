@@ -96,7 +96,6 @@ Public Class clsCDExchangeData
     Public Function GetCustDocType(custProc As Integer) As Integer
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
-        Dim docType As Integer = Nothing
 
         Try
             cmCommand.Connection = cnLogistic
@@ -106,8 +105,7 @@ Public Class clsCDExchangeData
             cnLogistic.Open()
             ' If no row matches, CInt of Nothing returns 0. A NULL PosaoVrstaID would make the
             ' cast throw.
-            docType = CInt(cmCommand.ExecuteScalar)
-            Return docType
+            Return CInt(cmCommand.ExecuteScalar)
         Catch exc As Exception
             Throw New Exception(exc.Message)
         Finally
@@ -146,14 +144,14 @@ Public Class clsCDExchangeData
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
         Dim daAdapter As New SqlDataAdapter
-        Dim dtCGTDoc As New DSCGTDoc
+        Dim statusData As New DSCGTDoc
         Try
             cmCommand.Connection = cnLogistic
             ' TStatus 1 rows are the ones CancelCustDoc updated on an existing record.
             cmCommand.CommandText = "SELECT * FROM CGTDoc WHERE TStatus = 1"
             daAdapter.SelectCommand = cmCommand
-            daAdapter.Fill(dtCGTDoc.CGTDoc)
-            Return dtCGTDoc
+            daAdapter.Fill(statusData.CGTDoc)
+            Return statusData
         Catch exc As Exception
             Throw New Exception(exc.Message)
         End Try
@@ -163,7 +161,7 @@ Public Class clsCDExchangeData
         Dim cnLogistic As New SqlConnection(GeneralFunctions.ConnString)
         Dim cmCommand As New SqlCommand
         Dim daAdapter As New SqlDataAdapter
-        Dim dtCGTDoc As New DSCGTDoc
+        Dim statusData As New DSCGTDoc
         Try
             cmCommand.Connection = cnLogistic
             cnLogistic.Open()
@@ -178,8 +176,8 @@ Public Class clsCDExchangeData
             ' The document's CGTDoc row as it now stands is returned.
             cmCommand.CommandText = "SELECT * FROM CGTDoc WHERE DocNo = @DocNo"
             daAdapter.SelectCommand = cmCommand
-            daAdapter.Fill(dtCGTDoc.CGTDoc)
-            Return dtCGTDoc
+            daAdapter.Fill(statusData.CGTDoc)
+            Return statusData
         Catch exc As Exception
             Throw New Exception(exc.Message)
         Finally

@@ -68,12 +68,9 @@ Partial Public Class clsERPData
             Cmmnd.CommandText = Upit
             DA.Fill(Dekl.DCVBIS)
 
-            Dim xml As String
             ' Every table is filled even when nothing matches, so an unknown number gives XML
             ' without declaration rows rather than an exception.
-            xml = Dekl.GetXml
-
-            Return xml
+            Return Dekl.GetXml
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
@@ -161,8 +158,6 @@ Partial Public Class clsERPData
         Dim Conn As New SqlConnection(General.GeneralFunctions.ConnString)
         Dim Cmmnd As New SqlCommand
 
-        Dim Jeste As Boolean = False
-
 
         Cmmnd.CommandType = CommandType.StoredProcedure
         Cmmnd.CommandText = "usp_ProveriSazetuDeklaraciju"
@@ -180,8 +175,7 @@ Partial Public Class clsERPData
         Try
             Cmmnd.ExecuteNonQuery()
 
-            Jeste = CBool(Cmmnd.Parameters("@Odgovor").Value)
-            Return Jeste
+            Return CBool(Cmmnd.Parameters("@Odgovor").Value)
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
@@ -203,7 +197,7 @@ Partial Public Class clsERPData
         ' BrojDokumenta decides between updating an existing summary declaration and inserting a
         ' new one.
         If ProveriSazetuDeklaraciju(Sazeta.SazetaDeklaracija(0).BrojDokumenta) Then
-            AzurirajSazetuDeklraciju(Sazeta)
+            AzurirajSazetuDeklaraciju(Sazeta)
         Else
             SnimiNovuSazetuDeklaraciju(Sazeta)
         End If
@@ -266,7 +260,7 @@ Partial Public Class clsERPData
             Cmmnd.Parameters.Add("@RUBAP2", SqlDbType.NVarChar).Value = Sazeta.SazetaDeklaracija(0).RUBAP2
             Cmmnd.Parameters.Add("@RUBCP1", SqlDbType.NVarChar).Value = Sazeta.SazetaDeklaracija(0).RUBCP1
 
-            Dim sb(0) As Byte
+            Dim Izmena(0) As Byte
             ' InputOutput lets the same parameter object carry the dataset's Izmena in and the
             ' procedure's value back out.
             Dim tsParam As New SqlParameter("@Izmena", SqlDbType.Timestamp)
@@ -288,7 +282,7 @@ Partial Public Class clsERPData
             ' The stored procedure hands back the header's new row version through @Izmena. It can
             ' only be read after ExecuteNonQuery, and every line item below is inserted with this
             ' value.
-            sb = CType(tsParam.Value, Byte())
+            Izmena = CType(tsParam.Value, Byte())
 
             ' Each line item is written under the header's transaction, so one failing row also
             ' undoes the header insert.
@@ -316,7 +310,7 @@ Partial Public Class clsERPData
                 Cmmnd.Parameters.Add("@RUBBP1", SqlDbType.NVarChar).Value = rowSazNaim.RUBBP1
                 ' All line items receive the header's row version returned above, not a value from
                 ' their own dataset rows.
-                Cmmnd.Parameters.Add("@Izmena", SqlDbType.Timestamp).Value = sb
+                Cmmnd.Parameters.Add("@Izmena", SqlDbType.Timestamp).Value = Izmena
                 Cmmnd.Connection = Conn
                 Cmmnd.Transaction = tr
                 Cmmnd.ExecuteNonQuery()
@@ -348,7 +342,7 @@ Partial Public Class clsERPData
     ''' Updates the header through usp_UpdateSazetaDeklaracija, then each line item through
     ''' usp_UpdateSazetaNaimenovanje, all in one transaction.
     ''' </summary>
-    Private Sub AzurirajSazetuDeklraciju(ByVal Sazeta As DSSazetaERP)
+    Private Sub AzurirajSazetuDeklaraciju(ByVal Sazeta As DSSazetaERP)
         Dim Conn As New SqlConnection(General.GeneralFunctions.ConnString)
         Dim Cmmnd As New SqlCommand
         Cmmnd.CommandType = CommandType.StoredProcedure
@@ -488,10 +482,7 @@ Partial Public Class clsERPData
             ' ERPPrimalac is keyed by BrojDokumenta, the other child tables by BrojDeklaracije.
             da.Fill(Deklaracija.ERPPrimalac)
 
-            Dim xml As String
-            xml = Deklaracija.GetXml
-
-            Return xml
+            Return Deklaracija.GetXml
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
