@@ -240,13 +240,13 @@ Public Class DataGridTextBoxEx : Inherits TextBox
     Console.WriteLine("ProcessKeyMessage " & m.ToString)
     Console.WriteLine("ProcessKeyMessage " & m.WParam.ToString)
     Console.WriteLine("ProcessKeyMessage " & m.LParam.ToString)
-    If m.WParam.Equals(New System.IntPtr(9)) Then
+    If m.WParam.Equals(New System.IntPtr(Keys.Tab)) Then
       Return True
-    ElseIf m.WParam.Equals(New System.IntPtr(36)) And m.LParam.ToString <> 327681 Then
+    ElseIf m.WParam.Equals(New System.IntPtr(Keys.Home)) And m.LParam.ToString <> 327681 Then
       'HOME KEY
       If m.Msg <> 257 Then Me.Select(0, 0)
       Return True
-    ElseIf m.WParam.Equals(New System.IntPtr(39)) And m.LParam.ToString <> 2621441 Then
+    ElseIf m.WParam.Equals(New System.IntPtr(Keys.Right)) And m.LParam.ToString <> 2621441 Then
       'Right Arrow KEY
       If Me.SelectionStart < Me.Text.Length And Me.SelectionLength < Me.Text.Length Then
         If m.Msg <> 257 Then Me.Select(Me.SelectionStart + 1, 0)
@@ -254,7 +254,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
       Else
         Return MyBase.ProcessKeyMessage(m)
       End If
-    ElseIf m.WParam.Equals(New System.IntPtr(37)) And m.LParam.ToString <> 393217 Then
+    ElseIf m.WParam.Equals(New System.IntPtr(Keys.Left)) And m.LParam.ToString <> 393217 Then
       'Left Arrow KEY
       If Me.SelectionStart > 0 And Me.SelectionLength < Me.Text.Length Then
         If m.Msg <> 257 Then Me.Select(Me.SelectionStart - 1, 0)
@@ -262,7 +262,7 @@ Public Class DataGridTextBoxEx : Inherits TextBox
       Else
         Return MyBase.ProcessKeyMessage(m)
       End If
-    ElseIf m.WParam.Equals(New System.IntPtr(35)) And m.LParam.ToString <> 262145 Then
+    ElseIf m.WParam.Equals(New System.IntPtr(Keys.End)) And m.LParam.ToString <> 262145 Then
       'End KEY
       If m.Msg <> 257 Then Me.Select(Me.Text.Length, 0)
       Return True
